@@ -1,0 +1,26 @@
+using System;
+
+namespace BM3Infrastructure.Enums;
+
+/// <summary>
+/// Byte-backed bit per parameter. UpToSecond = 3, UpToThird = 7, UpToFourth = 15, UpToFifth = 31,
+/// SecondAndThird = 6.
+/// </summary>
+[Flags]
+public enum IncludedParameters : byte
+{
+    None = 0,
+    FirstOnly = 1,
+    SecondOnly = 2,
+    ThirdOnly = 4,
+    FourthOnly = 8,
+    FifthOnly = 16,
+    SixthOnly = 32,
+
+    UpToSecond =                                        FirstOnly | SecondOnly,
+    UpToThird =                           UpToSecond  | FirstOnly | SecondOnly | ThirdOnly,
+    UpToFourth =                (UpToThird | UpToSecond | FirstOnly | SecondOnly | ThirdOnly | FourthOnly),
+    UpToFifth =          (UpToFourth | UpToThird | UpToSecond | FirstOnly | SecondOnly | ThirdOnly | FourthOnly | FifthOnly),
+
+    SecondAndThird =                                                   SecondOnly | ThirdOnly              ,
+};

@@ -1,0 +1,6 @@
+namespace BellaLin.Bridgemate3.Infrastructure.Interfaces
+{
+    public interface IBridgemateLocalSettings
+    {
+    }
+}

@@ -1,0 +1,7 @@
+namespace BellaLin.Bridgemate3.Infrastructure.Models
+{
+    public class BridgemateSettingsListModel : ModelList<BridgemateSettingsModel>
+    {
+        public BridgemateSettingsListModel() { }
+    }
+}

@@ -1,0 +1,19 @@
+using System;
+
+using BM3Infrastructure.Ensure;
+using BM3Infrastructure.Helpers;
+using BM3Infrastructure.Services.PacketServices;
+
+using BellaLin.Bridgemate3.Client.Requests;
+using BellaLin.Bridgemate3.Infrastructure.Models;
+
+namespace BellaLin.Bridgemate3.Client.Requests;
+
+/// <summary>
+/// A batch of seating assignments, serialised back to back by PutMultipleRequest.Write.
+/// </summary>
+public class PutMultipleParticipationsRequest : PutMultipleRequest<PutParticipationRequest>
+{
+    /// <inheritdoc />
+    public override void Read(IDataInputStream inputStream) => throw new NotImplementedException();
+}
