@@ -1,0 +1,141 @@
+using System.Collections.Concurrent;
+using BellaLin.Framework.Net5.Extensions;
+using BellaLin.Framework.Net5.Settings;
+using BellaLin.Framework.Net5.SpecialTypes;
+using BellaLin.Framework.Net5.Threading;
+using Xunit;
+
+namespace BellaLin.Tests.Framework004
+{
+    public enum Fw004Colour { None = 0, Red = 1, Green = 2, Blue = 4 }
+
+    public class FrameworkTests
+    {
+        private class ColourDescriptor : EnumDescriptor<Fw004Colour>
+        {
+            protected override void FillDescriptions()
+            {
+                Items.Add(new EnumDescriptionItem<Fw004Colour>(Fw004Colour.Red, "red"));
+                Items.Add(new EnumDescriptionItem<Fw004Colour>(Fw004Colour.Green, "green"));
+                ItemDictionary.AddOrUpdate(Fw004Colour.Green, "GREEN");
+            }
+        }
+
+        private class MemorySettings : SettingsService<string>
+        {
+            private readonly Dictionary<string, object> _store = new();
+            protected override object GetSetting(string key, object defaultValue = null, string profileName = null) => _store.GetValueOrDefault(key, defaultValue);
+            // Stores text, as the registry does.
+            protected override void SaveSetting(string key, object value, string profileName) => _store[key] = value.ToString();
+            public override void Load() { }
+            public override void Persist() { }
+            public (bool, string, long, Fw004Colour) RoundTrip(string text)
+            {
+                SaveBooleanSetting("b", true);
+                SaveStringSetting("s", text);
+                SaveIntegerSetting("i", 42);
+                SaveEnumSetting("e", Fw004Colour.Blue);
+                return (GetBooleanSetting("b"), GetStringSetting("s", "dflt"), GetIntegerSetting("i"), GetEnumSetting("e", Fw004Colour.Red));
+            }
+            public Fw004Colour BadEnum() { SaveStringSetting("x", "Purple"); return GetEnumSetting("x", Fw004Colour.Green); }
+        }
+
+        [Fact]
+        public void EnumDescriptorGivesFilledTextsDictionaryFirstThenDefault()
+        {
+            var descriptor = new ColourDescriptor();
+            Assert.Equal("red", descriptor.GetDescription(Fw004Colour.Red));
+            Assert.Equal("GREEN", descriptor.GetDescription(Fw004Colour.Green));
+            Assert.Equal("Blue", descriptor.GetDescription(Fw004Colour.Blue));
+            Assert.Equal("", descriptor.GetDescription(Fw004Colour.Blue, ""));
+        }
+
+        [Fact]
+        public void SettingsServiceConvertsStoredTextAndFallsBackToDefaults()
+        {
+            var settings = new MemorySettings();
+            Assert.Equal((true, "abc", 42L, Fw004Colour.Blue), settings.RoundTrip("abc"));
+            Assert.Equal("dflt", settings.RoundTrip(null).Item2);
+            Assert.Equal(Fw004Colour.Green, settings.BadEnum());
+        }
+
+        [Theory]
+        [InlineData(3, true, 4, 4, 'C', "+3")]
+        [InlineData(-5, true, -6, 0, '?', "-5")]
+        [InlineData(0, false, 0, 0, ' ', "0")]
+        [InlineData(26, false, 26, 28, 'Z', "+26")]
+        public void NumberRules(int n, bool odd, int even, int fourfold, char letter, string signed)
+        {
+            Assert.Equal(odd, n.IsOdd());
+            Assert.Equal(even, n.RoundUpToEven());
+            Assert.Equal(fourfold, n.RoundUpToFourfold());
+            Assert.Equal(letter, n.ToUpperCaseAscii());
+            Assert.Equal(signed, n.ToSignedString());
+            if (letter is >= 'A' and <= 'Z') Assert.Equal(n, letter.ToAsciiNumber());
+        }
+
+        [Theory]
+        [InlineData("1-3, 5,3", 1, 10, "1,2,3,5", "")]
+        [InlineData("2-4,9-12,x,7", 1, 10, "2,3,4,7", "9-12|x")]
+        [InlineData("", 1, 5, "", "")]
+        public void RangeTextsParseAndRoundTrip(string text, int min, int max, string values, string invalid)
+        {
+            var parsed = text.ParseToDistinctValues(min, max).OrderBy(v => v).ToList();
+            Assert.Equal(values, string.Join(",", parsed));
+            Assert.Equal(invalid, string.Join("|", text.ExtractInvalidRanges(min, max)));
+            Assert.Equal(values.Replace("1,2,3", "1-3").Replace("2,3,4", "2-4"), parsed.ConstructRangeDescription());
+        }
+
+        [Fact]
+        public void TextAndCollectionRules()
+        {
+            Assert.Equal("Cafe Zoe", "Café Zoë".RemoveDiacritics());
+            Assert.Equal("NT ", "NT".AlignLeftToLength(3));
+            Assert.True(new[] { 2, 1, 3, 2 }.IsConsecutiveFrom1());
+            Assert.False(new[] { 1, 3 }.IsConsecutiveFrom1());
+            Assert.False(new[] { 1, 2, 1 }.AllValuesAreDifferent());
+
+            var counts = new ConcurrentDictionary<OrderedCompositeKey, int>();
+            counts.AddOrIncrement(new OrderedCompositeKey(2, 1), 2);
+            counts.AddOrIncrement(new OrderedCompositeKey(1, 2));
+            Assert.Equal(4, counts.SafeGet(new OrderedCompositeKey(1, 2)));
+            Assert.Equal(0, counts.SafeGet(new OrderedCompositeKey(1, 3)));
+            Assert.NotEqual(new CompositeKey(1, 2), new CompositeKey(2, 1));
+        }
+
+        [Fact]
+        public void EnumFlagRules()
+        {
+            var colour = Fw004Colour.Red.SetFlag(Fw004Colour.Blue);
+            Assert.Equal(new Enum[] { Fw004Colour.Red, Fw004Colour.Blue }, colour.GetSetFlags());
+            Assert.Equal(colour, new[] { Fw004Colour.Blue, Fw004Colour.Red, Fw004Colour.Blue }.Condense());
+            Assert.Equal(Fw004Colour.Green, "green".ParseToEnum<Fw004Colour>());
+            Assert.Null("purple".ParseToEnum<Fw004Colour>());
+        }
+
+        [Fact]
+        public void BidirectionalDictionaryAndUnixTimeLookBothWays()
+        {
+            var map = new BidirectionalDictionary<int, string> { { 1, "a" }, { 2, "b" } };
+            Assert.Equal(2, map.GetKey("b"));
+            Assert.Throws<ArgumentException>(() => map.Add(3, "a"));
+
+            var time = new DateTime(2024, 5, 6, 7, 8, 9, DateTimeKind.Local);
+            Assert.Equal(time, UnixDateTime.FromUnixTimeSeconds(UnixDateTime.ToUnixTimeSeconds(time)));
+            Assert.Equal(0, UnixDateTime.ToUnixTimeSeconds(DateTimeOffset.UnixEpoch));
+        }
+
+        [Fact]
+        public async Task ServerAccessGateAdmitsOneHolderAtATime()
+        {
+            var gate = new ServerAccessGate();
+            Assert.Throws<InvalidOperationException>(gate.ThrowOnUnlockedServer);
+            Assert.True(await gate.GetServerAccessAsync(null, "first"));
+            gate.ThrowOnUnlockedServer();
+            Assert.False(await gate.GetServerAccessAsync(10, "second"));
+            Assert.Equal("first", gate.Holder);
+            gate.ReleaseServerAccess();
+            Assert.True(await gate.GetServerAccessAsync(10, "second"));
+        }
+    }
+}
