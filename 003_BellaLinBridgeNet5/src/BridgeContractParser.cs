@@ -291,7 +291,7 @@ namespace BellaLin.Bridge.Net5
 
             // Undertricks beyond the book can go below zero, e.g. 1 with -13 gives -6, which is
             // rejected here.
-            if (final < 0 || final > (int)ContractTricksMade.ThirteenTricks)
+            if (final < 0 || final > (int)ContractTricksMade.Thirteen)
             {
                 return ContractTricksMade.NotSet;
             }

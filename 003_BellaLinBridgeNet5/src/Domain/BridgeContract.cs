@@ -5,7 +5,6 @@ using BellaLin.Bridge.Net5.Interfaces;
 using BellaLin.Bridge.Net5.Properties;
 using BellaLin.Bridge.Net5.ScoreCalculation;
 using BellaLin.Framework.Net5.Extensions;
-using EnumDescriptions;
 
 namespace BellaLin.Bridge.Net5.Domain
 {

@@ -169,7 +169,7 @@ namespace BellaLin.Bridge.Net5.Domain
         /// <summary>
         /// An empty seating has no pairs and boardgroup 0, so HasWaitTable is false for it.
         /// </summary>
-        public static Seating EmptySeating ( int tableNumber, int roundNumber  )
+        public static Seating EmptySeating ( int tableNumber = 0, int roundNumber = 0 )
         {
             return new Seating(NoPair, NoPair, 0, tableNumber, roundNumber);
         }

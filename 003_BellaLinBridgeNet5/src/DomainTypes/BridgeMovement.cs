@@ -9,7 +9,6 @@ namespace DomainTypes
     using BellaLin.Bridge.Net5.Domain;
     using BellaLin.Bridge.Net5.Extensions;
     using BellaLin.Bridge.Net5.Interfaces;
-    using BellaLin.Framework.Net4.Extensions;
     using BellaLin.Framework.Net5.Extensions;
     using BellaLin.Framework.Net5.SpecialTypes;
 

@@ -13,7 +13,7 @@ namespace BellaLin.Bridge.Net5.Validation
 	    private static ILoggingService Logger = LoggingProvider.GetClassLogger(typeof(CombiMovementValidator));
 	    
 	    public CombiMovementValidator(BridgeMovement instance, ValidationScope scope)
-		    : base(instance, scope, individualMovement: false, standardMovement: false)
+		    : base(instance, scope)
         {
             
         }
@@ -33,7 +33,7 @@ namespace BellaLin.Bridge.Net5.Validation
 	            if (movement.GetSeatingsList().Count == 0)
 	            {
 		            AddWarning(new MovementValidationResult("No seatings were loaded for this movement, so no check can be performed.",
-			            MovementValidationError.ExtraBoardInGroup));
+			            MovementValidationError.NoSeatings));
 		            return;
 	            }
 	            

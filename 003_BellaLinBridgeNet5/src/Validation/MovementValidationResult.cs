@@ -109,17 +109,17 @@ namespace BellaLin.Bridge.Net5.Validation
 			}
 		}
         
-		public MovementValidationResult(string errorMessage, MovementValidationError validationError, int? count = null, int? contestant = null, 
-		int? contestant1 = null, int? contestant2 = null, int? round = null, int? table = null, int? boardgroup = null) 
+		public MovementValidationResult(string errorMessage, MovementValidationError validationError, int? count = null, int? contestantNumber = null, 
+		int? contestant1 = null, int? contestant2 = null, int? roundNumber = null, int? tableNumber = null, int? boardgroupNumber = null) 
 			: base(errorMessage, validationError)
 		{
 			Count = count;
-			Contestant = contestant;
+			Contestant = contestantNumber;
 			Contestant1 = contestant1;
 			Contestant2 = contestant2;
-			Round = round;
-			Table = table;
-			Boardgroup = boardgroup;
+			Round = roundNumber;
+			Table = tableNumber;
+			Boardgroup = boardgroupNumber;
 		}
 
 		public MovementValidationResult(string errorMessage, IEnumerable<string> propertyNames, MovementValidationError validationError, int? count = null, int? contestant = null, 
