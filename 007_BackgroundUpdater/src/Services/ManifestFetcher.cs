@@ -34,9 +34,9 @@ namespace BackgroundUpdater.Services
 
             if (PathHelper.IsFileBasedPath(serverBaseUrl))
             {
-                // Share paths get backslashes throughout, so "\\srv\app/x.json" becomes
-                // "\\srv\app\x.json".
-                var filePath = manifestFileName.Replace('/', '\\');
+                // Share paths get the platform's separator throughout, so on Windows
+                // "\\srv\app/x.json" becomes "\\srv\app\x.json".
+                var filePath = manifestFileName.Replace('/', Path.DirectorySeparatorChar);
                 return FetchFromFile(filePath);
             }
 

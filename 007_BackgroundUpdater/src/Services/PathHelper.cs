@@ -26,6 +26,12 @@ namespace BackgroundUpdater.Services
                 }
             }
 
+            // Absolute paths of this platform (e.g. /srv/updates)
+            if (Path.IsPathFullyQualified(path))
+            {
+                return true;
+            }
+
             return false;
         }
     }
