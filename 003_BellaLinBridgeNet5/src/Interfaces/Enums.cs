@@ -58,7 +58,8 @@ namespace BellaLin.Bridge.Net5.Interfaces
         Clubs,
         Diamonds,
         Hearts,
-        Spades
+        Spades,
+        NotSetOrDefault = NotSet
     }
 
     /// <summary>
@@ -109,7 +110,9 @@ namespace BellaLin.Bridge.Net5.Interfaces
         Artificial = 14,
         UnKnown = 15,
         Weighted = 16,
-        AssignedMatchScore = 17  // Use this for table with status BoardResultStatus.AssignedMatchScore
+        AssignedMatchScore = 17,  // Use this for table with status BoardResultStatus.AssignedMatchScore
+        AverageOrAverageMinus = Artificial,
+        PassOutHack = Artificial
     }
 
     public enum Denomination
@@ -119,7 +122,9 @@ namespace BellaLin.Bridge.Net5.Interfaces
          Diamonds = 2,
          Hearts = 3,
          Spades = 4,
-         NoTrump = 5
+         NoTrump = 5,
+         NotSetOrDefault = NotSet,
+         NoTrumps = NoTrump
     }
 
     /// <summary>
@@ -130,7 +135,8 @@ namespace BellaLin.Bridge.Net5.Interfaces
         NotSet = 0,
         Normal = 1,
         Doubled = 2,
-        Redoubled = 3
+        Redoubled = 3,
+        None = Normal
     }
 
     /// <summary>
@@ -143,7 +149,8 @@ namespace BellaLin.Bridge.Net5.Interfaces
         Average = 2,
         AveragePlus = 3,
         OwnMean = 4,
-        ToBeDetermined = 5
+        ToBeDetermined = 5,
+        None = NotSet
     }
 
     /// <summary>
@@ -193,7 +200,9 @@ namespace BellaLin.Bridge.Net5.Interfaces
         Ten,
         Eleven,
         Twelve,
-        Thirteen
+        Thirteen,
+        IntermediateResult = 15,
+        Pass = Zero
     }
 
     /// <summary>
@@ -248,14 +257,17 @@ namespace BellaLin.Bridge.Net5.Interfaces
     {
         NotSet                      = 0x00,
         NorthOrEast                 = 0x01,
-        SouthOrWest                 = 0x02
+        SouthOrWest                 = 0x02,
+        PlayerA                     = NorthOrEast,
+        PlayerB                     = SouthOrWest
     }
 
     public enum PairDirection
     {
         NotSet                      = 0x00,
         NorthSouth                  = 0x01,
-        EastWest                    = 0x02
+        EastWest                    = 0x02,
+        NotSetOrDefault             = NotSet
     }
 
     public enum MeetingPart

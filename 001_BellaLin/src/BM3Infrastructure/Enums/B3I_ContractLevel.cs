@@ -14,6 +14,8 @@ public enum B3I_ContractLevel
     Pass = 90,  // 90 Pass
     NotPlayed = 91,  // 91 Not Played
     LatePlay = 92,	//	92 Late Play (for scores subject to later consultation)
+    MinusAverage = AverageMinus,
+    ToBePlayed = LatePlay,
 	// 1-7 Contract levels
     One = 1,
     Two = 2,

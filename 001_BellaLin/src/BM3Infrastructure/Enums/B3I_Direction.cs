@@ -13,5 +13,8 @@ public enum B3I_Direction
     North = 1,		// 1 North
     East = 2,		// 2 East
     South = 3,		// 3 South
-    West = 4		// 4 West
+    West = 4,		// 4 West
+    None = NotSetOrDefault,
+    NotSet = NotSetOrDefault,
+    NorthSouth = North	// a pair's device sits at North
 }

@@ -9,4 +9,5 @@ public enum B3I_Moment
     BeforePlay = 10,
     DuringPlay = 20,
     AfterPlay = 30,
+    Open = NotSet,
 }

@@ -13,5 +13,10 @@ public enum B3I_Source
     Play = 5,
     BCS = 6,
     DataConnector = 7,
-    Mock = 100
+    Mock = 100,
+    // Data read back from the Bridgemate 3 server, and data the scoring program enters.
+    Remote = BM3,
+    CARBON = BM3,
+    Client = BM3,
+    AdhocScore = ScoringProgram
 }

@@ -9,7 +9,8 @@ public enum DeviceRegistrationOption
     /// </summary>
     Register = 0,
     Unregister = 1,
-    Inquiry = 2
+    Inquiry = 2,
+    Inquire = Inquiry
 }
 
 /// <summary>
@@ -29,6 +30,10 @@ public enum DeviceRegistrationResult
     Error         = 64,
     Busy          = 128,
     ReservedMask  = Registered | Error | Busy,
+    Success       = Registered,
+    SuccessRegistration = Registered,
+    SuccessUnregistration = NotRegistered,
+    Fail          = Error,
 }
 
 public enum Endpoint
@@ -39,5 +44,7 @@ public enum Endpoint
     NotSet = 0,
     Develop = 1,
     Test = 2,
-    Production = 3
+    Production = 3,
+    None = NotSet,
+    Development = Develop
 }

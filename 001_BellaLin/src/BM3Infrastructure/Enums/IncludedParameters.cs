@@ -23,4 +23,13 @@ public enum IncludedParameters : byte
     UpToFifth =          (UpToFourth | UpToThird | UpToSecond | FirstOnly | SecondOnly | ThirdOnly | FourthOnly | FifthOnly),
 
     SecondAndThird =                                                   SecondOnly | ThirdOnly              ,
+
+    // The names the client's calls give the positions: each call numbers its own filter fields.
+    First = FirstOnly, Second = SecondOnly, Third = ThirdOnly, Fourth = FourthOnly,
+    FirstParameters = FirstOnly, FirstTwoParameters = UpToSecond, FirstThreeParameters = UpToThird,
+    FirstFourParameters = UpToFourth, All = UpToFifth,
+    SectionLetterId = FirstOnly, TableNumberId = SecondOnly, RoundId = ThirdOnly, Direction = ThirdOnly,
+    Position = FourthOnly, Moment = FifthOnly, PlayerNumberId = SixthOnly,
+    TeamId = FirstOnly,
+    FirstName = SecondOnly, LastName = ThirdOnly, CountryCode = FourthOnly,
 };

@@ -17,4 +17,11 @@ public enum ResultCode
     NonConsecutiveUpdate = 9, //  9 Non consecutive update
     TimeOut = 10, // 10 Time out
     NotImplemented = 11, // 11 Feature Not Implemented
+    NotExecuted = 12, // 12 Not executed
+    EntryAlreadyPresent = 13, // 13 Entry already present
+    NotAuthorized = 14, // 14 Not authorized
+    OK = Executed,
+    NoConnection = NotConnected,
+    NotSupported = NotImplemented,
+    ResultError = ExternalError,
 }

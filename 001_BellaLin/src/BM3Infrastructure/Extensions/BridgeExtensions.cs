@@ -89,8 +89,8 @@ namespace BM3Infrastructure.Extensions
             var (pairDirection, playerDirection) = ExtractDeclaringside(direction);
             // Special contracts carry no denomination, tricks, lead or vulnerability. Only the
             // seat from the second byte is kept, so the side that passed can be reported.
-            return (new BridgeContract(level, Denomination.NotSetOrDefault, ContractStake.Normal, unchecked(ContractTricksMade.NotSetOrDefault), pairDirection,
-                playerDirection, false, Suit.NotSetOrDefault, CardFlags.NotSetOrDefault), false, false);
+            return (new BridgeContract(level, Denomination.NotSetOrDefault, ContractStake.Normal, unchecked(ContractTricksMade.NotSet), pairDirection,
+                playerDirection, false, Suit.NotSetOrDefault, CardFlags.Void), false, false);
         }
 
         private static (BridgeContract, bool, bool) ToNormalContract((byte, byte, byte,VulnerabilityFlags) contractBytes)
@@ -617,7 +617,7 @@ namespace BM3Infrastructure.Extensions
                     CardFlags.Queen => B3I_CardRank.Queen,
                     CardFlags.King => B3I_CardRank.King,
                     CardFlags.Ace => B3I_CardRank.Ace,
-                    CardFlags.NotSetOrDefault => B3I_CardRank.NotSetOrDefault,
+                    CardFlags.Void => B3I_CardRank.NotSetOrDefault,
                     _ => B3I_CardRank.Invalid
                 };
             }
@@ -630,14 +630,11 @@ namespace BM3Infrastructure.Extensions
         /// <returns>The corresponding Bridgemate direction, or NotSetOrDefault if the direction is not recognized</returns>
         public static B3I_ScoringSide ConvertToInfrastructure(this PairOrPlayerDirection direction)
         {
-            return direction switch
+            // A seat carries its pair side, so North, South and NorthSouth all have NorthSouth here.
+            return direction?.PairDirection switch
             {
-                PairOrPlayerDirection.North or
-                    PairOrPlayerDirection.South or
-                    PairOrPlayerDirection.NorthSouth=> B3I_ScoringSide.NorthSouth,
-                PairOrPlayerDirection.East or
-                    PairOrPlayerDirection.West or
-                    PairOrPlayerDirection.EastWest=> B3I_ScoringSide.EastWest,
+                PairDirection.NorthSouth => B3I_ScoringSide.NorthSouth,
+                PairDirection.EastWest => B3I_ScoringSide.EastWest,
                 _ => B3I_ScoringSide.NotSetOrDefault
             };
         }
@@ -683,9 +680,9 @@ namespace BM3Infrastructure.Extensions
                 B3I_ContractLevel.NotSet => throw new ArgumentOutOfRangeException(nameof(level)),
                 B3I_ContractLevel.NotPlayed => BoardResultStatus.NotPlayed,
                 B3I_ContractLevel.AverageMinus => BoardResultStatus.AverageMinus,
-                B3I_ContractLevel.Average => BoardResultStatus.AverageScore,
+                B3I_ContractLevel.Average => BoardResultStatus.Average,
                 B3I_ContractLevel.AveragePlus => BoardResultStatus.AveragePlus,
-                _=> BoardResultStatus.Contract
+                _=> BoardResultStatus.NaturalScore
             };
         }
 
@@ -722,7 +719,7 @@ namespace BM3Infrastructure.Extensions
                 B3I_Stake.Normal => ContractStake.Normal,
                 B3I_Stake.Doubled => ContractStake.Doubled,
                 B3I_Stake.Redoubled => ContractStake.Redoubled,
-                B3I_Stake.NotSetOrDefault => ContractStake.NotSetOrDefault,
+                B3I_Stake.NotSetOrDefault => ContractStake.NotSet,
                 _ => throw new ArgumentOutOfRangeException(nameof(stake))
             };
         }
@@ -793,7 +790,7 @@ namespace BM3Infrastructure.Extensions
                 B3I_Direction.South => PlayerDirection.South,
                 B3I_Direction.East => PlayerDirection.East,
                 B3I_Direction.West => PlayerDirection.West,
-                B3I_Direction.NotSetOrDefault => PlayerDirection.NotSetOrDefault,
+                B3I_Direction.NotSetOrDefault => PlayerDirection.NotSet,
                 _ => throw new ArgumentOutOfRangeException(nameof(direction)),
             };
         }
@@ -825,7 +822,7 @@ namespace BM3Infrastructure.Extensions
         public static CardFlags ToCardFlags(this B3I_CardRank card)
         {
             if (card == B3I_CardRank.NotSetOrDefault)
-                return CardFlags.NotSetOrDefault;
+                return CardFlags.Void;
 
             // This assumes each rank's numeric value is the bit index of its flag. Example: a rank
             // value of 3 gives flag value 8.
@@ -895,13 +892,13 @@ namespace BM3Infrastructure.Extensions
             
             // Group results by denomination in a single pass
             var ncontractResultsByDenomination = nsContractResults
-                .Where(rslt => rslt.Item1.Level >= ContractLevel.One && rslt.Item1.Denomination != B3I_Denomination.NotSetOrDefault)
+                .Where(rslt => rslt.Item1.Level >= B3I_ContractLevel.One && rslt.Item1.Denomination != B3I_Denomination.NotSetOrDefault)
                 .GroupBy(rslt => rslt.Item1.Denomination)
                 .Select(groupedResult => groupedResult)
                 .ToDictionary(group => group.Key, group => group.AsEnumerable());
 
             var ewDefenseResultsByDenomination = ewDefenseResults
-                .Where(rslt => rslt.Item1.Level >= ContractLevel.One && rslt.Item1.Denomination != B3I_Denomination.NotSetOrDefault)
+                .Where(rslt => rslt.Item1.Level >= B3I_ContractLevel.One && rslt.Item1.Denomination != B3I_Denomination.NotSetOrDefault)
                 .GroupBy(rslt => rslt.Item1.Denomination)
                 .Select(groupedResult => groupedResult)
                 .ToDictionary(group => group.Key, group => group.AsEnumerable());

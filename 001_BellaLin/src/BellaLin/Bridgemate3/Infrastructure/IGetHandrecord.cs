@@ -1,5 +1,4 @@
 using BellaLin.Bridge.Net5.Domain;
-using BellaLin.Bridge.Net5.Factories;
 
 namespace BellaLin.Bridgemate3.Infrastructure;
 

@@ -22,8 +22,14 @@ namespace BM3Infrastructure.Services.PacketServices
         public static readonly ILoggingService PerformanceLogger = LoggingProvider.GetLogger("PerformanceLogger");
         public static readonly CompositeLogger CompositeErrorLogger = new (ErrorLogger, DebugLogger);
 
-        public abstract byte[] GetPayLoad();
-        public abstract void Read(IDataInputStream inputStream);
+        /// <summary>Prefix of the log lines the requests write.</summary>
+        protected const string HELPER_NAME = "BM3";
+
+        /// <summary>A payload only ever received has nothing to write.</summary>
+        public virtual byte[] GetPayLoad() => throw new NotSupportedException($"{GetType().Name} is not sent.");
+
+        /// <summary>A payload only ever sent has nothing to read.</summary>
+        public virtual void Read(IDataInputStream inputStream) => throw new NotSupportedException($"{GetType().Name} is not received.");
 
         public byte ParameterFlags { get; set; }
 

@@ -3,7 +3,7 @@ namespace BM3Infrastructure.Services.PacketServices
     /// <summary>
     /// Constants definitions for packetcommands
     /// </summary>
-    public static class PacketCommands
+    public static partial class PacketCommands
     {
         /// <summary>
         /// A command is a single byte, so every value must lie in 0x00–0xFF.

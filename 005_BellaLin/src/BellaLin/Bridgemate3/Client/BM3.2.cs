@@ -1,5 +1,4 @@
 using BM3Infrastructure.Enums;
-using BellaLin.Transitions.Enums;
 
 
 namespace BellaLin.Bridgemate3.Client;
@@ -146,13 +145,13 @@ public partial class BM3
     {
         DebugLogger.Debug($"{nameof(BM3)}.{nameof(GetEndpoint)}()");
         var result = await GetVariablesAsync(new List<string> { "Endpoint" });
-        if (!result.Success)
+        if (!result.result)
         {
             return (CommunicationResult.CommunicationError, BM3Infrastructure.Enums.Endpoint.None);
         }
 
         // Assure single found item.
-        switch (result.Variables!.SingleOrDefault())
+        switch (result.values!.SingleOrDefault())
         {
             // These are the same constants SetEndpoint writes. SingleOrDefault yields null when no
             // variable came back, which falls to the default branch. More than one returned

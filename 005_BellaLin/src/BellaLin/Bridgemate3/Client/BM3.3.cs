@@ -3,12 +3,9 @@ namespace BellaLin.Bridgemate3.Client;
 using BellaLin.Bridgemate3.Client.Requests;
 using BellaLin.Bridgemate3.Client.Responses;
 using BellaLin.Bridgemate3.Infrastructure.Models;
-using BellaLin.Bridgemate3.Infrastructure.Services.Interfaces;
 using BellaLin.Framework.Net5.Extensions;
-using BellaLin.Framework.Net5.Files;
 using BellaLin.Framework.Net5.Logging;
-using BellaLin.Framework.Net5.Tools;
-using static BM3Infrastructure.Enums;
+using BM3Infrastructure.Enums;
 using static BM3Infrastructure.Extensions.EnumerableExtensions;
 using static BM3Infrastructure.Extensions.InputExtensions;
 
@@ -125,7 +122,7 @@ public partial class BM3
 
 
         var returnbytes = await SendAndReceive(request, "RemoveVariables").ConfigureAwait(false);
-        return HandleScalarCommandResponse(returnbytes, nameof(RemoveVariablesRequest), null);
+        return HandleScalarCommandResponse(returnbytes, "RemoveVariablesRequest", null);
     }
 
     public async Task<(CommunicationResult Result, string ErrorMessage)> PutSessionAsync(string guid, string name, DateTime eventDate)
@@ -135,7 +132,7 @@ public partial class BM3
         var request = _builder.CreateEmptyPayload<PutSessionRequest>(0x10);
         request.Data = PutSessionRequest.Create(guid, name, eventDate);
         var responsebuffer = await SendAndReceive(request,"PutSessionAsync").ConfigureAwait(false);
-        return HandleScalarCommandResponse(responsebuffer, nameof(PutEventRequest), null);
+        return HandleScalarCommandResponse(responsebuffer, "PutEventRequest", null);
     }
 
     public async Task<(CommunicationResult Result, string ErrorMessage)> PutSessionAsync(SessionModel sessionModel)
@@ -147,7 +144,7 @@ public partial class BM3
         // All sessions go out in chunks through the shared bulk helper using the single-put
         // command 0x10 and PutSessionRequest.Create, so each record is encoded exactly as in
         // PutSessionAsync.
-        return await PutMultiple<SessionModel, PutSessionRequest>(sessions, 0x10, nameof(PutEventRequest), PutSessionRequest.Create, chunkSize);
+        return await PutMultiple<SessionModel, PutSessionRequest>(sessions, 0x10, "PutEventRequest", PutSessionRequest.Create, chunkSize);
     }
     public async Task<SessionListModel> GetEventsAsync()
     {
@@ -216,7 +213,7 @@ public partial class BM3
         request.Data.Guid = guid;
 
         var responsebuffer = await SendAndReceive(request,"DeleteEventAsync").ConfigureAwait(false);
-        return HandleScalarCommandResponse(responsebuffer, nameof(DeleteEventRequest), null);
+        return HandleScalarCommandResponse(responsebuffer, "DeleteEventRequest", null);
     }
 
     public async Task<(CommunicationResult Result, string ErrorMessage)> DeleteEventsAsync()
@@ -227,7 +224,7 @@ public partial class BM3
         // relies on the station treating a request without a guid as "delete all sessions".
         var request = _builder.CreateEmptyPayload<DeleteSessionRequest>(0x13);
         var responsebuffer = await SendAndReceive(request,"DeleteEventsAsync").ConfigureAwait(false);
-        return HandleScalarCommandResponse(responsebuffer, nameof(DeleteEventRequest), null);
+        return HandleScalarCommandResponse(responsebuffer, "DeleteEventRequest", null);
     }
 
     public async Task<(CommunicationResult Result, string ErrorMessage)> PutSectionAsync(string sessionGuid, string sectionLetterId, string sectionName, int scoringGroupId, int movingGroupId, WinnersType winners,
@@ -374,7 +371,7 @@ public partial class BM3
         DebugLogger.Debug($"{nameof(BM3)}.{nameof(PutBridgeTableAsync)}({nameof(sectionLetterId)}: {sectionLetterId}, {nameof(tableNumberId)}: {tableNumberId,3})");
         // Table numbers outside 0..4095 are refused locally with Fault and are never sent. For
         // example, 4096 is refused while 4095 is sent.
-        if (!Clamp(tableNumberId, 0, 4095)) return (CommunicationResult.Fault, $"Invalid tablenumber {tableNumberId}");
+        if (!tableNumberId.Clamp(0, 4095)) return (CommunicationResult.Fault, $"Invalid tablenumber {tableNumberId}");
         var request = _builder.CreateEmptyPayload<PutBridgeTableRequest>(0x20);
         request.Data = PutBridgeTableRequest.Create(sectionLetterId, tableNumberId);
 

@@ -161,6 +161,7 @@ namespace BellaLin.Bridgemate3.Client
 		public async Task<(CommunicationResult communicationResult, string errorMessage)> PutTeamAsync(int teamId, string teamName, string countryCode)
 		{
 			var toSend = _builder.CreateEmptyPayload<PutTeamRequest>((byte)CommandCode.PutTeamRequest);
+			toSend.Data = PutTeamRequest.Create(teamId, teamName, countryCode);
 			var response = await SendAndReceive<PutTeamRequest>(toSend, nameof(PutTeamAsync)).ConfigureAwait(false);
 			return HandleScalarCommandResponse(response, nameof(PutTeamRequest), null, nameof(PutTeamAsync));
 		}
@@ -337,7 +338,7 @@ namespace BellaLin.Bridgemate3.Client
 
 		public async Task<(CommunicationResult communicationResult, string errorMessage)> PutMultipleMovementsAsync(MovementListModel movements, int chunkSize = MaxRecordsForPutMultiple)
 		{
-			return await PutMultiple<MovementModel, PutMovementRequest>(movements, (byte)CommandCode.PutMovementsRequest, nameof(PutMovementsRequest), PutMovementRequest.Create, chunkSize, false, false, null, nameof(PutMultipleMovementsAsync));
+			return await PutMultiple<MovementModel, PutMovementRequest>(movements, (byte)CommandCode.PutMovementsRequest, "PutMovementsRequest", PutMovementRequest.Create, chunkSize, false, false, null, nameof(PutMultipleMovementsAsync));
 		}
 
 		public async Task<(CommunicationResult communicationResult, string errorMessage)> PutMovementAsync(string sectionLetterId, int tableNumberId, int roundId, B3I_Moment moment,
@@ -346,7 +347,7 @@ namespace BellaLin.Bridgemate3.Client
 			var toSend                              = _builder.CreateEmptyPayload<PutMovementRequest>((byte)CommandCode.PutMovementRequest);
 			toSend.Data                             = PutMovementRequest.Create(sectionLetterId, tableNumberId, roundId, moment, pairNorthSouth, pairEastWest, north, east, south, west, teamNS, teamEW, teamOpponentSection, teamOpponentTable, teamOpponentRound);
 			var response                            = await SendAndReceive<PutMovementRequest>(toSend, nameof(PutMovementAsync)).ConfigureAwait(false);
-			return HandleScalarCommandResponse(response, nameof(PutMovementsRequest), null, nameof(PutMovementAsync));
+			return HandleScalarCommandResponse(response, "PutMovementsRequest", null, nameof(PutMovementAsync));
 		}
 
 		public async Task<(CommunicationResult communicationResult, string errorMessage)> PutMovementAsync(MovementModel movementModel)

@@ -1,15 +1,6 @@
 using BM3Infrastructure;
 using BM3Infrastructure.Enums;
-using BM3Infrastructure.Interfaces;
-using BM3Infrastructure.Models;
-using BM3Infrastructure.Parameters;
-using BM3Infrastructure.Payloads;
-using BM3Infrastructure.Responses.ClientToBridgemate;
-using BM3Infrastructure.Responses.Multi;
 using BM3Infrastructure.Services.PacketServices;
-using BellaLin.Bridgemate3.Client.Exceptions;
-using BellaLin.Bridgemate3.Client.Mappings;
-using BellaLin.Bridgemate3.Client.Mappings.Interfaces;
 using BellaLin.Bridgemate3.Client.Requests;
 using BellaLin.Bridgemate3.Infrastructure.Models;
 using BellaLin.Framework.Net5.Extensions;

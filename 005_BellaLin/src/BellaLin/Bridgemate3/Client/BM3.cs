@@ -3,22 +3,13 @@ using System.Collections.Generic;
 using System.Diagnostics;
 using System.Linq;
 using System.Threading.Tasks;
-using BM3BaseInfrastructure.Crosscutting.Logging;
-using BM3Infrastructure.Crosscutting.Logging;
 using BellaLin.Bridgemate3.Client.Responses;
-using BellaLin.Bridgemate3.Infrastructure.Data;
-using BellaLin.Bridgemate3.Infrastructure.Entities;
-using BellaLin.Bridgemate3.Infrastructure.Enums;
-using BellaLin.Bridgemate3.Infrastructure.LIBUSB;
-using BellaLin.Bridgemate3.Infrastructure.Services;
-using BellaLin.Bridgemate3.Infrastructure.Services.PacketServices;
 using BellaLin.Bridgemate3.Infrastructure.ValueTypes;
 using BellaLin.Bridgemate3.Client.Requests;
 
 using SetNetworkConfigRequest = BellaLin.Bridgemate3.Client.Requests.SetNetworkConfigRequest;
 using CommunicationResult = BM3Infrastructure.Enums.CommunicationResult;
 using BellaLin.Bridgemate3.Infrastructure.Interfaces;
-using LibUsbDotNet.Internal;
 using BellaLin.Framework.Net5.Logging;
 using BellaLin.Framework.Net5.Interfaces;
 using BellaLin.Framework.Net5.Extensions;
@@ -360,7 +351,7 @@ namespace BellaLin.Bridgemate3.Client
             var request = _builder.CreateEmptyPayload<SoftResetRequest>((byte)CommandType.SoftReset);
             request.Data.ResetOption = resetType;
             var resp = await SendAndReceive(request).ConfigureAwait(false);
-            var result = HandleScalarCommandResponse(resp, "SoftResetRequest", null, nameof(SoftResetAsync));
+            (CommunicationResult Result, string Message) result = HandleScalarCommandResponse(resp, "SoftResetRequest", null, nameof(SoftResetAsync));
             // Any result other than Ok, including Nack or an unknown reply, becomes an exception
             // here rather than a returned code.
             if (result.Result != CommunicationResult.Ok)
@@ -423,8 +414,8 @@ namespace BellaLin.Bridgemate3.Client
             DebugLogger.Debug($"BM3.ShutDownServerAsync()");
 
             var request = _builder.CreateEmptyPayload<RebootRequest>((byte)CommandType.SuspendToRam);
-            // PowerDown is sent without the Reboot flag, so the server gets no restart request.
-            request.Data.RebootOptions =  (byte)SystemMaintenanceOption.PowerDown;
+            // ShutDown is sent without the Reboot flag, so the server gets no restart request.
+            request.Data.RebootOptions =  (byte)SystemMaintenanceOption.ShutDown;
             var resp = await SendAndReceive(request).ConfigureAwait(false);
             return HandleScalarCommandResponse(resp, "SystemMaintenanceRequest", null, nameof(ShutDownServerAsync));
         }
@@ -470,7 +461,7 @@ namespace BellaLin.Bridgemate3.Client
                         || updateAction == BellaLin.Bridgemate3.Client.Requests.SystemUpdateRequest.SystemUpdateAction.Check
                         || updateAction == BellaLin.Bridgemate3.Client.Requests.SystemUpdateRequest.SystemUpdateAction.Download)
                     {
-                        var scalar = HandleScalarCommandResponse(resp, "UpdateRequest", null, nameof(SystemUpdateAsync));
+                        (CommunicationResult Result, string Message) scalar = HandleScalarCommandResponse(resp, "UpdateRequest", null, nameof(SystemUpdateAsync));
                         if (scalar.Result != CommunicationResult.Ok)
                         {
                             errorResponse.ResultDetail = scalar.Message;
@@ -506,7 +497,7 @@ namespace BellaLin.Bridgemate3.Client
                 if (resp[1] == (byte)CommandType.Nack)
                 {
                     // The scalar handler is reused to pull the message out of the Nack.
-                    var scalar = HandleScalarCommandResponse(resp, "UpdateRequest", null, nameof(SystemUpdateAsync));
+                    (CommunicationResult Result, string Message) scalar = HandleScalarCommandResponse(resp, "UpdateRequest", null, nameof(SystemUpdateAsync));
                     errorResponse.ResultDetail = scalar.Message;
                     return errorResponse;
                 }

@@ -243,7 +243,7 @@ namespace BellaLin.Bridgemate3.Client
             var parameterCheck = PutPlayerRequest.ValidatePlayerParameters(playerId, playerFirstName, playerLastName, playerCountryCode);
             // Validation runs before any delete, so invalid player data never removes an existing
             // seating.
-            if (parameterCheck.result != CommunicationResult.Success)
+            if (parameterCheck.Item1 != CommunicationResult.Success)
             {
                 return parameterCheck;
             }

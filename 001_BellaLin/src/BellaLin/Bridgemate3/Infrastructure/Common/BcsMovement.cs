@@ -3,7 +3,7 @@ using System.Linq;
 using BellaLin.Bridge.Net5.Domain;
 using BellaLin.Bridge.Net5.Extensions;
 using BellaLin.Bridgemate3.Infrastructure.Models;
-using BM3Infrastructure.DomainTypes;
+using DomainTypes;
 
 namespace BellaLin.Bridgemate3.Infrastructure.Common;
 

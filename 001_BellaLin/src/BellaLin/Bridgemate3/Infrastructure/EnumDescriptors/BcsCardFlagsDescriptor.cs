@@ -49,9 +49,9 @@ namespace BellaLin.Bridgemate3.Infrastructure.EnumDescriptors
             ItemDictionary.AddOrUpdate(CardFlags.Queen, "Q");
             ItemDictionary.AddOrUpdate(CardFlags.King, "K");
             ItemDictionary.AddOrUpdate(CardFlags.Ace, "A");
-            // Undefined maps to an empty label, in the same way as NotSetOrDefault in the rank
+            // Void maps to an empty label, in the same way as NotSetOrDefault in the rank
             // descriptor.
-            ItemDictionary.AddOrUpdate(CardFlags.Undefined, "");
+            ItemDictionary.AddOrUpdate(CardFlags.Void, "");
         }
     }
 }

@@ -19,27 +19,27 @@ public class BcsContractLevelDescriptor : EnumDescriptor<ContractLevel>
     /// </summary>
     protected override void FillDescriptions()
     {
-        // ARB and AR both show as "ARB", so the text alone cannot tell these two levels apart when
+        // AssignedMatchScore and Artificial both show as "ARB", so the text alone cannot tell these two levels apart when
         // read back.
-        ItemDictionary.AddOrUpdate(ContractLevel.ARB, "ARB");
-        ItemDictionary.AddOrUpdate(ContractLevel.AR, "ARB");
-        ItemDictionary.AddOrUpdate(ContractLevel.V5, "5");
-        ItemDictionary.AddOrUpdate(ContractLevel.V4, "4");
-        ItemDictionary.AddOrUpdate(ContractLevel.N, "NG");
+        ItemDictionary.AddOrUpdate(ContractLevel.AssignedMatchScore, "ARB");
+        ItemDictionary.AddOrUpdate(ContractLevel.Artificial, "ARB");
+        ItemDictionary.AddOrUpdate(ContractLevel.Five, "5");
+        ItemDictionary.AddOrUpdate(ContractLevel.Four, "4");
+        ItemDictionary.AddOrUpdate(ContractLevel.NotPlayed, "NG");
         ItemDictionary.AddOrUpdate(ContractLevel.NotSet, "");
-        ItemDictionary.AddOrUpdate(ContractLevel.V1, "1");
-        ItemDictionary.AddOrUpdate(ContractLevel.V_Pas, "PASS");
-        ItemDictionary.AddOrUpdate(ContractLevel.V7, "7");
-        ItemDictionary.AddOrUpdate(ContractLevel.V6, "6");
-        ItemDictionary.AddOrUpdate(ContractLevel.V3, "3");
-        ItemDictionary.AddOrUpdate(ContractLevel.V_Unknown, "?");
-        ItemDictionary.AddOrUpdate(ContractLevel.V2, "2");
-        ItemDictionary.AddOrUpdate(ContractLevel.Q, "???");
-        ItemDictionary.AddOrUpdate(ContractLevel.G, "GEW");
-        // V_NoData, V_NotSet and Unknown all show " - " with surrounding spaces, unlike NotSet,
+        ItemDictionary.AddOrUpdate(ContractLevel.One, "1");
+        ItemDictionary.AddOrUpdate(ContractLevel.Pass, "PASS");
+        ItemDictionary.AddOrUpdate(ContractLevel.Seven, "7");
+        ItemDictionary.AddOrUpdate(ContractLevel.Six, "6");
+        ItemDictionary.AddOrUpdate(ContractLevel.Three, "3");
+        ItemDictionary.AddOrUpdate(ContractLevel.ToBePlayed, "?");
+        ItemDictionary.AddOrUpdate(ContractLevel.Two, "2");
+        ItemDictionary.AddOrUpdate(ContractLevel.UnKnown, "???");
+        ItemDictionary.AddOrUpdate(ContractLevel.Weighted, "GEW");
+        // NoOpponent, AbsentPair and NotScheduled all show " - " with surrounding spaces, unlike NotSet,
         // which shows an empty text.
-        ItemDictionary.AddOrUpdate(ContractLevel.V_NoData, " - ");
-        ItemDictionary.AddOrUpdate(ContractLevel.V_NotSet, " - ");
-        ItemDictionary.AddOrUpdate(ContractLevel.Unknown, " - ");
+        ItemDictionary.AddOrUpdate(ContractLevel.NoOpponent, " - ");
+        ItemDictionary.AddOrUpdate(ContractLevel.AbsentPair, " - ");
+        ItemDictionary.AddOrUpdate(ContractLevel.NotScheduled, " - ");
     }
 }

@@ -23,8 +23,8 @@ public class BcsContractStakeDescriptor : EnumDescriptor<ContractStake>
         // NotSet and V_NoData both give an empty text, so an undoubled contract adds nothing after
         // the level and suit.
         ItemDictionary.AddOrUpdate(ContractStake.NotSet, "");
-        ItemDictionary.AddOrUpdate(ContractStake.V_NoData, "");
-        ItemDictionary.AddOrUpdate(ContractStake.Double, "x");
-        ItemDictionary.AddOrUpdate(ContractStake.Redouble, "xx");
+        ItemDictionary.AddOrUpdate(ContractStake.NotSet, "");
+        ItemDictionary.AddOrUpdate(ContractStake.Doubled, "x");
+        ItemDictionary.AddOrUpdate(ContractStake.Redoubled, "xx");
     }
 }

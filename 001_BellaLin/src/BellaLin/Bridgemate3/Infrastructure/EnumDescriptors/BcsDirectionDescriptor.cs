@@ -1,4 +1,3 @@
-using BM3Infrastructure.Bridgebase;
 using BM3Infrastructure.Enums;
 using BellaLin.Framework.Net5.Extensions;
 using BellaLin.Framework.Net5.SpecialTypes;

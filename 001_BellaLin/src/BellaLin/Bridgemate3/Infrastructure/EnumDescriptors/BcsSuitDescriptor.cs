@@ -1,4 +1,3 @@
-using BM3Infrastructure.Bridgebase;
 using BM3Infrastructure.Enums;
 using BellaLin.Bridge.Net5.Interfaces;
 using BellaLin.Framework.Net5.Extensions;

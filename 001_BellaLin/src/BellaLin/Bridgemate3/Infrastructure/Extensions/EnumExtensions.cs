@@ -59,7 +59,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Extensions
                 case B3I_Direction.West:
                     return PlayerInPairDirection.PlayerB;
                 default:
-                    return PlayerInPairDirection.Undefined;
+                    return PlayerInPairDirection.NotSet;
             }
         }
 

@@ -23,8 +23,8 @@ namespace BellaLin.Bridgemate3.Infrastructure.Helpers
                     // comes from the outer dictionary key.
                     ParticipantModel newParticipant = new(sectionId, pair.Key.Item1, pair.Key.Item2)
                     {
-                        NorthOrEastPlayer = pair.Value.SafeGet(PlayerInPairDirection.North),
-                        SouthOrWestPlayer = pair.Value.SafeGet(PlayerInPairDirection.West)
+                        NorthOrEastPlayer = pair.Value.SafeGet(PlayerInPairDirection.NorthOrEast),
+                        SouthOrWestPlayer = pair.Value.SafeGet(PlayerInPairDirection.SouthOrWest)
                     };
                     result.Add(newParticipant);
                 }

@@ -248,7 +248,7 @@ public class Bridgemate2Settings : IBridgemate2Settings, System.ComponentModel.D
         {
             ScoreRecapOption = autoScoreRecap.Value
                 ? Bm2ScoreRecapOption.AutomaticScoreRecap
-                : Bm2ScoreRecapOption.ManualScoreRecap;
+                : Bm2ScoreRecapOption.UseScoreRecap;
         }
         else
         {

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text.RegularExpressions;
-using BellaLin.Bridgemate3.Infrastructure.Models.BridgemateModel;
+using static BellaLin.Bridgemate3.Infrastructure.Models.BridgemateModel;
 using BellaLin.Framework.Net5.Extensions;
 
 namespace BellaLin.Bridgemate3.Infrastructure.Interfaces;

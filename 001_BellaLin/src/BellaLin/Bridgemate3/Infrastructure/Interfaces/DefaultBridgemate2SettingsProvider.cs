@@ -1,6 +1,5 @@
 using System.Collections.Generic;
 using System.Threading.Tasks;
-using BellaLin.Bridgemate3.Infrastructure.Models.Bwsv4dot5;
 
 namespace BellaLin.Bridgemate3.Infrastructure.Interfaces;
 
@@ -22,7 +21,7 @@ public class DefaultBridgemate2SettingsProvider : IBridgemateSettingsProvision<I
     /// profileName and source are ignored; the result always holds exactly one entry, keyed by the
     /// requested section and table, including empty letters or a null table.
     /// </summary>
-    public async Task<Dictionary<(string sectionLetters, int? tableNumber), IBridgemate2Settings>> GetBridgemateSettingsAsync(
+    public async Task<Dictionary<(string SectionLetters, int? TableNumber), IBridgemate2Settings>> GetBridgemateSettingsAsync(
         string profileName = "",
         SettingsSource source = SettingsSource.Default, string sectionLetters = "", int? tableNumber = default)
     {

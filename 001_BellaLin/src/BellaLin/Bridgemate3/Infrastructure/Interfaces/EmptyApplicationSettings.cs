@@ -1,7 +1,5 @@
 using BM3Infrastructure.Enums;
-using BellaLin.Bridgemate3.Infrastructure.Enums;
 using BellaLin.Bridgemate3.Infrastructure.Interfaces;
-using BellaLin.Bridgemate3.Infrastructure.Models.OBJECT_MODELS;
 using System;
 using System.Collections.Generic;
 using System.Threading.Tasks;

@@ -10,6 +10,8 @@ namespace BellaLin.Bridgemate3.Infrastructure.Interfaces
         Always
     }
 
+    // PlayerExportMode stands twice; IApplicationSettings.cs holds the one its settings use, so this one stays out of the build.
+#if OTHER_PLAYEREXPORTMODE
     /// <summary>
     /// Delimiter and quoting are separate bits, so combined modes such as CommaQuoteEmbedded are
     /// ORs, e.g. 1 | 4 = 5.
@@ -28,6 +30,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Interfaces
         CommaQuoteEmbedded = CommaDeliminated | DoubleQuoteEmbedded,
         SemicolonQuoteEmbedded = SemicolonDeliminated | DoubleQuoteEmbedded,
     }
+#endif
 
     public enum PlayerRegistrationStatus
     {

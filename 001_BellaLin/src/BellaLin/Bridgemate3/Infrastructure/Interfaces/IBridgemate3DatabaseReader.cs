@@ -1,6 +1,5 @@
 using BM3Infrastructure.Enums;
 using BellaLin.Bridgemate3.Infrastructure.Models;
-using BellaLin.Bridgemate3.Infrastructure.Models.OBJECT_MODELS;
 using System;
 using System.Collections.Generic;
 
@@ -32,8 +31,11 @@ namespace BellaLin.Bridgemate3.Infrastructure.Interfaces
     {
         void InitializeDatabase(string fullDbPath, bool force = false);
         string GetFullDbPath();
+        // ModelBasedEventData stays out of the build (it lacks most IBwsReader members), and so do these two.
+#if MODEL_BASED_EVENT_DATA
         ModelBasedEventData GetFullSessions(bool includeResults = false, IEnumerable<string>? sectionFilter = null);
         ModelBasedEventData GetFullSession(string sessionGuid, bool includeResults = false);
+#endif
         List<SessionModel> GetSessionsWithSections();
         List<SessionModel> GetEventsOverview();
         bool HaveAnySessionsBeenMarkedForCloudUpload();
@@ -126,7 +128,9 @@ namespace BellaLin.Bridgemate3.Infrastructure.Interfaces
         public SessionModel GetSession(string guid) => null;
         public List<SessionModel> GetSessionsWithSections() => new();
         public List<SessionModel> GetEventsOverview() => new();
+#if MODEL_BASED_EVENT_DATA
         public ModelBasedEventData GetFullSessions(bool includeResults = false, IEnumerable<string>? sectionFilter = null) => null;
+#endif
         /// <summary>
         /// Here -1 stands for no data, as in both GetHightestTop overloads. Callers that compare or
         /// add tops must allow for a negative value.
@@ -145,7 +149,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Interfaces
         /// <summary>
         /// Built around a new empty argument, so each call gets a separate empty mapping.
         /// </summary>
-        public SectionModelMapping GetSectionMapping(bool includeCombiSections = true, bool useCache = false) => new(new());
+        public SectionModelMapping GetSectionMapping(bool includeCombiSections = true, bool useCache = false) => new(new List<SectionModel>());
         public Dictionary<string, Dictionary<string, string>> GetBridgemate2SettingsDictionary(IEnumerable<string> ids) => new();
         public Dictionary<string, Dictionary<string, string>> GetBridgemate3SettingsDictionary(IEnumerable<string> ids) => new();
         public Dictionary<(string Section, int RoundNumber, int NS), int> GetTableMapping() => new();
@@ -186,7 +190,9 @@ namespace BellaLin.Bridgemate3.Infrastructure.Interfaces
         public List<PlayerModel> GetExternalPlayers() => throw new NotImplementedException();
         public ParticipationModel GetFirstParticipationForPlayer(string playerNumber, string sectionLetters) => throw new NotImplementedException();
         public List<ParticipationModel> GetFirstParticipations() => throw new NotImplementedException();
+#if MODEL_BASED_EVENT_DATA
         public ModelBasedEventData GetFullSession(string sessionGuid, bool includeResults = false) => throw new NotImplementedException();
+#endif
         /// <summary>
         /// Returns an empty list for any fromId, including negative values.
         /// </summary>

@@ -117,7 +117,8 @@ public enum Bm3KeepAliveOption
 public enum Bm3BarOrderingOption
 {
     Disabled = 0,
-    Enabled = 1
+    Enabled = 1,
+    AllField = Enabled
 }
 
 public enum Bm3ResultReentryOption
@@ -172,6 +173,8 @@ public enum Bm3LeadCardEntryOption
 }
 #endregion
 
+// An older copy of IBridgemate3Settings; its implementers follow IBridgemate3Settings.2.cs, so this one stays out of the build.
+#if OLDER_IBRIDGEMATE3SETTINGS
 /// <summary>
 /// Mostly non-nullable enum options, where zero is the first member. The decimal values are
 /// nullable and may be unset.
@@ -225,3 +228,4 @@ public interface IBridgemate3Settings : IBridgemateSettings, IValidatableObject
     IBridgemate3Settings Clone();
     void SetDefaultsForUnspecifiedValues(IBridgemate3Settings defaults = null);
 }
+#endif

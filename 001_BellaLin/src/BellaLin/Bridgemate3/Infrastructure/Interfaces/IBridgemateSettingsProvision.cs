@@ -14,10 +14,10 @@ namespace BellaLin.Bridgemate3.Infrastructure.Interfaces
         public IBwsReader Reader { get; }
         public SettingsSource Source { get; }
         /// <summary>
-        /// The key is (SessionGuid, TableNumber). A null table number lets one entry cover a whole
-        /// session rather than a single table. Empty strings and a null table mean no filter.
+        /// The key is (SectionLetters, TableNumber). A null table number lets one entry cover a whole
+        /// section rather than a single table. Empty strings and a null table mean no filter.
         /// </summary>
-        Task<Dictionary<(string SessionGuid, int? TableNumber), TBridgemateSettings>> GetBridgemateSettingsAsync(
+        Task<Dictionary<(string SectionLetters, int? TableNumber), TBridgemateSettings>> GetBridgemateSettingsAsync(
             string profileName = "",
             SettingsSource source = SettingsSource.Default,
             string sectionLetters = "",

@@ -18,6 +18,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
         public enum ProtocolCard
         {
             None = 0,
+            NotSetOrDefault = None,
             Two = 2,
             Three = 3,
             Four = 4,
@@ -93,14 +94,14 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
 
         /// <summary>
         /// Maps a rank received from a terminal to the program's card value. ProtocolCard.None maps
-        /// to CardFlags.None.
+        /// to CardFlags.Void.
         /// </summary>
         public static CardFlags ConvertCard(ProtocolCard card)
         {
             switch (card)
             {
                 case ProtocolCard.None:
-                    return CardFlags.None;
+                    return CardFlags.Void;
                 case ProtocolCard.Ace:
                     return CardFlags.Ace;
                 case ProtocolCard.Two:
@@ -140,7 +141,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
         {
             switch (card)
             {
-                case CardFlags.None:
+                case CardFlags.Void:
                     return ProtocolCard.None;
                 case CardFlags.Two:
                     return ProtocolCard.Two;

@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Text.Json.Serialization;
-using BellaLin.Bridgemate3.Infrastructure.ValueTypes.ServerInfo;
+using static BellaLin.Bridgemate3.Infrastructure.ValueTypes.ServerInfo;
 using BM3Infrastructure.Enums;
 
 namespace BellaLin.Bridgemate3.Infrastructure.Models
@@ -102,7 +102,9 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
         {
             NotSet,
             Online,
-            Offline
+            Offline,
+            Unknown = NotSet,
+            None = NotSet
         }
 
         private ConnectionMode _mode;

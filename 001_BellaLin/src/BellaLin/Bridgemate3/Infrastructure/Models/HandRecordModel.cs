@@ -4,7 +4,6 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
 
   using BellaLin.Bridge.Net5.Domain;
   using BellaLin.Bridge.Net5.Extensions;
-  using BellaLin.Bridge.Net5.Helpers;
   using BellaLin.Bridge.Net5.Interfaces;
   using BellaLin.Framework.Net5.Extensions;
 

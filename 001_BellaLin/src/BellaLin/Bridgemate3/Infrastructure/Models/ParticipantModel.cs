@@ -1,12 +1,13 @@
 using BellaLin.Bridge.Net5.Interfaces;
+// ScoreCalculation/ needs a scoring engine that no part holds, so it and the calculated results stay out of the build.
+#if SCORE_CALCULATION
 using BellaLin.Bridgemate3.Infrastructure.ScoreCalculation;
+#endif
 using BellaLin.Framework.Net5.Extensions;
-using BellaLin.ScoringProgram.DataConnector.Enums;
 using BM3Infrastructure.Enums;
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using DM3Interfaces = BellaLin.Bridge.Infrastructure.Interfaces;
 using BellaLin.Framework.Ranking;
 
 namespace BellaLin.Bridgemate3.Infrastructure.Models
@@ -30,7 +31,9 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
             SectionLetterId = sectionLetters;
             ParticipantNumber = participantNumber;
             ScoringSide = scoringSide;
+#if SCORE_CALCULATION
             CalculatedResults = new List<DomainCalculatableBoardResult>();
+#endif
         }
 
         /// <summary>
@@ -109,10 +112,12 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
         /// </summary>
         public bool HasSharedRank { get; set; }
 
+#if SCORE_CALCULATION
         /// <summary>
         /// The scores from the competition/session
         /// </summary>
         public List<DomainCalculatableBoardResult> CalculatedResults { get; set; }
+#endif
 
         /// <summary>
         /// Získání jména nebo nastavení jména sdíleného páru ve složení Sever/Jih nebo Východ/Západ
@@ -277,9 +282,11 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
             // MemberwiseClone shares the player references, so the clone and the original hold the
             // same PlayerModel objects. Only the result list gets fresh copies.
             ParticipantModel newOne = (ParticipantModel)MemberwiseClone();
+#if SCORE_CALCULATION
             // The results are cloned one by one so that changes made to the clone's scores do not
             // reach the original.
             newOne.CalculatedResults = CalculatedResults.Select(r => r.Clone()).ToList();
+#endif
             return newOne;
         }
 

@@ -3,7 +3,6 @@ using BellaLin.Bridgemate3.Infrastructure.Models.EventQueue;
 using BellaLin.Framework.Net5.Extensions;
 using BM3Infrastructure.Enums;
 using System.Text.Json.Serialization;
-using DM3Interfaces = BellaLin.Bridge.Infrastructure.Interfaces;
 
 namespace BellaLin.Bridgemate3.Infrastructure.Models
 {
@@ -234,7 +233,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
                 }
                 else
                 {
-                    return PlayerInPairDirection.NotSetOrDefault;
+                    return PlayerInPairDirection.NotSet;
                 }
             }
         }

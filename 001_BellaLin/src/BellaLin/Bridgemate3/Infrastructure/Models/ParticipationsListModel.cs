@@ -1,7 +1,5 @@
 using BellaLin.Framework.Net5.Extensions;
-using BellaLin.Framework.Serialization.Net5;
 using BM3Infrastructure.Enums;
-using DM3Interfaces = BellaLin.Bridge.Infrastructure.Interfaces;
 using System.Linq;
 
 namespace BellaLin.Bridgemate3.Infrastructure.Models

@@ -30,7 +30,7 @@ public struct ServerInfo
     public int Channel { get; set; }
     public Dictionary<string, string> FirmwareProperties { get; set; }
 
-    public enum BridgemateServerType { NotSet, BM2, BM3, App, Mock }
+    public enum BridgemateServerType { NotSet, BM2, BM3, App, Mock, MBSService = BM3 }
 
-    public enum Regions { NotSet, Europe, NorthAmerica, Oceania, Israel, Japan }
+    public enum Regions { NotSet, Europe, NorthAmerica, Oceania, Israel, Japan, Default = NotSet }
 }

@@ -12,6 +12,10 @@ namespace BellaLin.Bridgemate3.Client.Requests
     /// </summary>
     public class ForceBridgemateRefreshRequest: DataPayload 
     {
+        /// <summary>Bits of ParameterFlags: which filters follow the flags byte, in payload order.</summary>
+        [Flags]
+        private enum IncludedParameters : byte { SectionLetter = 1, TableNumber = 2, Position = 4 }
+
         public string SectionLetterId { get; set; }
         public int? TableNumberId { get; set; }
         public B3I_Direction? Direction { get; set; }

@@ -8,6 +8,10 @@ namespace BellaLin.Bridgemate3.Client.Requests;
 
 public class GetTimerStateRequest : DataPayload
 {
+	/// <summary>Bits of ParameterFlags: which filters follow the flags byte, in payload order.</summary>
+	[Flags]
+	private enum IncludedParameters : byte { None = 0, SectionLetter = 1, TableNumber = 2 }
+
 	public string SectionLetterId { get; set; }
 	public int? TableNumberId { get; set; }
 	public override byte[] GetPayLoad()

@@ -16,6 +16,10 @@ namespace BellaLin.Bridgemate3.Client.Requests;
 /// </summary>
 public class LogoffBridgemateRequest : DataPayload
 {
+	/// <summary>Bits of ParameterFlags: which filters follow the flags byte, in payload order.</summary>
+	[Flags]
+	private enum IncludedParameters : byte { None = 0, SectionLetter = 1, TableNumber = 2, Direction = 4 }
+
 	public string? SectionLetterId { get; set; }
 	public int? TableNumberId { get; set; }
 	public B3I_Direction? Direction { get; set; }

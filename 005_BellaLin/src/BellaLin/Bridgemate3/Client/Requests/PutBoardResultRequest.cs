@@ -73,8 +73,7 @@ public class PutBoardResultRequest : DataPayload
 			dataOutputStream.Write(Tricks);
 			dataOutputStream.Write((byte)LeadCardSuit);
 			dataOutputStream.Write((byte)LeadCardRank);
-			// The final byte is always written as 0, whatever Complete holds.
-			dataOutputStream.Write((byte)0);
+			dataOutputStream.Write(Complete);
 		}
 		return memoryStream.ToArray();
 	}

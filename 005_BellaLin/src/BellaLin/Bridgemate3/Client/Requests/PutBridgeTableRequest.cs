@@ -3,7 +3,6 @@ using System.IO;
 using System.Linq;
 
 using BM3Infrastructure.Enums;
-using BM3Infrastructure.Ensure;
 using BM3Infrastructure.Helpers;
 using BM3Infrastructure.Services.PacketServices;
 

@@ -16,6 +16,10 @@ namespace BellaLin.Bridgemate3.Client.Requests;
 /// </summary>
 public class PutBridgemateSettingsRequest : DataPayload
 {
+    /// <summary>Bits of ParameterFlags: which scope fields follow the flags byte, in payload order.</summary>
+    [Flags]
+    private enum IncludedParameters : byte { None = 0, Section = 1, Table = 2, BridgemateDirection = 4 }
+
     public string? SectionLetterId { get; set; }
     public int?    TableNumberId   { get; set; }
 

@@ -2,7 +2,6 @@ using System;
 using System.IO;
 
 using BM3Infrastructure.Enums;
-using BM3Infrastructure.Ensure;
 using BM3Infrastructure.Helpers;
 using BM3Infrastructure.Services.PacketServices;
 

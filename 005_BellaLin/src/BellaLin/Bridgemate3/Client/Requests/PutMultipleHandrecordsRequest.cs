@@ -1,6 +1,5 @@
 using System;
 
-using BM3Infrastructure.Ensure;
 using BM3Infrastructure.Services.PacketServices;
 
 using BellaLin.Bridgemate3.Client.Requests;

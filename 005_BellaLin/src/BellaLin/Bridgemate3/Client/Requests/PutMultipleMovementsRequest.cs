@@ -1,7 +1,6 @@
 using System;
 
 using BM3Infrastructure.Enums;
-using BM3Infrastructure.Ensure;
 using BM3Infrastructure.Helpers;
 using BM3Infrastructure.Services.PacketServices;
 

@@ -16,6 +16,10 @@ namespace BellaLin.Bridgemate3.Client.Requests;
 /// <summary> Request sent to Bridgemate3 using B3I-PUT-PARTICIPATION </summary>
 public class PutParticipationRequest : DataPayload
 {
+    /// <summary>Bits of ParameterFlags: the six seat and player id fields, then the player details.</summary>
+    [Flags]
+    private enum IncludedParameters : byte { Partial = 0x3F, Player = 0x40, Full = Partial | Player }
+
     public bool IncludePlayerDetails { get; set; }
 
     public string?         SectionLetterId { get; set; }

@@ -18,6 +18,10 @@ namespace BellaLin.Bridgemate3.Client.Requests
     /// <summary> Request sent to Bridgemate3 using B3I-PUT-PLAYER </summary>
     public class PutPlayerRequest : DataPayload
     {
+        /// <summary>Bits of ParameterFlags: all five fields.</summary>
+        [Flags]
+        private enum IncludedParameters : byte { Full = 0x1F }
+
         /// <summary>
         /// Matches zero to three uppercase letters. Country codes are uppercased before they are
         /// checked.

@@ -12,6 +12,10 @@ namespace BellaLin.Bridgemate3.Client.Requests;
 /// </summary>
 public class PutTeamRequest : DataPayload
 {
+	/// <summary>Bits of ParameterFlags: which fields after the team id count.</summary>
+	[Flags]
+	private enum IncludedParameters : byte { None = 0, TeamNameIncluded = 1, CountryCodeIncluded = 2 }
+
 	public static PutTeamRequest Create(TeamModel team)
 	{
 		return Create(team.TeamId, team.TeamName, team.CountryCode);

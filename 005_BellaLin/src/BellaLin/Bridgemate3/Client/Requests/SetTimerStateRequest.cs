@@ -11,6 +11,10 @@ namespace BellaLin.Bridgemate3.Client.Requests;
 /// </summary>
 public class SetTimerStateRequest : DataPayload
 {
+	/// <summary>Bits of ParameterFlags: which fields follow the flags byte, in payload order.</summary>
+	[Flags]
+	private enum IncludedParameters : byte { None = 0, SectionIncluded = 1, TableIncluded = 2, RunningIncluded = 4, RemainingTimeIncluded = 8, RoundIncluded = 16, BreakIncluded = 32 }
+
     /// <summary>
     /// Set only by the factory methods. It decides whether a 2-byte count of 1 goes in front of the
     /// entry.

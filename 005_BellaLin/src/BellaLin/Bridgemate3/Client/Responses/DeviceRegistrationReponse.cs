@@ -21,10 +21,7 @@ public class DeviceRegistrationReponse : DataPayload
       DecodePayloadLength(inputStream);
       byte result = inputStream.ReadByte();
       Result = (DeviceRegistrationResult)result;
-      // The raw byte is masked down to the listed flags before the success test below, so any bit
-      // outside them is cleared.
-      Result &= DeviceRegistrationResult.ClubNotFound | DeviceRegistrationResult.IDMissing |
-                DeviceRegistrationResult.IDInvalid;
+      Result &= DeviceRegistrationResult.ReservedMask;
 
       result = (byte)Result;
       bool success = (result & (byte)DeviceRegistrationResult.Success) == (byte)DeviceRegistrationResult.Success;

@@ -7,7 +7,7 @@ using BM3Infrastructure.Services.PacketServices;
 using BellaLin.Bridge.Net5.Extensions;
 using BellaLin.Bridge.Net5.Interfaces;
 using BellaLin.Bridgemate3.Infrastructure.Models;
-using BellaLin.Bridgemate3.Infrastructure.Models.BridgemateModel;
+using static BellaLin.Bridgemate3.Infrastructure.Models.BridgemateModel;
 using BellaLin.Bridgemate3.Infrastructure.Models.EventQueue;
 using ConnectEventQueueItem = BellaLin.Bridgemate3.Infrastructure.Models.EventQueue.ConnectEventQueueItem;
 

@@ -126,7 +126,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models.BridgemateEmulation
             switch (card)
             {
                 case EmulationCard.None:
-                    return CardFlags.None;
+                    return CardFlags.Void;
                 case EmulationCard.Ace:
                     return CardFlags.Ace;
                 case EmulationCard.Two:
@@ -162,7 +162,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models.BridgemateEmulation
         {
             switch (card)
             {
-                case CardFlags.None:
+                case CardFlags.Void:
                     return EmulationCard.None;
                 case CardFlags.Two:
                     return EmulationCard.Two;
@@ -538,7 +538,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models.BridgemateEmulation
                     return B3I_ContractLevel.Six;
                 case ContractLevel.Seven:
                     return B3I_ContractLevel.Seven;
-                case ContractLevel.Passed:
+                case ContractLevel.Pass:
                     return B3I_ContractLevel.Pass;
                 case ContractLevel.NotPlayed:
                     return B3I_ContractLevel.NotPlayed;

@@ -43,7 +43,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models.BridgemateEmulation
             bytes.Add(RoundNumber);
             bytes.Add(BoardNumber);
             // ToByte always returns exactly three bytes, and they are sent in b1, b2, b3 order.
-            var (b1, b2, b3) = Contract.ToByte(IsSwitched, _opponentArtificialResult);
+            var (b1, b2, b3) = Contract.ToByte(IsSwitched, (Bridgemate3Protocol.ProtocolArtificialResult?)_opponentArtificialResult);
             bytes.Add(b1);
             bytes.Add(b2);
             bytes.Add(b3);

@@ -1,6 +1,6 @@
 using BM3Infrastructure.Enums;
 using BellaLin.Bridgemate3.Infrastructure.Extensions;
-using BellaLin.Bridgemate3.Infrastructure.ValueTypes.ServerInfo;
+using static BellaLin.Bridgemate3.Infrastructure.ValueTypes.ServerInfo;
 
 namespace BellaLin.Bridgemate3.Infrastructure.Models.CommunicationResults
 {

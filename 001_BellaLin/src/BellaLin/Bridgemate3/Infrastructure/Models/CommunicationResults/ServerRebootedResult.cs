@@ -1,4 +1,4 @@
-using BellaLin.Bridgemate3.Infrastructure.ValueTypes.ServerInfo;
+using static BellaLin.Bridgemate3.Infrastructure.ValueTypes.ServerInfo;
 
 namespace BellaLin.Bridgemate3.Infrastructure.Models.CommunicationResults
 {

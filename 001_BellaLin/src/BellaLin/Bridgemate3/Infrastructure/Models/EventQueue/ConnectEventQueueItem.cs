@@ -18,6 +18,8 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models.EventQueue
             None = 0,
             Force = 1,
             Erase = 4,
+            ForceConnect = Force,
+            EraseOtherBridgemateResult = Erase
         }
 
         public ConnectEventQueueItem(string eventGuid, int id, B3I_Source source, string sectionLetters, int tableNumber, B3I_Direction direction, ConnectOption option, BridgemateModel.ConnectionMode mode, string macAddress) : base(eventGuid, id, source, sectionLetters, tableNumber, direction, macAddress)

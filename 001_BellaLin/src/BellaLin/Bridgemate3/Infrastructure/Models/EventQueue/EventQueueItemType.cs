@@ -111,6 +111,13 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models.EventQueue
         /// <summary>
         /// Test event
         /// </summary>
-        TestEvent = 0xfe //254
+        TestEvent = 0xfe, //254
+
+        // The other names callers use for the same requests.
+        ConnectBridgemate = Connect,
+        DisconnectBridgemate = Disconnect,
+        SetHandRecord = SetHandrecord,
+        DeleteHandRecord = DeleteHandrecord,
+        CallTd = CallTD
     }
 }
