@@ -26,6 +26,15 @@ Public Class ComBridgemateResponse2
         _bridgemate = bridgemate
     End Sub
 
+    ''' <summary>
+    ''' The wrapped model, as PutBridgemate sends it.
+    ''' </summary>
+    Friend ReadOnly Property BridgemateModel As BridgemateModel
+        Get
+            Return _bridgemate
+        End Get
+    End Property
+
     Public Property SectionLetterID As String
         Get
             Return _bridgemate.SectionLetterId

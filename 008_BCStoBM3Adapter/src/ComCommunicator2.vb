@@ -538,7 +538,7 @@ Public Class ComCommunicator2
             Case ComCardRank.Ace
                 Return CardFlags.Ace
             Case Else
-                Return CardFlags.NotSetOrDefault
+                Return CardFlags.Void
         End Select
     End Function
     'Do not make COM Visible - baseline may not expose any Cardrank deriving from integer - and Enum's are Integer.
@@ -718,7 +718,7 @@ Public Class ComCommunicator2
             ' When IsNullOrEmpty() holds, logs go to BCS.Net under the user's local application
             ' data folder.
             If path.IsNullOrEmpty() Then
-                path = IO.Path.Combine($"{Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)}",
+                path = System.IO.Path.Combine($"{Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)}",
                                        ApplicationName)
             End If
 
@@ -884,7 +884,7 @@ Public Class ComCommunicator2
         Try
             DebugLogger.Debug($"Enter {NameOf(ResetServer)}")
             ClearErrors()
-            Dim result = _bm3Client.SoftResetAsync(BellaLin.Bridgemate3.Client.Requests.SoftResetRequest.ResetType.SoftReset).Result
+            Dim result = _bm3Client.SoftResetAsync(BellaLin.Bridgemate3.Client.Requests.SoftResetRequest.ResetType.KeepPersistentData).Result
             ' The client result is turned into a ResultCode first and then mapped for COM. Only
             ' Executed ends as Executed.
             Return HandleCommunicationResult((ConvertCommunicationResult(result.Item1), result.Item2))
@@ -1570,7 +1570,7 @@ Public Class ComCommunicator2
         Dim d = New Dictionary(Of String, String)
         ' Enumerating a Scripting.Dictionary yields its keys. Keys are converted with CStr, so
         ' keys that differ only in type, such as 1 and "1", collide and Add throws.
-        For Each key In settings
+        For Each key As Object In settings
 
             Dim value = settings(key)
             d.Add(CStr(key), CStr(value))
@@ -1700,7 +1700,7 @@ Public Class ComCommunicator2
             ' The server clock is set only after a successful connect. That call's result replaces
             ' the connect result, so a failed clock update makes Connect report failure even
             ' though the connection itself succeeded.
-            If result.resultCode = ResultCode.OK Then
+            If result.resultCode = CommunicationResult.Executed Then
                 Dim x = Await _bm3Client.SetDateTime(Nothing, "")
                 result = x
             End If
@@ -1754,6 +1754,7 @@ Public Class ComCommunicator2
                {
                 .ServerType = ServerInfo.BridgemateServerType.MBSService,
                 .CommandVersion = serverResult.commandVersion,
+                .HardwareVersion = serverResult.hardwareVersion,
                 .NetVersion = New Version(6, 0),
                 .ServerVersion = New Version(3, serverResult.version),
                 .Build = serverResult.details.SafeGet("Build", "?"),
@@ -1789,7 +1790,7 @@ Public Class ComCommunicator2
 
         Dim region As ServerInfo.Regions
         ' An unparsable region likewise leaves the enum at its zero value and only logs.
-        If Not Integer.TryParse(result.Item3(1), region) Then
+        If Not [Enum].TryParse(result.Item3(1), region) Then
             ErrorLogger.Warn($"The supposed value for the server channel '{result.Item3(1)}' could not be parsed.")
         End If
 

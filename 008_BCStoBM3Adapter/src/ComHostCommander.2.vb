@@ -21,7 +21,7 @@ Partial Public Class ComHostCommander
         DebugLogger.Debug($"{NameOf(DeleteBridgeTable)}({NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID})")
         ' Reading Result blocks the COM caller until the call completes, which keeps each method
         ' synchronous for the scoring software.
-        Return ExecuteAsync(Function() _bm3.DeleteBridgetableAsync(New EntryISB(SectionLetterID, TableNumberID))).Result
+        Return ExecuteAsync(Function() _bm3.DeleteBridgeTableAsync(SectionLetterID, TableNumberID.ToNullable())).Result
     End Function
 
 #End Region
@@ -32,18 +32,18 @@ Partial Public Class ComHostCommander
         ' Arrays are logged by length only. A Nothing array fails here, before any call is made.
         ' The array is passed ByRef but is only read and never reassigned.
         DebugLogger.Debug($"{NameOf(PutBridgemate)}({NameOf(bridgemates)}.Count:={bridgemates.Length}, {NameOf(chunkSize)}:={chunkSize})")
-        ' Select is lazy, so each ComBridgemateResponse2 is converted only when PutBridgemateAsync
-        ' enumerates the sequence. A conversion error therefore surfaces inside the call passed to
-        ' ExecuteAsync, not on this line.
-        Dim bridgemateModels = bridgemates.Select(Function(bm As ComBridgemateResponse2) bm.MakeManagedBridgemate2.BridgemateModel)
-        Return ExecuteAsync(Function() _bm3.PutBridgemateAsync(bridgemateModels, chunkSize)).Result
+        ' Select is lazy, so each model is read only when the BridgemateListModel is filled inside
+        ' the call passed to ExecuteAsync.
+        Dim bridgemateModels = bridgemates.Select(Function(bm As ComBridgemateResponse2) bm.BridgemateModel)
+        Return ExecuteAsync(Function() _bm3.PutMultipleBridgematesAsync(New BridgemateListModel(bridgemateModels), chunkSize)).Result
     End Function
 
     Public Function GetBridgemate(Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0, Optional Direction As Enums.ComDirection = Enums.ComDirection.NotSetOrDefault) As ComBridgemate()
         DebugLogger.Debug($"{NameOf(GetBridgemate)}({NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID}, {NameOf(Direction)}:={Direction})")
         ' CType between the two direction enums maps by underlying numeric value. ComDirection and
-        ' Enums.Direction must therefore keep the same numbers for each direction.
-        Dim bridgematesList = GetAsync(Function() _bm3.GetBridgemateAsync(New BridgemateIsbInfoRequest(SectionLetterID, TableNumberID, CType(Direction, Enums.Direction)))).Result
+        ' B3I_Direction must therefore keep the same numbers for each direction. 0 and NotSetOrDefault
+        ' leave that filter out.
+        Dim bridgematesList = GetAsync(Function() _bm3.GetBridgematesAsync(SectionLetterID, TableNumberID.ToNullable(), CType(Direction.ToNullable(), BM3Infrastructure.Enums.B3I_Direction?))).Result
         Dim wrappedBridgemates = bridgematesList.Select(Function(bm As BridgemateModel) New ComBridgemate(bm))
         Return wrappedBridgemates.ToArray
     End Function
@@ -56,12 +56,12 @@ Partial Public Class ComHostCommander
 
     Public Function DeleteBridgemate(Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(DeleteBridgemate)}({NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID})")
-        Return ExecuteAsync(Function() _bm3.DeleteBridgemateAsync(New EntryRequest(SectionLetterID, TableNumberID))).Result
+        Return ExecuteAsync(Function() _bm3.DeleteBridgemateAsync(SectionLetterID, TableNumberID.ToNullable())).Result
     End Function
 
     Public Function ForceBridgemateRefresh(Optional SectionletterID As String = "", Optional TableNumberID As Integer = 0, Optional BridgemateDirection As Enums.ComDirection = Enums.ComDirection.NotSetOrDefault) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(ForceBridgemateRefresh)}({NameOf(SectionletterID)}:='{SectionletterID}', {NameOf(TableNumberID)}:={TableNumberID}, {NameOf(BridgemateDirection)}:={BridgemateDirection})")
-        Return ExecuteAsync(Function() _bm3.ForceBridgemateRefreshAsync(SectionletterID, TableNumberID, CType(BridgemateDirection, Enums.Direction))).Result
+        Return ExecuteAsync(Function() _bm3.ForceBridgemateRefreshAsync(SectionletterID, TableNumberID.ToNullable(), CType(BridgemateDirection.ToNullable(), BM3Infrastructure.Enums.B3I_Direction?))).Result
     End Function
 
 #End Region
@@ -71,8 +71,8 @@ Partial Public Class ComHostCommander
     Public Function PutHandRecord(ByRef handrecords As ComHandRecordResponse(), Optional chunkSize As Integer = 0) As Enums.ComCommunicationResult
         ' A Nothing array fails on Length here, before any hand record is sent.
         DebugLogger.Debug($"{NameOf(PutHandRecord)}({NameOf(handrecords)}.Count:={handrecords.Length}, {NameOf(chunkSize)}:={chunkSize})")
-        ' This projection is lazy as well. The field-by-field copy runs only when
-        ' PutHandRecordAsync enumerates it, and each enumeration builds new HandRecordModel
+        ' This projection is lazy as well. The field-by-field copy runs only when the
+        ' HandRecordListModel is filled from it, and each enumeration builds new HandRecordModel
         ' instances.
         Dim handrecordModels = handrecords.Select(Function(hr As ComHandRecordResponse) New HandRecordModel With {
                                                       .ScoringGroupId = hr.ScoringGroupId, .BoardNumberId = hr.BoardNumberId,
@@ -86,19 +86,19 @@ Partial Public Class ComHostCommander
                                                       .dd_WestNoTrump = hr.DoubleDummyWestNoTrump, .dd_WestSpades = hr.DoubleDummyWestSpades, .dd_WestHearts = hr.DoubleDummyWestHearts, .dd_WestDiamonds = hr.DoubleDummyWestDiamonds, .dd_WestClubs = hr.DoubleDummyWestClubs
                                                   }
                                               )
-        Return ExecuteAsync(Function() _bm3.PutHandRecordAsync(handrecordModels, chunkSize)).Result
+        Return ExecuteAsync(Function() _bm3.PutMultipleHandrecordsAsync(New HandRecordListModel(handrecordModels), chunkSize)).Result
     End Function
 
     Public Function GetHandRecord(Optional ScoringGroupID As Integer = 0, Optional BoardNumberID As Integer = 0) As ComHandRecordResponse()
         DebugLogger.Debug($"{NameOf(GetHandRecord)}({NameOf(ScoringGroupID)}:={ScoringGroupID}, {NameOf(BoardNumberID)}:={BoardNumberID})")
-        Dim handrecordsList = GetAsync(Function() _bm3.GetHandrecordAsync(ScoringGroupID, BoardNumberID)).Result
+        Dim handrecordsList = GetAsync(Function() _bm3.GetHandRecordsAsync(ScoringGroupID.ToNullable(), BoardNumberID.ToNullable())).Result
         Dim wrappedHandrecords = handrecordsList.Select(Function(hr As HandRecordModel) New ComHandRecordResponse(hr))
         Return wrappedHandrecords.ToArray
     End Function
 
     Public Function DeleteHandRecord(Optional ScoringGroupID As Integer = 0, Optional BoardNumberID As Integer = 0) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(DeleteHandRecord)}({NameOf(ScoringGroupID)}:={ScoringGroupID}, {NameOf(BoardNumberID)}:={BoardNumberID})")
-        Return ExecuteAsync(Function() _bm3.DeleteHandrecordAsync(ScoringGroupID, BoardNumberID)).Result
+        Return ExecuteAsync(Function() _bm3.DeleteHandRecordAsync(ScoringGroupID.ToNullable(), BoardNumberID.ToNullable())).Result
     End Function
 
 #End Region
@@ -111,7 +111,7 @@ Partial Public Class ComHostCommander
         ' Conversion happens before ExecuteAsync, so an odd-length or duplicate-key array throws
         ' here and no request is sent.
         Dim settingsDictionary = ConvertSettingsToDictionary(Settings)
-        Return ExecuteAsync(Function() _bm3.PutBridgemateSettingsAsync(settingsDictionary, SectionLetterID, TableNumberID, CType(Direction, Enums.Direction))).Result
+        Return ExecuteAsync(Function() _bm3.PutBridgemateSettingsAsync(SectionLetterID, TableNumberID.ToNullable(), CType(Direction, BM3Infrastructure.Enums.B3I_Direction), settingsDictionary)).Result
     End Function
 
     ''' <summary>
@@ -139,7 +139,7 @@ Partial Public Class ComHostCommander
     Public Function GetBridgemateSettings(Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0, Optional Direction As Enums.ComDirection = Enums.ComDirection.NotSetOrDefault, Optional Key As String = "") As ComBridgemateSettingsResponse2()
         DebugLogger.Debug($"{NameOf(GetBridgemateSettings)}({NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID}, {NameOf(Direction)}:={Direction}, {NameOf(Key)}:='{Key}')")
 
-        Dim settingsListModel = GetAsync(Function() _bm3.GetBridgemateSettingsAsync(SectionLetterID, TableNumberID, CType(Direction, Enums.Direction), Key)).Result
+        Dim settingsListModel = GetAsync(Function() _bm3.GetBridgemateSettingsListAsync(SectionLetterID, TableNumberID.ToNullable(), CType(Direction.ToNullable(), BM3Infrastructure.Enums.B3I_Direction?), Key)).Result
 
         Dim settingsList = New List(Of ComBridgemateSettingsResponse2)
         For Each setting In settingsListModel
@@ -154,19 +154,19 @@ Partial Public Class ComHostCommander
     Public Function DeleteBridgemateSettings(Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0, Optional Direction As Enums.ComDirection = Enums.ComDirection.NotSetOrDefault) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(DeleteBridgemateSettings)}({NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID}, {NameOf(Direction)}:={Direction})")
 
-        Return ExecuteAsync(Function() _bm3.DeleteSettingsAsync(New EntryTDRequest(SectionLetterID, TableNumberID, CType(Direction, Enums.Direction)))).Result
+        Return ExecuteAsync(Function() _bm3.DeleteBridgemateSettingsAsync(SectionLetterID, TableNumberID.ToNullable(), CType(Direction.ToNullable(), BM3Infrastructure.Enums.B3I_Direction?))).Result
     End Function
 
     Public Function LockBridgemate(DoLock As Boolean, Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0, Optional Direction As Enums.ComDirection = Enums.ComDirection.NotSetOrDefault) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(LockBridgemate)}({NameOf(DoLock)}:={DoLock}, {NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID}, {NameOf(Direction)}:={Direction})")
 
-        Return ExecuteAsync(Function() _bm3.LockBridgemateAsync(DoLock, SectionLetterID, TableNumberID, CType(Direction, Enums.Direction))).Result
+        Return ExecuteAsync(Function() _bm3.PutBridgemateLockAsync(SectionLetterID, TableNumberID.ToNullable(), CType(Direction.ToNullable(), BM3Infrastructure.Enums.B3I_Direction?), DoLock)).Result
     End Function
 
     Public Function LogOffBridgemate(Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0, Optional Direction As Enums.ComDirection = Enums.ComDirection.NotSetOrDefault) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(LogOffBridgemate)}({NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID}, {NameOf(Direction)}:={Direction})")
 
-        Return ExecuteAsync(Function() _bm3.LogOffBridgemateAsync(SectionLetterID, TableNumberID, CType(Direction, Enums.Direction))).Result
+        Return ExecuteAsync(Function() _bm3.LogoffBridgemateAsync(SectionLetterID, TableNumberID.ToNullable(), CType(Direction.ToNullable(), BM3Infrastructure.Enums.B3I_Direction?))).Result
     End Function
 
 
@@ -181,7 +181,7 @@ Partial Public Class ComHostCommander
     ''' </summary>
     Public Function SetTimerState(timerState As ComTimerState) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(SetTimerState)}({NameOf(timerState)}:={timerState})")
-        Return ExecuteAsync(Function() _bm3.SetTimerStateAsync(timerState.MakeTimerStateModel())).Result
+        Return ExecuteAsync(Function() _bm3.SetTimerStateAsync(timerState.GetNetState())).Result
     End Function
 
     ''' <summary>
@@ -190,7 +190,7 @@ Partial Public Class ComHostCommander
     Public Function GetTimerState(Optional sectionLetters As String = "", Optional tableNumber As Integer = 1) As ComTimerState()
         DebugLogger.Debug($"{NameOf(GetTimerState)}({NameOf(sectionLetters)}:='{sectionLetters}', {NameOf(tableNumber)}:={tableNumber})")
 
-        Dim listModel = GetAsync(Function() _bm3.GetTimerStateAsync(sectionLetters, tableNumber)).Result
+        Dim listModel = GetAsync(Function() _bm3.GetTimerStatesAsync(sectionLetters, tableNumber)).Result
         ' A Nothing result becomes an empty array, so the COM caller always receives an array.
         If listModel Is Nothing Then
             Return {}
@@ -206,7 +206,7 @@ Partial Public Class ComHostCommander
 
     Public Function GetTDCalls(Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0) As ComTDCall()
         DebugLogger.Debug($"{NameOf(GetTDCalls)}({NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID})")
-        Dim tdCallsList = GetAsync(Function() _bm3.GetTDCallsAsync(SectionLetterID, TableNumberID)).Result
+        Dim tdCallsList = GetAsync(Function() _bm3.GetTDCalls(SectionLetterID, TableNumberID.ToNullable())).Result
         Dim wrappedTdCalls = tdCallsList.Select(Function(cll As TDCallModel) New ComTDCall(cll))
         Return wrappedTdCalls.ToArray
     End Function
@@ -225,14 +225,14 @@ Partial Public Class ComHostCommander
                            .LastName = player.LastName,
                            .CountryCode = player.CountryCode
                        }).ToList
-        Return ExecuteAsync(Function() _bm3.PutPlayerAsync(playerModels, chunkSize)).Result
+        Return ExecuteAsync(Function() _bm3.PutMultiplePlayersAsync(New PlayerListModel(playerModels), chunkSize)).Result
     End Function
 
     Public Function GetPlayer(Optional PlayerID As String = "") As ComPlayer()
         DebugLogger.Debug($"{NameOf(GetPlayer)}({NameOf(PlayerID)}:='{PlayerID}')")
-        ' The empty default PlayerID is sent as is inside PlayerIdRequest. No filtering is done
-        ' here.
-        Dim playersList As PlayerListModel = GetAsync(Function() _bm3.GetPlayerAsync(New PlayerIdRequest(PlayerID))).Result
+        ' The empty default PlayerID is passed on as is; the client then reads all players. No
+        ' filtering is done here.
+        Dim playersList As PlayerListModel = GetAsync(Function() _bm3.GetPlayersAsync(PlayerID)).Result
         Dim wrappedPlayers = playersList.Select(Function(player As PlayerModel) New ComPlayer(player))
         Return wrappedPlayers.ToArray
     End Function
@@ -240,16 +240,16 @@ Partial Public Class ComHostCommander
     Public Function GetPlayerPage(pageSize As Integer, pageNumber As Integer) As ComPlayer()
         DebugLogger.Debug($"{NameOf(GetPlayerPage)}({NameOf(pageSize)}:={pageSize}, {NameOf(pageNumber)}:={pageNumber})")
         ' Page size and page number are passed on unchanged. No range is checked here.
-        Dim playersList = GetAsync(Function() _bm3.GetPlayerAsync(pageSize, pageNumber)).Result
+        Dim playersList = GetAsync(Function() _bm3.GetPlayersAsync("", pageNumber, pageSize)).Result
         Dim wrappedPlayers = playersList.Select(Function(player As PlayerModel) New ComPlayer(player))
         Return wrappedPlayers.ToArray
     End Function
 
     Public Function DeletePlayer(Optional PlayerID As String = "") As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(DeletePlayer)}({NameOf(PlayerID)}:='{PlayerID}')")
-        ' Builds the same PlayerIdRequest as GetPlayer, so a given PlayerID selects the same
-        ' players for reading and for deleting.
-        Return ExecuteAsync(Function() _bm3.DeletePlayerAsync(New PlayerIdRequest(PlayerID))).Result
+        ' Passes PlayerID as GetPlayer does, so a given PlayerID selects the same players for
+        ' reading and for deleting.
+        Return ExecuteAsync(Function() _bm3.DeletePlayersAsync(PlayerID)).Result
     End Function
 
     Public Function GetTotalPlayerNumber() As Integer

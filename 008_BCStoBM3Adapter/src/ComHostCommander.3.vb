@@ -14,9 +14,8 @@ Partial Public Class ComHostCommander
     ''' <returns>Whether it worked or not.</returns>
     Public Function WifiPower(mode As Enums.ComWifiPowerMode) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(WifiPower)}({NameOf(mode)}:={mode})")
-        ' CBool maps the enum's underlying value: 0 becomes False and any other value becomes
-        ' True.
-        Return ExecuteAsync(Function() _bm3.SetWifiModuleEnableAsync(CBool(mode))).Result
+        ' The mode is passed by its underlying value: Off, client mode and access point mode.
+        Return ExecuteAsync(Function() _bm3.WifiPower(mode)).Result
     End Function
 
     ''' <summary>
@@ -102,7 +101,7 @@ Partial Public Class ComHostCommander
     ''' <returns></returns>
     Public Function ForgetNetwork(accessPointName As String) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(ForgetNetwork)}({NameOf(accessPointName)}:='{accessPointName}')")
-        Return ExecuteAsync(Function() _bm3.ForgetNetworkAsync(accessPointName)).Result
+        Return ExecuteAsync(Function() _bm3.WifiForgetAsync(accessPointName)).Result
     End Function
 
 
@@ -142,8 +141,8 @@ Partial Public Class ComHostCommander
     ''' <returns></returns>
     Public Function StartWifiScanning(Optional durationInSeconds As Byte = Nothing) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(StartWifiScanning)}({NameOf(durationInSeconds)}:={durationInSeconds})")
-        ' An omitted duration arrives as 0. The meaning of 0 is left to ScanForWifiNetworksAsync.
-        Return ExecuteAsync(Function() _bm3.ScanForWifiNetworksAsync(durationInSeconds)).Result
+        ' An omitted duration arrives as 0 and is sent as no duration, so the API default applies.
+        Return ExecuteAsync(Function() _bm3.StartWifiScanAsync(durationInSeconds.ToNullable())).Result
     End Function
 
     ''' <summary>
@@ -203,7 +202,7 @@ Partial Public Class ComHostCommander
     ''' <returns></returns>
     Public Function DoLog(message As String) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(DoLog)}({NameOf(message)}:='{message}')")
-        Return ExecuteAsync(Function() _bm3.AddToLogAsync(message)).Result
+        Return ExecuteAsync(Function() _bm3.DoLog(message)).Result
     End Function
 
     ''' <summary>
@@ -232,9 +231,10 @@ Partial Public Class ComHostCommander
     ''' <returns></returns>
     Public Function GetBarCategory(Optional CategoryId As Integer = Nothing) As ComBarCategory()
         DebugLogger.Debug($"{NameOf(GetBarCategory)}({NameOf(CategoryId)}:={CategoryId})")
-        ' An omitted CategoryId arrives as 0 and is sent as 0. Because the conversion is inside
-        ' the lambda, a value above 255 is caught by GetAsync and LastError is set.
-        Dim result = GetAsync(Function() _bm3.GetBarCategoryAsync(CByte(CategoryId))).Result
+        ' An omitted CategoryId arrives as 0 and is sent as no id, which asks for all categories.
+        ' Because the conversion is inside the lambda, a value above 255 is caught by GetAsync and
+        ' LastError is set.
+        Dim result = GetAsync(Function() _bm3.GetBarCategoryAsync(CatchNull(Of Byte)(CategoryId))).Result
         ' A missing payload yields an empty array. LastError is set only if GetAsync caught an
         ' exception, not when the reply merely lacked data.
         If result.Item3 Is Nothing Then
@@ -251,7 +251,7 @@ Partial Public Class ComHostCommander
     ''' <returns></returns>
     Public Function DeleteBarCategory(Optional CategoryId As Integer = Nothing) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(DeleteBarCategory)}({NameOf(CategoryId)}:={CategoryId})")
-        Return ExecuteAsync(Function() _bm3.DeleteBarCategoryAsync(CByte(CategoryId))).Result
+        Return ExecuteAsync(Function() _bm3.DeleteBarCategoryAsync(CatchNull(Of Byte)(CategoryId))).Result
     End Function
 
     ''' <summary>
@@ -285,7 +285,7 @@ Partial Public Class ComHostCommander
         ComBarItem()
 
         DebugLogger.Debug($"{NameOf(GetBarItem)}({NameOf(CategoryId)}:={CategoryId}, {NameOf(ItemId)}:={ItemId})")
-        Dim result = GetAsync(Function() _bm3.GetBarItemsAsync(CByte(CategoryId), CatchNull(Of Byte)(ItemId))).Result
+        Dim result = GetAsync(Function() _bm3.GetBarItemAsync(CatchNull(Of Byte)(CategoryId), CatchNull(Of Byte)(ItemId))).Result
         If result.Item3 Is Nothing Then
             Return {}
         End If
@@ -304,8 +304,8 @@ Partial Public Class ComHostCommander
 
         DebugLogger.Debug($"{NameOf(DeleteBarItem)}({NameOf(ItemId)}:={ItemId}, {NameOf(CategoryId)}:={CategoryId})")
         ' Both conversions sit inside the lambda, so an out-of-range id is caught by ExecuteAsync
-        ' and returned as Error with the overflow message. An omitted id is sent as 0.
-        Return ExecuteAsync(Function() _bm3.DeleteBarItemAsync(CByte(ItemId), CByte(CategoryId))).Result
+        ' and returned as Error with the overflow message. An omitted id is sent as no id.
+        Return ExecuteAsync(Function() _bm3.DeleteBarItemAsync(CatchNull(Of Byte)(ItemId), CatchNull(Of Byte)(CategoryId))).Result
     End Function
 
     ''' <summary>
@@ -331,11 +331,11 @@ Partial Public Class ComHostCommander
     Public Function DeleteBarOrdersByIdList(ByRef orderIds As Integer()) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(DeleteBarOrdersByIdList)}({NameOf(orderIds)}.Count:={orderIds.Length})")
 
-        ' The array is copied into a list. An empty array sends an empty list rather than being
-        ' rejected here.
+        ' The array is copied into a list. An empty array is not rejected here; the client
+        ' refuses it for this mode.
         Dim o = (From id In orderIds
                  Select id).ToList
-        Return ExecuteAsync(Function() _bm3.DeleteBarOrdersByIdAsync(o)).Result
+        Return ExecuteAsync(Function() _bm3.DeleteBarOrdersAsync(Enums.ComDeleteBarOrdersMode.ByOrderIdList, o)).Result
     End Function
 
 
@@ -380,6 +380,13 @@ Partial Public Class ComHostCommander
             ' Callers test the payload for Nothing.
             Return Nothing
         End Try
+    End Function
+
+    ''' <summary>
+    ''' 0 means "not given" and becomes Nothing; any other value is converted to T.
+    ''' </summary>
+    Private Shared Function CatchNull(Of T As Structure)(value As Integer) As T?
+        Return If(value = 0, New T?(), CType(Convert.ChangeType(value, GetType(T)), T))
     End Function
 
     Private Sub ClearErrors()

@@ -155,7 +155,7 @@ Partial Public Class ComHostCommander
     Dim LogEntry As String = $"{MethodName}(resetType:={resetType})"
 
     DebugLogger.Debug(LogEntry)
-    Return ExecuteAsync(Function() _bm3.SoftResetServerAsync(resetType)).Result
+    Return ExecuteAsync(Function() _bm3.SoftResetAsync(resetType)).Result
 
   End Function
 
@@ -197,8 +197,8 @@ Partial Public Class ComHostCommander
     DebugLogger.Debug(LogEntry)
 
     Dim result = GetAsync(Function() _bm3.GetServerInfoAsync()).Result
-    Return New ComServerInfoResponse2(result.DeviceId, result.ReaderCount, result.ServerVersion, result.CustomInfo,
-                                      result.CapabilityString)
+    Return New ComServerInfoResponse2(result.ServerVersion, result.ProtocolVersion, result.HardwareVersion,
+                                      result.FirmwareProperties, result.ServerOptions)
   End Function
 
 #End Region ' Minimal Command Set
@@ -212,7 +212,7 @@ Partial Public Class ComHostCommander
     Dim LogEntry As String = $"{MethodName}(clubId:='{clubId}', verificationCode:='***')"
 
     DebugLogger.Debug(LogEntry)
-    Return ExecuteAsync(Function() _bm3.RegisterServerAsync(clubId, verificationCode)).Result
+    Return ExecuteAsync(Function() _bm3.RegisterServer(clubId, verificationCode)).Result
   End Function
 
   ''' <summary>
@@ -228,7 +228,7 @@ Partial Public Class ComHostCommander
     Dim LogEntry As String = $"{MethodName}(clubId:='{clubId}', verificationCode:='***')"
 
     DebugLogger.Debug(LogEntry)
-    Return ExecuteAsync(Function() _bm3.UnregisterServerAsync(clubId, verificationCode)).Result
+    Return ExecuteAsync(Function() _bm3.UnregisterServer(clubId, verificationCode)).Result
   End Function
 
   ''' <summary>
@@ -247,8 +247,8 @@ Partial Public Class ComHostCommander
     Try
       Dim response = GetAsync(Function() _bm3.GetServerRegistrationInformation()).Result
 
-      Return New ComServerRegistrationInfo(response.RegistrationResult, response.ClubName, response.Location,
-                                           response.CountryCode)
+      Return New ComServerRegistrationInfo(response.result, response.clubId, response.clubName,
+                                           response.lastMessage)
     Catch e As Exception
       ErrorLogger.Error($"Exception in {MethodName}")
       DebugLogger.Error($"Exception in {MethodName}")
@@ -287,14 +287,14 @@ Partial Public Class ComHostCommander
     Dim LogEntry As String = $"{MethodName}(TimeStamp:={TimeStamp})"
 
     DebugLogger.Debug(LogEntry)
-    Dim result = GetAsync(Function() _bm3.HeartBeatAsync(TimeStamp)).Result
+    Dim result = GetAsync(Function() _bm3.HeartbeatAsync(TimeStamp.Ticks)).Result
 
     ' Only Executed counts as success. Every other result goes through HandleError with an empty
     ' message.
-    If (result.CommunicationResult = CommunicationResult.Executed) Then
+    If (result.Item1 = CommunicationResult.Executed) Then
       Return Enums.ComCommunicationResult.Executed
     Else
-      Return HandleError((result.CommunicationResult, ""))
+      Return HandleError((result.Item1, ""))
     End If
 
   End Function
@@ -374,20 +374,20 @@ Partial Public Class ComHostCommander
     ' The Com enums are converted to the client enums with CType, which maps by underlying number.
     ' Each Com value must keep the same number as its client counterpart, or the server gets a
     ' different setting.
-    Dim result = GetAsync(Function() _bm3.WifiCertificationTestAsync(CType(testCode, CommandCode), channel,
-                                                                     CType(bandwith, Bandwidth),
-                                                                     CType(giValue, GiValue), power,
+    Dim result = GetAsync(Function() _bm3.WifiCertificationTest(CType(testCode, WifiCertificationRequest.WifiTestCommandTestCode), channel,
+                                                                     CType(bandwith, WifiCertificationRequest.WifiTestBandwidth),
+                                                                     CType(giValue, WifiCertificationRequest.WifiTestGiValue), power,
                                                                      CType(mode,
-                                                                           TestMode), numberOfPackets)).Result
+                                                                           WifiCertificationRequest.WifiTestMode), numberOfPackets)).Result
     ' Any result other than Executed is passed to HandleError and reported as the Error test code.
     ' The communication result itself is not returned.
-    If result.CommunicationResult <> CommunicationResult.Executed Then
-      HandleError((result.CommunicationResult, ""))
+    If result.Item1 <> CommunicationResult.Executed Then
+      HandleError((result.Item1, ""))
       Return Enums.ComWifiTestCommandTestCode.Error
     Else
       ' A missing TestCode is reported as Error. The server's code is then mapped back to the Com
       ' enum by number.
-      Return CType(If(result.TestCode, Enums.ComWifiTestCommandTestCode.Error), Enums.ComWifiTestCommandTestCode)
+      Return If(result.Item2.HasValue, CType(result.Item2.Value, Enums.ComWifiTestCommandTestCode), Enums.ComWifiTestCommandTestCode.Error)
     End If
 
   End Function
@@ -409,7 +409,7 @@ Partial Public Class ComHostCommander
     DebugLogger.Debug(LogEntry)
     Dim variables As New List(Of String)()
     variables.AddRange(variableNames)
-    Dim result = GetAsync(Function() _bm3.GetServerVariablesAsync(variables)).Result
+    Dim result = GetAsync(Function() _bm3.GetVariablesAsync(variables)).Result
     ' Item1 is the success flag, Item2 the error text and Item3 the values.
     Dim success = result.Item1
     Dim values = result.Item3
@@ -435,7 +435,7 @@ Partial Public Class ComHostCommander
     DebugLogger.Debug(LogEntry)
     Dim variables As New List(Of String)()
     variables.AddRange(variableNames)
-    Dim result = ExecuteAsync(Function() _bm3.RemoveServerVariablesAsync(variables)).Result
+    Dim result = ExecuteAsync(Function() _bm3.RemoveVariables(variables)).Result
     ' Only a failure updates LastErrorCode and LastError. A successful removal leaves any earlier
     ' error in place.
     If (result <> Enums.ComCommunicationResult.Executed) Then
@@ -454,7 +454,7 @@ Partial Public Class ComHostCommander
     DebugLogger.Debug(LogEntry)
     Dim variables = ConvertSettingsToDictionary(keyValuePairs)
 
-    Return ExecuteAsync(Function() _bm3.SetServerVariablesAsync(variables)).Result
+    Return ExecuteAsync(Function() _bm3.SetVariablesAsync(variables)).Result
 
 
   End Function
@@ -513,8 +513,8 @@ Partial Public Class ComHostCommander
 
     DebugLogger.Debug(LogEntry)
 
-    ' This query is deferred. It is evaluated when PutSessionsAsync enumerates it, so the array is
-    ' read at that point and not here. Only Guid, EventName and EventDate are sent for each
+    ' This query is deferred. It is evaluated when the SessionListModel is filled from it, so the
+    ' array is read at that point and not here. Only Guid, EventName and EventDate are sent for each
     ' session.
     Dim models = From session In sessions
                  Select New BellaLin.Bridgemate3.Infrastructure.Models.SessionModel() _
@@ -523,7 +523,7 @@ Partial Public Class ComHostCommander
                    .Name = session.EventName,
                    .EventDate = session.EventDate
                  }
-    Return ExecuteAsync(Function() _bm3.PutSessionsAsync(models, chunkSize)).Result
+    Return ExecuteAsync(Function() _bm3.PutMultipleSessionsAsync(New BellaLin.Bridgemate3.Infrastructure.Models.SessionListModel(models), chunkSize)).Result
 
   End Function
 
@@ -539,7 +539,7 @@ Partial Public Class ComHostCommander
     Dim LogEntry As String = String.Format("{0}({1}:='{2}')", MethodName, "Guid", [Guid])
 
     DebugLogger.Debug(LogEntry)
-    Dim session = GetAsync(Function() _bm3.GetSessionAsync([Guid])).Result
+    Dim session = GetAsync(Function() _bm3.FindEventAsync([Guid])).Result
     Return New ComEventResponse(session)
 
   End Function
@@ -574,7 +574,7 @@ Partial Public Class ComHostCommander
     Dim LogEntry As String = String.Format("{0}({1}:='{2}')", MethodName, "Guid", [Guid])
 
     DebugLogger.Debug(LogEntry)
-    Return ExecuteAsync(Function() _bm3.DeleteSessionAsync([Guid])).Result
+    Return ExecuteAsync(Function() _bm3.DeleteEventAsync([Guid])).Result
 
   End Function
 
@@ -591,10 +591,10 @@ Partial Public Class ComHostCommander
 
     DebugLogger.Debug(LogEntry)
 
-    ' This query is deferred as well. GetSectionModel runs for each section only when
-    ' PutSectionsAsync enumerates the models.
-    Dim models = From sect In sections Select sect.GetSectionModel
-    Return ExecuteAsync(Function() _bm3.PutSectionsAsync(models, chunkSize)).Result
+    ' This query is deferred as well. GetModel runs for each section only when the
+    ' SectionListModel is filled from the models inside the call.
+    Dim models = From sect In sections Select sect.GetModel
+    Return ExecuteAsync(Function() _bm3.PutMultipleSectionsAsync(New BellaLin.Bridgemate3.Infrastructure.Models.SectionListModel(models), chunkSize)).Result
 
   End Function
 
@@ -637,7 +637,7 @@ Partial Public Class ComHostCommander
     ' This query is deferred as well. GetScoringGroupModel runs for each group only when the
     ' server call enumerates the models.
     Dim models = From sg In scoringGroups Select sg.GetScoringGroupModel
-    Return ExecuteAsync(Function() _bm3.PutScoringGroupsAsync(models, chunkSize)).Result
+    Return ExecuteAsync(Function() _bm3.PutMultipleScoringGroupsAsync(New BellaLin.Bridgemate3.Infrastructure.Models.ScoringGroupListModel(models), chunkSize)).Result
 
   End Function
 
@@ -685,12 +685,12 @@ Partial Public Class ComHostCommander
       .SectionLetterId = bt.SectionLetterId,
       .TableNumberId = bt.TableNumberId
     }
-    Return ExecuteAsync(Function() _bm3.PutBridgeTablesAsync(models, chunkSize)).Result
+    Return ExecuteAsync(Function() _bm3.PutMultipleBridgeTablesAsync(New BellaLin.Bridgemate3.Infrastructure.Models.BridgeTableListModel(models), chunkSize)).Result
 
   End Function
 
   ''' <summary>
-  ''' Both defaults are passed to the server unchanged.
+  ''' Both defaults leave their filter out: an empty section letter and table number 0 ask for all tables.
   ''' </summary>
   Public Function GetBridgeTable(Optional ByVal SectionLetterID As String = "", Optional ByVal TableNumberID As Integer = 0) _
     As ComBridgeTable()
@@ -700,7 +700,7 @@ Partial Public Class ComHostCommander
                                            "TableNumberID", TableNumberID)
 
     DebugLogger.Debug(LogEntry)
-    Dim result = GetAsync(Function() _bm3.GetBridgeTablesAsync(SectionLetterID, TableNumberID)).Result
+    Dim result = GetAsync(Function() _bm3.GetBridgeTablesAsync(SectionLetterID, CatchNull(Of Integer)(TableNumberID))).Result
     Return (From model In result
             Select New ComBridgeTable(model)).ToArray()
 

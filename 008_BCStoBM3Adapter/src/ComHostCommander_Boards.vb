@@ -13,23 +13,23 @@ Partial Public Class ComHostCommander
         ' chunkSize is logged and passed through unchanged; this class gives 0 no meaning of its
         ' own.
         DebugLogger.Debug($"{NameOf(PutTeam)}({NameOf(teams)}.Count:={teams.Length}, {NameOf(chunkSize)}:={chunkSize})")
-        ' The Select is deferred: TeamModel objects are built only when PutTeamList enumerates the
-        ' query, and built again on each further enumeration.
+        ' The Select is deferred: TeamModel objects are built only when the TeamListModel is filled
+        ' from the query, and built again on each further enumeration.
         Dim teamModels = teams.Select(Function(team) New TeamModel With {.TeamId = team.TeamID, .TeamName = team.TeamName, .CountryCode = team.CountryCode})
         ' Result blocks the COM caller until the task finishes, and a fault surfaces wrapped in an
         ' AggregateException rather than as the inner exception.
-        Return Me.ExecuteAsync(Function() Me.MyComClient.PutTeamList(teamModels, chunkSize)).Result
+        Return Me.ExecuteAsync(Function() _bm3.PutMultipleTeamsAsync(New TeamListModel(teamModels), chunkSize)).Result
     End Function
 
     Public Function GetTeam(Optional TeamID As Integer = 0) As ComTeam()
         DebugLogger.Debug($"{NameOf(GetTeam)}({NameOf(TeamID)}:={TeamID})")
-        Dim response = Me.GetAsync(Function() Me.MyComClient.GetTeamList(TeamID)).Result
+        Dim response = Me.GetAsync(Function() _bm3.GetTeamAsync(CatchNull(Of Integer)(TeamID))).Result
         Return response.Select(Function(team) New ComTeam(team)).ToArray()
     End Function
 
     Public Function DeleteTeam(Optional TeamID As Integer = 0) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(DeleteTeam)}({NameOf(TeamID)}:={TeamID})")
-        Return Me.ExecuteAsync(Function() Me.MyComClient.DeleteTeam(TeamID)).Result
+        Return Me.ExecuteAsync(Function() _bm3.DeleteTeamAsync(CatchNull(Of Integer)(TeamID))).Result
     End Function
 
 #End Region
@@ -39,18 +39,18 @@ Partial Public Class ComHostCommander
     Public Function PutTeamMember(ByRef teamMembers() As ComTeamMember, Optional chunkSize As Integer = 0) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(PutTeamMember)}({NameOf(teamMembers)}.Count:={teamMembers.Length}, {NameOf(chunkSize)}:={chunkSize})")
         Dim teamMemberModels = teamMembers.Select(Function(tm) New TeamMemberModel With {.TeamId = tm.TeamID, .PlayerId = tm.PlayerID, .FirstName = tm.FirstName, .LastName = tm.LastName, .CountryCode = tm.CountryCode, .Captain = tm.Captain})
-        Return Me.ExecuteAsync(Function() Me.MyComClient.PutTeamMemberList(teamMemberModels, chunkSize)).Result
+        Return Me.ExecuteAsync(Function() _bm3.PutMultipleTeamMembersAsync(New TeamMemberListModel(teamMemberModels), chunkSize)).Result
     End Function
 
     Public Function GetTeamMember(Optional TeamID As Integer = 0) As ComTeamMember()
         DebugLogger.Debug($"{NameOf(GetTeamMember)}({NameOf(TeamID)}:={TeamID})")
-        Dim response = Me.GetAsync(Function() Me.MyComClient.GetTeamMemberList(TeamID)).Result
+        Dim response = Me.GetAsync(Function() _bm3.GetTeamMemberAsync(CatchNull(Of Integer)(TeamID))).Result
         Return response.Select(Function(member) New ComTeamMember(member)).ToArray()
     End Function
 
     Public Function DeleteTeamMembers(Optional TeamID As Integer = 0) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(DeleteTeamMembers)}({NameOf(TeamID)}:={TeamID})")
-        Return Me.ExecuteAsync(Function() Me.MyComClient.DeleteTeamMember(TeamID)).Result
+        Return Me.ExecuteAsync(Function() _bm3.DeleteTeamMembersAsync(CatchNull(Of Integer)(TeamID))).Result
     End Function
 
 #End Region
@@ -60,13 +60,13 @@ Partial Public Class ComHostCommander
     Public Function PutBoard(ByRef boards() As ComBoardResponse, Optional chunkSize As Integer = 0) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(PutBoard)}({NameOf(boards)}.Count:={boards.Length}, {NameOf(chunkSize)}:={chunkSize})")
         Dim boardModels = boards.Select(Function(brd) New BoardModel(brd.SectionLetterID, brd.TableNumberID, brd.RoundID, brd.BoardIDs))
-        Return Me.ExecuteAsync(Function() Me.MyComClient.PutBoardList(boardModels, chunkSize)).Result
+        Return Me.ExecuteAsync(Function() _bm3.PutMultipleBoardsAsync(New BoardListModel(boardModels), chunkSize)).Result
     End Function
 
     Public Function GetBoard(Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0, Optional RoundID As Integer = 0) As ComBoardResponse
         ' The quotes around the section letter keep an empty string visible in the log.
         DebugLogger.Debug($"{NameOf(GetBoard)}({NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID}, {NameOf(RoundID)}:={RoundID})")
-        Dim response = Me.GetAsync(Function() Me.MyComClient.GetBoardList(SectionLetterID, TableNumberID, RoundID)).Result
+        Dim response = Me.GetAsync(Function() _bm3.GetBoardsAsync(SectionLetterID, CatchNull(Of Integer)(TableNumberID), CatchNull(Of Integer)(RoundID))).Result
         ' An empty response still returns a non-null object, with every field left at its default.
         Dim returnBoard = New ComBoardResponse()
         If response.Any() Then
@@ -84,7 +84,7 @@ Partial Public Class ComHostCommander
 
     Public Function DeleteBoard(Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0, Optional RoundID As Integer = 0, Optional BoardID As Integer = 0, Optional SubSequentFlag As Boolean = False) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(DeleteBoard)}({NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID}, {NameOf(RoundID)}:={RoundID}, {NameOf(BoardID)}:={BoardID}, {NameOf(SubSequentFlag)}:={SubSequentFlag})")
-        Return Me.ExecuteAsync(Function() Me.MyComClient.DeleteBoardList(SectionLetterID, TableNumberID, RoundID, BoardID, SubSequentFlag)).Result
+        Return Me.ExecuteAsync(Function() _bm3.DeleteBoard(SectionLetterID, CatchNull(Of Integer)(TableNumberID), CatchNull(Of Integer)(RoundID), SubSequentFlag, CatchNull(Of Integer)(BoardID))).Result
     End Function
 
 #End Region
@@ -94,31 +94,31 @@ Partial Public Class ComHostCommander
     Public Function PutMovement(ByRef movements() As ComMovement2, Optional chunkSize As Integer = 0) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(PutMovement)}({NameOf(movements)}.Count:={movements.Length}, {NameOf(chunkSize)}:={chunkSize})")
         Dim movementModels = movements.Select(AddressOf ComCommunicator2.ConvertMovement)
-        Return Me.ExecuteAsync(Function() Me.MyComClient.PutMovementList(movementModels, chunkSize)).Result
+        Return Me.ExecuteAsync(Function() _bm3.PutMultipleMovementsAsync(New MovementListModel(movementModels), chunkSize)).Result
     End Function
 
     Public Function GetMovement(Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0, Optional RoundID As Integer = 0) As ComMovement2()
         DebugLogger.Debug($"{NameOf(GetMovement)}({NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID}, {NameOf(RoundID)}:={RoundID})")
-        Dim response = Me.GetAsync(Function() Me.MyComClient.GetMovementList(SectionLetterID, TableNumberID, RoundID)).Result
+        Dim response = Me.GetAsync(Function() _bm3.GetMovementsAsync(SectionLetterID, CatchNull(Of Integer)(TableNumberID), CatchNull(Of Integer)(RoundID))).Result
         ' Each movement gets a new empty integer list, and nothing from the response fills it
         ' here.
         Return response.Select(Function(mov) New ComMovement2(mov, New List(Of Integer))).ToArray()
     End Function
 
     ''' <summary>
-    ''' This sends exactly the same DeleteMovementList call as DeleteMovement, with 0 fixed in the
-    ''' fourth argument, so the two methods cannot diverge unless edited separately.
+    ''' This sends exactly the same DeleteMovementAsync call as DeleteMovement, so the two methods
+    ''' cannot diverge unless edited separately.
     ''' </summary>
     Public Function DeleteRound(RoundID As Integer, Optional SubsequentDelete As Boolean = True, Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(DeleteRound)}({NameOf(RoundID)}:={RoundID}, {NameOf(SubsequentDelete)}:={SubsequentDelete}, {NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID})")
         ' SubsequentDelete defaults to True here, whereas DeleteBoard's SubSequentFlag defaults to
         ' False.
-        Return Me.ExecuteAsync(Function() Me.MyComClient.DeleteMovementList(SectionLetterID, TableNumberID, RoundID, 0, SubsequentDelete)).Result
+        Return Me.ExecuteAsync(Function() _bm3.DeleteMovementAsync(SectionLetterID, CatchNull(Of Integer)(TableNumberID), RoundID, SubsequentDelete)).Result
     End Function
 
     Public Function DeleteMovement(RoundID As Integer, Optional SubsequentDelete As Boolean = True, Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(DeleteMovement)}({NameOf(RoundID)}:={RoundID}, {NameOf(SubsequentDelete)}:={SubsequentDelete}, {NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID})")
-        Return Me.ExecuteAsync(Function() Me.MyComClient.DeleteMovementList(SectionLetterID, TableNumberID, RoundID, 0, SubsequentDelete)).Result
+        Return Me.ExecuteAsync(Function() _bm3.DeleteMovementAsync(SectionLetterID, CatchNull(Of Integer)(TableNumberID), RoundID, SubsequentDelete)).Result
     End Function
 
 #End Region
@@ -128,12 +128,12 @@ Partial Public Class ComHostCommander
     Public Function PutBoardResult(ByRef boardResults() As ComGetBoardResultResponse, Optional chunkSize As Integer = 0) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(PutBoardResult)}({NameOf(boardResults)}.Count:={boardResults.Length}, {NameOf(chunkSize)}:={chunkSize})")
         Dim boardResultModels = boardResults.Select(AddressOf ComCommunicator2.ConvertBoardResult)
-        Return Me.ExecuteAsync(Function() Me.MyComClient.PutBoardResultList(boardResultModels, chunkSize)).Result
+        Return Me.ExecuteAsync(Function() _bm3.PutMultipleBoardResultsAsync(New BoardResultListModel(boardResultModels), chunkSize)).Result
     End Function
 
     Public Function GetBoardResult(Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0, Optional RoundID As Integer = 0, Optional BoardID As Integer = 0) As ComGetBoardResultResponse()
         DebugLogger.Debug($"{NameOf(GetBoardResult)}({NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID}, {NameOf(RoundID)}:={RoundID}, {NameOf(BoardID)}:={BoardID})")
-        Dim response = Me.GetAsync(Function() Me.MyComClient.GetBoardResultList(SectionLetterID, TableNumberID, RoundID, BoardID)).Result
+        Dim response = Me.GetAsync(Function() _bm3.GetBoardResultsAsync(SectionLetterID, CatchNull(Of Integer)(TableNumberID), CatchNull(Of Integer)(RoundID), CatchNull(Of Integer)(BoardID))).Result
         Return response.Select(AddressOf ComCommunicator2.ConvertBoardResultResponse).ToArray()
     End Function
 
@@ -143,7 +143,7 @@ Partial Public Class ComHostCommander
     ''' </summary>
     Public Function DeleteBoardResult(Subsequent As Boolean, Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0, Optional RoundID As Integer = 0, Optional BoardID As Integer = 0) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(DeleteBoardResult)}({NameOf(Subsequent)}:={Subsequent}, {NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID}, {NameOf(RoundID)}:={RoundID}, {NameOf(BoardID)}:={BoardID})")
-        Return Me.ExecuteAsync(Function() Me.MyComClient.DeleteBoardResultList(SectionLetterID, TableNumberID, RoundID, BoardID, Subsequent)).Result
+        Return Me.ExecuteAsync(Function() _bm3.DeleteBoardResultAsync(SectionLetterID, CatchNull(Of Integer)(TableNumberID), CatchNull(Of Integer)(RoundID), CatchNull(Of Integer)(BoardID), Subsequent)).Result
     End Function
 
 #End Region
@@ -152,7 +152,7 @@ Partial Public Class ComHostCommander
 
     Public Function GetBoardScore(Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0, Optional RoundID As Integer = 0, Optional BoardID As Integer = 0) As ComGetBoardScoreResponse()
         DebugLogger.Debug($"{NameOf(GetBoardScore)}({NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID}, {NameOf(RoundID)}:={RoundID}, {NameOf(BoardID)}:={BoardID})")
-        Dim response = Me.GetAsync(Function() Me.MyComClient.GetBoardScoreList(SectionLetterID, TableNumberID, RoundID, BoardID)).Result
+        Dim response = Me.GetAsync(Function() _bm3.GetBoardScoresAsync(SectionLetterID, CatchNull(Of Integer)(TableNumberID), CatchNull(Of Integer)(RoundID), CatchNull(Of Integer)(BoardID))).Result
         ' Scores are copied field by field, so a field added to the model is not returned to COM
         ' callers until it is mapped here.
         Return response.Select(Function(score) New ComGetBoardScoreResponse() With {.SectionLetterId = score.SectionLetterId, .TableNumberId = score.TableNumberId, .RoundId = score.RoundId, .BoardId = score.BoardId, .ScoringSide = score.ScoringSide, .PairSwitch = score.PairSwitch, .ScoreValue = score.ScoreValue, .Complete = score.Complete}).ToArray()
@@ -167,12 +167,12 @@ Partial Public Class ComHostCommander
         ' Unlike the other Put methods, the models are built into a list here, before the server
         ' call starts.
         Dim participationModels = participations.Select(AddressOf ComCommunicator2.ConvertParticipation).ToList()
-        Return Me.ExecuteAsync(Function() Me.MyComClient.PutParticipationList(participationModels, chunkSize)).Result
+        Return Me.ExecuteAsync(Function() _bm3.PutMultipleParticipationsAsync(New ParticipationsListModel(participationModels), chunkSize)).Result
     End Function
 
     Public Function GetParticipation(Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0, Optional RoundID As Integer = 0) As ComGetParticipationResponse()
         DebugLogger.Debug($"{NameOf(GetParticipation)}({NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID}, {NameOf(RoundID)}:={RoundID})")
-        Dim response = Me.GetAsync(Function() Me.MyComClient.GetParticipationList(SectionLetterID, TableNumberID, RoundID)).Result
+        Dim response = Me.GetAsync(Function() _bm3.GetParticipationsAsync(SectionLetterID, CatchNull(Of Integer)(TableNumberID), CatchNull(Of Integer)(RoundID))).Result
         Return response.Select(AddressOf ComCommunicator2.ConvertParticipationResponse).ToArray()
     End Function
 
@@ -183,7 +183,7 @@ Partial Public Class ComHostCommander
     ''' </summary>
     Public Function DeleteParticipation(DeleteSubsequent As Boolean, Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0, Optional RoundID As Integer = 0, Optional Position As Enums.ComDirection = Enums.ComDirection.NotSetOrDefault, Optional Moment As Enums.ComMoment = Enums.ComMoment.NotSet, Optional PlayerNumber As String = "") As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(DeleteParticipation)}({NameOf(DeleteSubsequent)}:={DeleteSubsequent}, {NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID}, {NameOf(RoundID)}:={RoundID}, {NameOf(Position)}:={Position}, {NameOf(Moment)}:={Moment}, {NameOf(PlayerNumber)}:='{PlayerNumber}')")
-        Return Me.ExecuteAsync(Function() Me.MyComClient.DeleteParticipationList(SectionLetterID, TableNumberID, RoundID, Position, Moment, PlayerNumber, DeleteSubsequent)).Result
+        Return Me.ExecuteAsync(Function() _bm3.DeleteParticipationAsync(SectionLetterID, CatchNull(Of Integer)(TableNumberID), CatchNull(Of Integer)(RoundID), Position.ToNullable(), DeleteSubsequent, Moment.ToNullable(), PlayerNumber)).Result
     End Function
 
     ''' <summary>
@@ -192,7 +192,7 @@ Partial Public Class ComHostCommander
     ''' </summary>
     Public Function DeleteParticipation(deleteSubsequent As Boolean, playerNumber As String, Optional roundID As Integer = 0) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(DeleteParticipation)}({NameOf(deleteSubsequent)}:={deleteSubsequent}, {NameOf(playerNumber)}:='{playerNumber}', {NameOf(roundID)}:={roundID})")
-        Return Me.ExecuteAsync(Function() Me.MyComClient.DeleteParticipationListByPlayerNumber(playerNumber, deleteSubsequent, roundID)).Result
+        Return Me.ExecuteAsync(Function() _bm3.DeleteParticipationAsync(Nothing, Nothing, CatchNull(Of Integer)(roundID), Nothing, deleteSubsequent, Nothing, playerNumber)).Result
     End Function
 
 #End Region
@@ -203,7 +203,7 @@ Partial Public Class ComHostCommander
         DebugLogger.Debug($"{NameOf(PollNewEventData)}({NameOf(FirstID)}:={FirstID})")
         ' Items are converted one at a time, and the returned array keeps the order of the server
         ' response.
-        Dim response = Me.GetAsync(Function() Me.MyComClient.GetEventQueItemsAsync(FirstID)).Result
+        Dim response = Me.GetAsync(Function() _bm3.PollNewEventDataAsync(CatchNull(Of Integer)(FirstID))).Result
         Return response.Select(Function(item) ComCommunicator2.ConvertEventQueItem(item)).ToArray()
     End Function
 
@@ -212,7 +212,7 @@ Partial Public Class ComHostCommander
     ''' </summary>
     Public Function AckEventData(LastAckedID As Integer) As Enums.ComCommunicationResult
         DebugLogger.Debug($"{NameOf(AckEventData)}({NameOf(LastAckedID)}:={LastAckedID})")
-        Return Me.ExecuteAsync(Function() Me.MyComClient.AckEventQueueItemsAsync(LastAckedID)).Result
+        Return Me.ExecuteAsync(Function() _bm3.AckNewEventDataAsync(LastAckedID)).Result
     End Function
 #End Region
 

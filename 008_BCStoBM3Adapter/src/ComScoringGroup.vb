@@ -25,6 +25,13 @@ Public Class ComScoringGroup
         End If
     End Sub
 
+    ''' <summary>
+    ''' The model PutScoringGoup sends for this group.
+    ''' </summary>
+    Friend Function GetScoringGroupModel() As ScoringGroupModel
+        Return New ScoringGroupModel(ID, ComCommunicator2.ConvertScoringroupMethod(ScoringMethod))
+    End Function
+
     Public Property ID As Integer
         Get
             Return _id

@@ -5,7 +5,6 @@ Imports System.Runtime.InteropServices
 ''' Wraps a SectionModel for COM clients. Every setter writes straight into the wrapped model, so
 ''' changes show up for any code holding GetModel().
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass(ComSection2.ClassId, ComSection2.InterfaceId, ComSection2.EventsId)>
 <ComVisible(True)>
 Public Class ComSection2

@@ -4,7 +4,6 @@ Imports System.Runtime.InteropServices
 ''' <summary>
 ''' Read-only snapshot of server details. All values are fixed in the constructor.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass(ComServerInfoResponse2.ClassId, ComServerInfoResponse2.InterfaceId, ComServerInfoResponse2.EventsId)>
 <ComVisible(True)>
 Public Class ComServerInfoResponse2

@@ -3,7 +3,6 @@ Imports System.Runtime.InteropServices
 ''' <summary>
 ''' Holds registration outcome values. None of the setters validate their input.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass(ComServerRegistrationInfo.ClassId, ComServerRegistrationInfo.InterfaceId, ComServerRegistrationInfo.EventsId)>
 Public Class ComServerRegistrationInfo
     '
@@ -16,11 +15,20 @@ Public Class ComServerRegistrationInfo
     Private _lastMessage As String
 
     ''' <summary>
-    ''' This is the only constructor, and it throws NotSupportedException, so calling New always
-    ''' fails.
+    ''' COM callers cannot create this class: this constructor throws NotSupportedException.
     ''' </summary>
     Public Sub New()
         Throw New NotSupportedException
+    End Sub
+
+    ''' <summary>
+    ''' The values the server reports on a registration inquiry.
+    ''' </summary>
+    Friend Sub New(registrationResult As Byte, clubId As String, clubName As String, lastMessage As String)
+        _registrationResult = registrationResult
+        _clubId = clubId
+        _clubName = clubName
+        _lastMessage = lastMessage
     End Sub
 
     ''' <summary>

@@ -4,7 +4,6 @@ Imports System.Runtime.InteropServices
 ''' <summary>
 ''' Wraps a TDCallModel. Setters write directly into the model that was passed in.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass(ComTDCall.ClassId, ComTDCall.InterfaceId, ComTDCall.EventsId)>
 Public Class ComTDCall
     '

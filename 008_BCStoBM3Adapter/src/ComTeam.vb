@@ -4,7 +4,6 @@ Imports System.Runtime.InteropServices
 ''' <summary>
 ''' Wraps a TeamModel. Setters write directly into the model that was passed in, with no validation.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass(ComTeam.ClassId, ComTeam.InterfaceId, ComTeam.EventsId)>
 Public Class ComTeam
     '

@@ -5,7 +5,6 @@ Imports System.Runtime.InteropServices
 ''' Wraps a TeamMemberModel. Setters write directly into the model that was passed in, with no
 ''' validation.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass(ComTeamMember.ClassId, ComTeamMember.InterfaceId, ComTeamMember.EventsId)>
 Public Class ComTeamMember
     '

@@ -3,6 +3,7 @@ Public Module EnumExtensions
     ''' <summary>
     ''' Unspecified and any value not listed both map to Nothing.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ToNullable(triState As Enums.TriBooleanState) As Boolean?
         Select Case triState
             Case Enums.TriBooleanState.Unspecified
@@ -20,6 +21,7 @@ Public Module EnumExtensions
     ''' Nothing maps to Unspecified. For the three named states, a round trip with ToNullable
     ''' returns the same value.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ToTriState(value As Boolean?) As Enums.TriBooleanState
         If Not value.HasValue Then
             Return Enums.TriBooleanState.Unspecified
@@ -37,15 +39,17 @@ Public Module EnumExtensions
     ''' Only NotSet becomes Nothing. Every other value passes through unchanged, including values
     ''' with no name in the enum.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ToNullable(direction As Enums.ComDirection) As Enums.ComDirection?
         Select Case direction
-            Case Enums.ComDirection.NotSet
+            Case Enums.ComDirection.NotSetOrDefault
                 Return Nothing
             Case Else
                 Return direction
         End Select
     End Function
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ToNullable(moment As Enums.ComMoment) As Enums.ComMoment?
         Select Case moment
             Case Enums.ComMoment.NotSet
@@ -59,6 +63,7 @@ Public Module EnumExtensions
     ''' Zero means "no value", so 0 becomes Nothing and 5 stays 5. A genuine zero cannot be
     ''' represented.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ToNullable(ByVal value As Byte) As Byte?
         If value = 0 Then
             Return Nothing
@@ -71,6 +76,7 @@ Public Module EnumExtensions
     ''' NotSet and any unlisted value give NotSet. Applying this twice returns the input for
     ''' NorthSouth and EastWest.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function Opposite(value As Enums.ComPairDirection) As Enums.ComPairDirection
 
         If value = Enums.ComPairDirection.NorthSouth Then
@@ -88,6 +94,7 @@ Public Module EnumExtensions
     ''' <summary>
     ''' Any value other than the two sides gives NotSetOrDefault.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function Opposite(value As Enums.ComScoringSide) As Enums.ComScoringSide
 
         If value = Enums.ComScoringSide.NorthSouth Then

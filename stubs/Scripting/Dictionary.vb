@@ -1,0 +1,56 @@
+' Stand-in for Scripting.Dictionary, the COM dictionary of the Windows scripting runtime that the host
+' creates, fills and passes to the adapter and gets back from it: keys and items are any value, the order
+' is the insertion order, For Each runs over the keys, and the default Item property reads (Nothing for a
+' missing key) or adds/overwrites.
+Namespace Scripting
+    Public Class Dictionary
+        Implements IEnumerable
+
+        Private ReadOnly _items As New Generic.OrderedDictionary(Of Object, Object)
+
+        Default Public Property Item(key As Object) As Object
+            Get
+                Dim value As Object = Nothing
+                _items.TryGetValue(key, value)
+                Return value
+            End Get
+            Set(value As Object)
+                _items(key) = value
+            End Set
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return _items.Count
+            End Get
+        End Property
+
+        Public Sub Add(key As Object, item As Object)
+            _items.Add(key, item)
+        End Sub
+
+        Public Function Exists(key As Object) As Boolean
+            Return _items.ContainsKey(key)
+        End Function
+
+        Public Function Keys() As Object()
+            Return _items.Keys.ToArray()
+        End Function
+
+        Public Function Items() As Object()
+            Return _items.Values.ToArray()
+        End Function
+
+        Public Sub Remove(key As Object)
+            If Not _items.Remove(key) Then Throw New KeyNotFoundException($"Key '{key}' not found.")
+        End Sub
+
+        Public Sub RemoveAll()
+            _items.Clear()
+        End Sub
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return Keys().GetEnumerator()
+        End Function
+    End Class
+End Namespace
