@@ -109,7 +109,7 @@ Public Class ComUpdateChecker
         If Not String.IsNullOrEmpty(path) Then
             ' Opens the file with its associated program. Nothing happens if no download path is
             ' known.
-            System.Diagnostics.Process.Start(path)
+            System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo(path) With {.UseShellExecute = True})
         End If
     End Sub
 

@@ -1,0 +1,105 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Http
+Imports System.Net.Sockets
+Imports BackgroundUpdater.Models
+Imports BackgroundUpdater.Services
+Imports BCStoBM3Adapter
+
+Namespace Updater008
+
+    ' Starts the built web stand-in (stubs/WebStandIn) on a free port, serving a temp folder under /updates/.
+    Public Class UpdateServerFixture
+        Implements IDisposable
+
+        Public ReadOnly Folder As String = Directory.CreateTempSubdirectory("upd008srv").FullName
+        Public ReadOnly BaseUrl As String
+        Private ReadOnly _server As Process
+
+        Public Sub New()
+            Dim outDir = New DirectoryInfo(Path.TrimEndingDirectorySeparator(AppContext.BaseDirectory)) ' tests/BellaLin.VB.Tests/bin/<config>/<tfm>
+            Dim dll = Path.Combine(outDir.Parent.Parent.Parent.Parent.Parent.FullName, "stubs", "WebStandIn", "bin", outDir.Parent.Name, outDir.Name, "WebStandIn.dll")
+            Dim listener = New TcpListener(IPAddress.Loopback, 0)
+            listener.Start()
+            Dim port = CType(listener.LocalEndpoint, IPEndPoint).Port
+            listener.Stop()
+            BaseUrl = $"http://127.0.0.1:{port}/updates"
+            Dim start = New ProcessStartInfo("dotnet", {dll, "--port", port.ToString(), "--files", Folder})
+            start.Environment("Logging__LogLevel__Default") = "Warning"
+            _server = Process.Start(start)
+            Using client As New HttpClient()
+                For i = 1 To 100
+                    Try
+                        client.GetAsync(BaseUrl & "/").Wait()
+                        Return
+                    Catch
+                        Threading.Thread.Sleep(200)
+                    End Try
+                Next
+            End Using
+            Dispose()
+            Throw New TimeoutException("The web stand-in did not answer: " & dll)
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            _server.Kill(True)
+            _server.Dispose()
+            Directory.Delete(Folder, True)
+        End Sub
+    End Class
+
+    Public Class ComUpdateCheckerTests
+        Implements IClassFixture(Of UpdateServerFixture), IDisposable
+
+        Private ReadOnly _fx As UpdateServerFixture
+        Private ReadOnly _staging As String = Path.Combine(Path.GetTempPath(), "upd008stg" & Guid.NewGuid().ToString("N"))
+        Private ReadOnly _id As String = "App" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Private ReadOnly _checker As New ComUpdateChecker()
+        Private ReadOnly _completed As New TaskCompletionSource(Of String)()
+
+        Public Sub New(fx As UpdateServerFixture)
+            _fx = fx
+            AddHandler _checker.OnUpdateCheckCompleted, Sub(status, latest, required) _completed.TrySetResult($"{status} {latest} {required}")
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            If Directory.Exists(_staging) Then Directory.Delete(_staging, True)
+        End Sub
+
+        ' Publishes "{id}_2.0.0.0.exe" with its manifest, then runs the host's check from the given version.
+        Private Async Function Check(current As String, Optional publish As Boolean = True) As Task(Of String)
+            If publish Then
+                Dim installer = Path.Combine(_fx.Folder, _id & "_2.0.0.0.exe")
+                File.WriteAllBytes(installer, System.Security.Cryptography.RandomNumberGenerator.GetBytes(300_000))
+                ManifestPublisher.Publish(installer, New Version(2, 0, 0, 0), New UpdateConfiguration With {.ServerBaseUrl = _fx.BaseUrl, .AppIdentifier = _id}, "", "notes", True)
+            End If
+            _checker.Configure(_fx.BaseUrl, _id, current, _staging)
+            _checker.BeginCheckForUpdate()
+            Return Await _completed.Task.WaitAsync(TimeSpan.FromSeconds(20))
+        End Function
+
+        <Fact>
+        Public Async Function FindsAndDownloadsAnUpdate() As Task
+            Dim full As New TaskCompletionSource()
+            AddHandler _checker.OnDownloadProgress, Sub(percent) If percent = 100 Then full.TrySetResult()
+            Assert.Equal("Downloaded 2.0.0.0 True", Await Check("1.0.0.0"))
+            Await full.Task.WaitAsync(TimeSpan.FromSeconds(20)) ' progress is posted to the thread pool and may come after completion
+            Dim staged = Path.Combine(_staging, _id & "_2.0.0.0.exe")
+            Assert.Equal({"Downloaded", staged, "2.0.0.0", "notes", "True", ""},
+                         {_checker.GetLastStatus(), _checker.GetDownloadedFilePath(), _checker.GetLatestVersion(), _checker.GetReleaseNotes(), _checker.GetIsRequired().ToString(), _checker.GetLastError()})
+            Assert.Equal(File.ReadAllBytes(Path.Combine(_fx.Folder, _id & "_2.0.0.0.exe")), File.ReadAllBytes(staged))
+        End Function
+
+        <Theory>
+        <InlineData(True, "NoUpdateAvailable 2.0.0.0 False", "")>
+        <InlineData(False, "Error  False", "Failed to fetch manifest.")> ' nothing published: the stand-in answers 404
+        Public Async Function FindsNoUpdateOrReportsTheFailure(publish As Boolean, completed As String, lastError As String) As Task
+            Assert.Equal(completed, Await Check("2.0.0.0", publish))
+            Assert.Equal(completed.Split(" "c)(0), _checker.GetLastStatus())
+            Assert.Equal("", _checker.GetDownloadedFilePath())
+            Assert.Equal(lastError, _checker.GetLastError())
+            Assert.False(Directory.Exists(_staging))
+        End Function
+    End Class
+
+End Namespace
