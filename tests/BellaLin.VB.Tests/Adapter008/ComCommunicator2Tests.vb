@@ -96,7 +96,7 @@ Namespace Adapter008
                 c.BM3.PutMovementAsync("M", 1, round, B3I_Moment.NotSet, 1, round + 1, Nothing, Nothing, Nothing, Nothing, 0, 0, "", 0, 0).Wait()
                 c.BM3.PutBoardAsync("M", 1, round, New List(Of Integer) From {2 * round - 1, 2 * round}).Wait()
             Next
-            Dim movements = c.GetMovements("M")
+            Dim movements = c.GetMovements("M").OrderBy(Function(m) m.RoundNumber).ToArray() ' the stand-in answers in store order
             Assert.Equal({1, 2}, movements.Select(Function(m) m.RoundNumber))
             Assert.Equal({1, 2}, movements(0).GetBoardNumbers())
             Dim second = c.GetMovement("M", 1, 2)
