@@ -51,9 +51,10 @@ sealed partial class Device
 
     (byte, byte[]) Reply(byte cmd, string kind, Func<object[], bool> match) => Reply(cmd, kind, _db[kind].Values.Where(match));
 
+    /// <summary>Writes the records in key order, as the device answers from its tables.</summary>
     (byte, byte[]) Reply(byte cmd, string kind, IEnumerable<object[]> records)
     {
-        var list = records.ToList();
+        var list = Kinds[kind].Key.Aggregate(records.OrderBy(_ => 0), (o, i) => o.ThenBy(rec => rec[i])).ToList();
         var w = new Out();
         if (cmd == 0x33) w.B(list.Count);
         else if (LittleEndianCount.Contains(cmd)) w.HLe(list.Count);

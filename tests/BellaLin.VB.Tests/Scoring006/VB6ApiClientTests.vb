@@ -7,11 +7,13 @@ Imports CommunicatorTypes
 
 Namespace Scoring006
 
-    ' Starts the built web stand-in (stubs/WebStandIn, built through this project's reference) on a free port.
+    ' Starts the built web stand-in (stubs/WebStandIn, built through this project's reference) on a free port,
+    ' serving a temp folder under /updates/.
     Public Class WebStandInFixture
         Implements IDisposable
 
         Public ReadOnly Endpoint As String
+        Public ReadOnly Folder As String = Directory.CreateTempSubdirectory("webstandin").FullName
         Private ReadOnly _server As Process
 
         Public Sub New()
@@ -22,7 +24,7 @@ Namespace Scoring006
             Dim port = CType(listener.LocalEndpoint, IPEndPoint).Port
             listener.Stop()
             Endpoint = $"http://127.0.0.1:{port}"
-            Dim start = New ProcessStartInfo("dotnet", {dll, "--port", port.ToString()})
+            Dim start = New ProcessStartInfo("dotnet", {dll, "--port", port.ToString(), "--files", Folder})
             start.Environment("Logging__LogLevel__Default") = "Warning"
             _server = Process.Start(start)
             Using client As New HttpClient()
@@ -42,6 +44,7 @@ Namespace Scoring006
         Public Sub Dispose() Implements IDisposable.Dispose
             _server.Kill(True)
             _server.Dispose()
+            Directory.Delete(Folder, True)
         End Sub
     End Class
 

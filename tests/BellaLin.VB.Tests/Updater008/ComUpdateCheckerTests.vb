@@ -1,64 +1,24 @@
 Imports System.IO
-Imports System.Net
-Imports System.Net.Http
-Imports System.Net.Sockets
 Imports BackgroundUpdater.Models
 Imports BackgroundUpdater.Services
 Imports BCStoBM3Adapter
+Imports BellaLin.VB.Tests.Scoring006
 
 Namespace Updater008
 
-    ' Starts the built web stand-in (stubs/WebStandIn) on a free port, serving a temp folder under /updates/.
-    Public Class UpdateServerFixture
-        Implements IDisposable
-
-        Public ReadOnly Folder As String = Directory.CreateTempSubdirectory("upd008srv").FullName
-        Public ReadOnly BaseUrl As String
-        Private ReadOnly _server As Process
-
-        Public Sub New()
-            Dim outDir = New DirectoryInfo(Path.TrimEndingDirectorySeparator(AppContext.BaseDirectory)) ' tests/BellaLin.VB.Tests/bin/<config>/<tfm>
-            Dim dll = Path.Combine(outDir.Parent.Parent.Parent.Parent.Parent.FullName, "stubs", "WebStandIn", "bin", outDir.Parent.Name, outDir.Name, "WebStandIn.dll")
-            Dim listener = New TcpListener(IPAddress.Loopback, 0)
-            listener.Start()
-            Dim port = CType(listener.LocalEndpoint, IPEndPoint).Port
-            listener.Stop()
-            BaseUrl = $"http://127.0.0.1:{port}/updates"
-            Dim start = New ProcessStartInfo("dotnet", {dll, "--port", port.ToString(), "--files", Folder})
-            start.Environment("Logging__LogLevel__Default") = "Warning"
-            _server = Process.Start(start)
-            Using client As New HttpClient()
-                For i = 1 To 100
-                    Try
-                        client.GetAsync(BaseUrl & "/").Wait()
-                        Return
-                    Catch
-                        Threading.Thread.Sleep(200)
-                    End Try
-                Next
-            End Using
-            Dispose()
-            Throw New TimeoutException("The web stand-in did not answer: " & dll)
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _server.Kill(True)
-            _server.Dispose()
-            Directory.Delete(Folder, True)
-        End Sub
-    End Class
-
     Public Class ComUpdateCheckerTests
-        Implements IClassFixture(Of UpdateServerFixture), IDisposable
+        Implements IClassFixture(Of WebStandInFixture), IDisposable
 
-        Private ReadOnly _fx As UpdateServerFixture
+        Private ReadOnly _fx As WebStandInFixture
+        Private ReadOnly _baseUrl As String
         Private ReadOnly _staging As String = Path.Combine(Path.GetTempPath(), "upd008stg" & Guid.NewGuid().ToString("N"))
         Private ReadOnly _id As String = "App" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Private ReadOnly _checker As New ComUpdateChecker()
         Private ReadOnly _completed As New TaskCompletionSource(Of String)()
 
-        Public Sub New(fx As UpdateServerFixture)
+        Public Sub New(fx As WebStandInFixture)
             _fx = fx
+            _baseUrl = fx.Endpoint & "/updates"
             AddHandler _checker.OnUpdateCheckCompleted, Sub(status, latest, required) _completed.TrySetResult($"{status} {latest} {required}")
         End Sub
 
@@ -71,9 +31,9 @@ Namespace Updater008
             If publish Then
                 Dim installer = Path.Combine(_fx.Folder, _id & "_2.0.0.0.exe")
                 File.WriteAllBytes(installer, System.Security.Cryptography.RandomNumberGenerator.GetBytes(300_000))
-                ManifestPublisher.Publish(installer, New Version(2, 0, 0, 0), New UpdateConfiguration With {.ServerBaseUrl = _fx.BaseUrl, .AppIdentifier = _id}, "", "notes", True)
+                ManifestPublisher.Publish(installer, New Version(2, 0, 0, 0), New UpdateConfiguration With {.ServerBaseUrl = _baseUrl, .AppIdentifier = _id}, "", "notes", True)
             End If
-            _checker.Configure(_fx.BaseUrl, _id, current, _staging)
+            _checker.Configure(_baseUrl, _id, current, _staging)
             _checker.BeginCheckForUpdate()
             Return Await _completed.Task.WaitAsync(TimeSpan.FromSeconds(20))
         End Function
