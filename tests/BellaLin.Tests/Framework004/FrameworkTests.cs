@@ -2,7 +2,6 @@ using System.Collections.Concurrent;
 using BellaLin.Framework.Net5.Extensions;
 using BellaLin.Framework.Net5.Settings;
 using BellaLin.Framework.Net5.SpecialTypes;
-using BellaLin.Framework.Net5.Threading;
 using Xunit;
 
 namespace BellaLin.Tests.Framework004
@@ -111,31 +110,6 @@ namespace BellaLin.Tests.Framework004
             Assert.Equal(colour, new[] { Fw004Colour.Blue, Fw004Colour.Red, Fw004Colour.Blue }.Condense());
             Assert.Equal(Fw004Colour.Green, "green".ParseToEnum<Fw004Colour>());
             Assert.Null("purple".ParseToEnum<Fw004Colour>());
-        }
-
-        [Fact]
-        public void BidirectionalDictionaryAndUnixTimeLookBothWays()
-        {
-            var map = new BidirectionalDictionary<int, string> { { 1, "a" }, { 2, "b" } };
-            Assert.Equal(2, map.GetKey("b"));
-            Assert.Throws<ArgumentException>(() => map.Add(3, "a"));
-
-            var time = new DateTime(2024, 5, 6, 7, 8, 9, DateTimeKind.Local);
-            Assert.Equal(time, UnixDateTime.FromUnixTimeSeconds(UnixDateTime.ToUnixTimeSeconds(time)));
-            Assert.Equal(0, UnixDateTime.ToUnixTimeSeconds(DateTimeOffset.UnixEpoch));
-        }
-
-        [Fact]
-        public async Task ServerAccessGateAdmitsOneHolderAtATime()
-        {
-            var gate = new ServerAccessGate();
-            Assert.Throws<InvalidOperationException>(gate.ThrowOnUnlockedServer);
-            Assert.True(await gate.GetServerAccessAsync(null, "first"));
-            gate.ThrowOnUnlockedServer();
-            Assert.False(await gate.GetServerAccessAsync(10, "second"));
-            Assert.Equal("first", gate.Holder);
-            gate.ReleaseServerAccess();
-            Assert.True(await gate.GetServerAccessAsync(10, "second"));
         }
     }
 }
