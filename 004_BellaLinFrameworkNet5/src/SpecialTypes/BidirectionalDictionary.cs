@@ -3,7 +3,7 @@ using System.Collections.Generic;
 namespace BellaLin.Framework.Net5.SpecialTypes
 {
     /// <summary>
-    /// One-to-one map that looks up in both directions.
+    /// One-to-one map: a value can stand under one key only, so Add refuses a value already mapped.
     /// </summary>
     public class BidirectionalDictionary<TKey, TValue> : Dictionary<TKey, TValue>
     {
@@ -14,9 +14,5 @@ namespace BellaLin.Framework.Net5.SpecialTypes
             _reverse.Add(value, key);
             base.Add(key, value);
         }
-
-        public TKey GetKey(TValue value) => _reverse[value];
-
-        public bool TryGetKey(TValue value, out TKey key) => _reverse.TryGetValue(value, out key);
     }
 }

@@ -10,30 +10,14 @@ namespace BellaLin.Framework.Net5.Threading
     public class ServerAccessGate
     {
         private readonly SemaphoreSlim _semaphore = new SemaphoreSlim(1, 1);
-        private readonly int _defaultTimeOutInMs;
-
-        public ServerAccessGate(int defaultTimeOutInMs = 1000)
-        {
-            _defaultTimeOutInMs = defaultTimeOutInMs;
-        }
-
-        /// <summary>
-        /// The caller that holds the gate, or null.
-        /// </summary>
-        public string Holder { get; private set; }
+        private const int DefaultTimeOutInMs = 1000;
 
         /// <summary>
         /// False when the gate stays taken for the time-out.
         /// </summary>
         public async Task<bool> GetServerAccessAsync(int? timeOutInMs, string caller)
         {
-            if (!await _semaphore.WaitAsync(timeOutInMs ?? _defaultTimeOutInMs).ConfigureAwait(false))
-            {
-                return false;
-            }
-
-            Holder = caller;
-            return true;
+            return await _semaphore.WaitAsync(timeOutInMs ?? DefaultTimeOutInMs).ConfigureAwait(false);
         }
 
         public void ThrowOnUnlockedServer()
@@ -46,7 +30,6 @@ namespace BellaLin.Framework.Net5.Threading
 
         public void ReleaseServerAccess()
         {
-            Holder = null;
             _semaphore.Release();
         }
     }

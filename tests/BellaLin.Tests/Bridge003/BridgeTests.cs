@@ -80,6 +80,8 @@ namespace BellaLin.Tests.Bridge003
         [InlineData("1CXXN=", false, 230)]
         [InlineData("4SXN+1", true, 990)]
         [InlineData("3DXN-4", false, -800)]
+        [InlineData("4HN-2", true, -200)]
+        [InlineData("3NTXXN-3", false, -1000)]
         [InlineData("6SN=", false, 980)]
         [InlineData("7NTN=", true, 2220)]
         public void ContractScoresForDeclaringSide(string text, bool vulnerable, int score)

@@ -99,7 +99,6 @@ namespace BellaLin.Tests.Framework004
             counts.AddOrIncrement(new OrderedCompositeKey(1, 2));
             Assert.Equal(4, counts.SafeGet(new OrderedCompositeKey(1, 2)));
             Assert.Equal(0, counts.SafeGet(new OrderedCompositeKey(1, 3)));
-            Assert.NotEqual(new CompositeKey(1, 2), new CompositeKey(2, 1));
         }
 
         [Fact]

@@ -20,10 +20,10 @@ public class BcsContractStakeDescriptor : EnumDescriptor<ContractStake>
 
     protected override void FillDescriptions()
     {
-        // NotSet and V_NoData both give an empty text, so an undoubled contract adds nothing after
+        // NotSet and Normal both give an empty text, so an undoubled contract adds nothing after
         // the level and suit.
         ItemDictionary.AddOrUpdate(ContractStake.NotSet, "");
-        ItemDictionary.AddOrUpdate(ContractStake.NotSet, "");
+        ItemDictionary.AddOrUpdate(ContractStake.Normal, "");
         ItemDictionary.AddOrUpdate(ContractStake.Doubled, "x");
         ItemDictionary.AddOrUpdate(ContractStake.Redoubled, "xx");
     }

@@ -235,7 +235,7 @@ public class Bridgemate2Settings : IBridgemate2Settings, System.ComponentModel.D
 
     /// <summary>
     /// If either argument is null the result is NoScoreRecap. Otherwise recap on with auto on gives
-    /// AutomaticScoreRecap, recap on with auto off gives ManualScoreRecap, and recap off gives
+    /// AutomaticScoreRecap, recap on with auto off gives UseScoreRecap, and recap off gives
     /// NoScoreRecap.
     /// </summary>
     public Bm2ScoreRecapOption SetScoreRecap(bool? useScoreRecap, bool? autoScoreRecap)
