@@ -85,7 +85,7 @@ sealed partial class Device
             case 0x11:
             {
                 var s = Find("session", r.S());
-                return s == null ? Fail(3, "Event not found") : ((byte)0x11, new Out().S((string)s[0]).S((string)s[1]).LLe((long)s[2]).ToArray());
+                return s == null ? Fail(3, "Event not found") : ((byte)0x11, new Out().S((string)s[0]).S((string)s[1]).L((long)s[2]).ToArray());
             }
             case 0x12: return Reply(0x12, "session", _ => true);
             case 0x13:
@@ -218,7 +218,7 @@ sealed partial class Device
                     long[] pairs = (f & 2) != 0 ? [r.I(), r.I()] : [0, 0];
                     long[] nesw = (f & 4) != 0 ? [r.I(), r.I(), r.I(), r.I()] : [0, 0, 0, 0];
                     var teams = (f & 8) != 0 ? Read(r, "iisii") : [0L, 0L, "", 0L, 0L];
-                    return [.. m, pairs[0], pairs[1], nesw[0], nesw[2], nesw[1], nesw[3], .. teams];
+                    return [.. m, .. pairs, .. nesw, .. teams];
                 });
             case 0x45: return Reply(0x45, "movement", Filter(r, "sii", 0, 1, 2).Match);
             case 0x46: return Delete("movement", RoundFilter(r));

@@ -25,7 +25,7 @@ sealed partial class Device
         ["team"] = new("iss", 0),
         ["member"] = new("issssb", 0, 1),
         ["board"] = new("siin", 0, 1, 2),
-        ["movement"] = new("siibiiiiiiiisii", 0, 1, 2),  // ..., pair NS, pair EW, N, S, E, W, team NS, team EW, opponent
+        ["movement"] = new("siibiiiiiiiisii", 0, 1, 2),  // ..., pair NS, pair EW, N, E, S, W, team NS, team EW, opponent
         ["result"] = new("siiibibbbbbbbbb", 0, 1, 2, 3, 4),
         ["participation"] = new("siibbsssss", 0, 1, 2, 3, 4),
         ["timer"] = new("sibiib", 0, 1),

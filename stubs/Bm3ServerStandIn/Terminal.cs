@@ -95,7 +95,7 @@ sealed partial class Device
         // The terminal knows the pairs (or players) from the movement: NS and EW pairs, or N, E, S, W.
         var m = Find("movement", section, table, round);
         long[] seats = m == null ? [0, 0, 0, 0]
-            : (long)m[6] != 0 ? [(long)m[6], (long)m[8], (long)m[7], (long)m[9]]
+            : (long)m[6] != 0 ? [(long)m[6], (long)m[7], (long)m[8], (long)m[9]]
             : [(long)m[4], (long)m[5], 0, 0];
         byte[] bytes = pass
             ? [0, 0, 0x0F]

@@ -89,7 +89,6 @@ sealed class Out
     public Out HLe(long v) { Span<byte> b = stackalloc byte[2]; BinaryPrimitives.WriteInt16LittleEndian(b, (short)v); return Raw(b); }
     public Out I(long v) { Span<byte> b = stackalloc byte[4]; BinaryPrimitives.WriteInt32BigEndian(b, (int)v); return Raw(b); }
     public Out L(long v) { Span<byte> b = stackalloc byte[8]; BinaryPrimitives.WriteInt64BigEndian(b, v); return Raw(b); }
-    public Out LLe(long v) { Span<byte> b = stackalloc byte[8]; BinaryPrimitives.WriteInt64LittleEndian(b, v); return Raw(b); }
     public Out Raw(ReadOnlySpan<byte> bytes) { _m.Write(bytes); return this; }
     public byte[] ToArray() => _m.ToArray();
 

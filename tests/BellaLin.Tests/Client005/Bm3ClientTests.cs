@@ -21,7 +21,7 @@ public class Bm3ClientTests
         public Task<byte[]> ReadBytes() => Task.FromResult(Replies.Count > 0 ? Replies.Dequeue() : []);
     }
 
-    /// <summary>A reply frame; the client reads neither the length's value nor the checksum.</summary>
+    /// <summary>A reply frame, its length counting the checksum as the device writes it; the client does not check the checksum.</summary>
     private static byte[] Frame(byte command, params byte[] payload)
     {
         var frame = new byte[payload.Length + 9];
@@ -66,7 +66,9 @@ public class Bm3ClientTests
             Frame(0x19, [0, 1, .. S8("guid-1"), .. S8("A"), .. S8("Main"), .. I32(2), .. I32(3), 0, 1, 1, 0, .. S8(""), 0]),
             Frame(0x26, [1, 0, .. S8("B"), .. I32(7), 2, .. S8("00:11"), 80, 1, 0, .. I32(0)]),
             Frame(0x00, [.. I32(5), .. I32(42), .. S8("HwVersion:3;Serial:X1"), .. S8("opt")]),
-            Frame(0x01, [0, 2, .. S8("11"), .. S8("EU")]));
+            Frame(0x01, [0, 2, .. S8("11"), .. S8("EU")]),
+            Frame(0x45, [0, 1, .. S8("A"), .. I32(1), .. I32(2), 1, .. I32(0), .. I32(0), .. I32(11), .. I32(22), .. I32(33), .. I32(44), .. I32(0), .. I32(0), .. S8(""), .. I32(0), .. I32(0)]),
+            Frame(0xF2, [.. I32(0), .. I32(1700000000), 1, 50]));
 
         var section = Assert.Single(await bm3.GetSectionsAsync());
         Assert.Equal(("guid-1", "A", "Main", 2, 3), (section.SessionGuid, section.SectionLetterId, section.SectionName, section.ScoringGroupId, section.MovingGroupId));
@@ -78,6 +80,14 @@ public class Bm3ClientTests
         Assert.Equal((42, 5, "X1", "opt"), (info.ServerVersion, info.ProtocolVersion, info.FirmwareProperties["Serial"], info.ServerOptions));
 
         Assert.Equal(["11", "EU"], (await bm3.GetVariablesAsync(["RfChannel", "RfRegion"])).values);
+
+        // Seats come in the order PutMovementRequest writes them: N, E, S, W.
+        var movement = Assert.Single(await bm3.GetMovementsAsync("A", null, null));
+        Assert.Equal((11, 22, 33, 44), (movement.North, movement.East, movement.South, movement.West));
+
+        // The reply's length counts the checksum too, so the 10-byte inquiry reply ends after the progress byte.
+        var update = await bm3.SystemUpdateAsync(BellaLin.Bridgemate3.Client.Requests.SystemUpdateRequest.SystemUpdateAction.Inquiry);
+        Assert.Equal((BellaLin.Bridgemate3.Client.Responses.SystemUpdateResponse.SystemUpdateResult.UpdateAvailable, 50, false), (update.UpdateResult, update.Progress, update.HasError));
     }
 
     [Fact]

@@ -100,9 +100,13 @@ namespace BM3Infrastructure.Services.PacketServices
             }
         }
 
+        /// <summary>
+        /// A reply's length field counts its two checksum bytes too (Bm3TCPService reads length + 1
+        /// bytes after the header, the last being Etx), so the payload is two bytes shorter.
+        /// </summary>
         protected int DecodePayloadLength(IDataInputStream inputStream)
         {
-            return inputStream.ReadBigEndianInt32();
+            return inputStream.ReadBigEndianInt32() - 2;
         }
     }
 }

@@ -26,8 +26,9 @@ public class Bm3TCPService : IBm3Services
 
     private const int HeaderLength = 6;
     /// <summary>
-    /// The whole frame is the payload length plus 7 bytes, so a payload of 10 bytes makes a 17-byte
-    /// frame of which the 6 header bytes are read first.
+    /// The whole frame is the length field plus 7 bytes. The device's length field counts the payload
+    /// and its two checksum bytes, so a payload of 10 bytes (length 12) makes a 19-byte frame of which
+    /// the 6 header bytes are read first.
     /// </summary>
     private const int FrameOverhead = 7;
 

@@ -27,8 +27,9 @@ public class FindEventResponse : DataPayload
   }
 
   /// <summary>
-  /// Fields come in order: guid, name, then an 8-byte date. That date is read as Unix seconds in
-  /// host byte order and converted to local time.
+  /// Fields come in order: guid, name, then an 8-byte date. That date is read as big-endian Unix
+  /// seconds, as PutSessionRequest writes it and GetEventsResponse reads it, and converted to
+  /// local time.
   /// </summary>
   public override void Read(IDataInputStream inputStream)
   {
@@ -36,7 +37,7 @@ public class FindEventResponse : DataPayload
     ev.SessionGuid = inputStream.ReadString8();
     ev.Name = inputStream.ReadString8();
     var millieSecondsBytes = inputStream.ReadBytes(8);
-    ev.EventDate = System.DateTimeOffset.FromUnixTimeSeconds(BitConverter.ToInt64(millieSecondsBytes, 0))
+    ev.EventDate = System.DateTimeOffset.FromUnixTimeSeconds(BM3Infrastructure.Helpers.BigEndian.GetInt64(millieSecondsBytes))
       .LocalDateTime;
   }
 }

@@ -39,8 +39,9 @@ namespace BellaLin.Bridgemate3.Client.Responses
             for (int i = NumberOfMovements; i > 0; i--)
             {
                 // Wire order is section, table, round, a moment byte, two pair numbers, four seat
-                // numbers, two team numbers, then the opponent's section, table and round. The
-                // initializer runs in textual order, so it must stay in this sequence.
+                // numbers (N, E, S, W, as PutMovementRequest writes them), two team numbers, then
+                // the opponent's section, table and round. The initializer runs in textual order,
+                // so it must stay in this sequence.
                 var movement = new MovementModel
                 {
                     SectionLetterId = inputStream.ReadString8(),
@@ -50,8 +51,8 @@ namespace BellaLin.Bridgemate3.Client.Responses
                     PairNorthSouth = ReadInt32(inputStream),
                     PairEastWest = ReadInt32(inputStream),
                     North = ReadInt32(inputStream),
-                    South = ReadInt32(inputStream),
                     East = ReadInt32(inputStream),
+                    South = ReadInt32(inputStream),
                     West = ReadInt32(inputStream),
                     TeamNS = ReadInt32(inputStream),
                     TeamEW = ReadInt32(inputStream),
