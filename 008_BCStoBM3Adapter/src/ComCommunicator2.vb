@@ -509,7 +509,7 @@ Public Class ComCommunicator2
 
     <ComVisible(False)>
     Friend Shared Function ConvertRankToFlag(rank As ComCardRank) As CardFlags
-        ' Unknown ranks map to CardFlags.NotSetOrDefault instead of throwing.
+        ' Unknown ranks map to CardFlags.Void instead of throwing.
         Select Case rank
             Case ComCardRank.Two
                 Return CardFlags.Two

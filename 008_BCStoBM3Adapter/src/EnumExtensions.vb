@@ -36,8 +36,8 @@ Public Module EnumExtensions
     End Function
 
     ''' <summary>
-    ''' Only NotSet becomes Nothing. Every other value passes through unchanged, including values
-    ''' with no name in the enum.
+    ''' Only NotSetOrDefault becomes Nothing. Every other value passes through unchanged, including
+    ''' values with no name in the enum.
     ''' </summary>
     <System.Runtime.CompilerServices.Extension()>
     Public Function ToNullable(direction As Enums.ComDirection) As Enums.ComDirection?

@@ -45,10 +45,6 @@ Namespace Scripting
             If Not _items.Remove(key) Then Throw New KeyNotFoundException($"Key '{key}' not found.")
         End Sub
 
-        Public Sub RemoveAll()
-            _items.Clear()
-        End Sub
-
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return Keys().GetEnumerator()
         End Function

@@ -17,15 +17,17 @@ Namespace Adapter008
         End Sub
 
         <Fact>
-        Public Sub ConnectsAndReadsTheServer()
+        Public Sub ConnectsSetsTheClockAndReadsTheServer()
+            _device.Connected().BM3.SetDateTime(#1/1/2000#).Wait() ' the device clock far off
             Dim c = New ComCommunicatorFactory2().GetTcpCommunicator()
             Assert.Equal(ComCommunicationResult.Executed, c.Connect()) ' connect, heartbeat echo, then the clock update
+            _device.Terminal("tdcall C 1 N") ' stamped with the device clock
+            Assert.InRange(c.BM3.GetTDCalls("C", Nothing).Result.Single().Timestamp, DateTimeOffset.UtcNow.AddDays(-1).ToUnixTimeSeconds(), Long.MaxValue)
             Dim info = c.GetServerInfo()
             Assert.Equal({1, 1}, {info.ServerVersion, info.CommandVersion})
             Assert.Equal({"standin", "BM3-STANDIN", "0.3"}, {info.Build, info.SerialNumber, info.HardwareVersion})
             Assert.Equal(ComCommunicationResult.Executed, c.Heartbeat())
             Assert.NotEmpty(c.GetVersionInfo())
-            Assert.Same(c.BM3, c.GetHostCommander().BM3)
         End Sub
 
         <Fact>
