@@ -140,11 +140,6 @@ sealed partial class Device
             case 0x28: return Put(r, "hand", () => Read(r, Kinds["hand"].Layout));
             case 0x29: return Reply(0x29, "hand", Filter(r, "ii", 0, 1).Match);
             case 0x2A: return Delete("hand", Filter(r, "ii", 0, 1));
-            case 0x2B:
-            {
-                var round = RoundFilter(r).Match;
-                return Remove("board", round) + Remove("movement", round) == 0 ? Fail(3, "No matching round found") : Ok();
-            }
 
             case 0x30:
                 return Put(r, "settings", () =>
@@ -400,8 +395,6 @@ sealed partial class Device
             case 0xD9:
                 Console.WriteLine($"log: {r.S()}");
                 return Ok();
-            case 0xE0:
-                return Ok();
 
             case 0xF0:
             {
@@ -442,11 +435,9 @@ sealed partial class Device
             }
             case 0xF3:
             {
-                var (year, month, day, hour, minute, second, zone) = (r.H(), r.B(), r.B(), r.B(), r.B(), r.B(), r.S());
-                var offset = zone.Length == 5
-                    ? new TimeSpan(int.Parse(zone[1..3]), int.Parse(zone[3..]), 0) * (zone[0] == '-' ? -1 : 1)
-                    : TimeSpan.Zero;
-                _clockOffset = new DateTimeOffset((int)year, (int)month, (int)day, (int)hour, (int)minute, (int)second, offset) - DateTimeOffset.Now;
+                // The fields are UTC; the zone that follows is the terminals' local zone.
+                var (year, month, day, hour, minute, second) = (r.H(), r.B(), r.B(), r.B(), r.B(), r.B());
+                _clockOffset = new DateTimeOffset((int)year, (int)month, (int)day, (int)hour, (int)minute, (int)second, TimeSpan.Zero) - DateTimeOffset.Now;
                 return Ok();
             }
             case 0xF5:

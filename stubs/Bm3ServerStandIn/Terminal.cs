@@ -55,7 +55,7 @@ sealed partial class Device
             case "tdcall":
             {
                 var (seat, round) = (Seat(t[3]), t.Length > 4 ? Byte(t[4]) : 0);
-                Store("tdcall", [section, table, seat, 1L, round, Clock()]);
+                Store("tdcall", [section, table, seat, Find("bridgemate", section, table, seat)?[5] ?? 0L, round, Clock()]);
                 return Enqueue(19, section, table, seat, new Out().B(round).B(1));
             }
             case "connect":

@@ -25,14 +25,6 @@ Namespace Scripting
             End Get
         End Property
 
-        Public Sub Add(key As Object, item As Object)
-            _items.Add(key, item)
-        End Sub
-
-        Public Function Exists(key As Object) As Boolean
-            Return _items.ContainsKey(key)
-        End Function
-
         Public Function Keys() As Object()
             Return _items.Keys.ToArray()
         End Function
@@ -40,10 +32,6 @@ Namespace Scripting
         Public Function Items() As Object()
             Return _items.Values.ToArray()
         End Function
-
-        Public Sub Remove(key As Object)
-            If Not _items.Remove(key) Then Throw New KeyNotFoundException($"Key '{key}' not found.")
-        End Sub
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return Keys().GetEnumerator()

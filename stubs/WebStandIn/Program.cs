@@ -36,7 +36,7 @@ api.MapPost("/finish", (JsonObject b) => With(Id(b), s => { s["alive"] = false; 
 api.MapPost("/updateboardresults", (JsonObject b) => Store(b, "boardresults"));
 api.MapPost("/updaterankings", (JsonObject b) => Store(b, "rankings"));
 api.MapPost("/tdcalls", (JsonObject b) => Store(b, "tdCalls"));
-api.MapMethods("/slowresponse", ["GET", "POST"], async () => { await Task.Delay(3000); return Ok(); });
+api.MapGet("/slowresponse", async () => { await Task.Delay(3000); return Ok(); });
 api.MapPost("/retrieveonlineevents", () => Ok(sessions.Where(p => (bool)p.Value["alive"] && p.Value["online"] != null).Select(p => p.Key).ToList()));
 api.MapGet("/retrieveboardresults", (HttpRequest r) => With(DtoId(r), s => null));
 api.MapGet("/retrieveonlinedata", (HttpRequest r) => With(DtoId(r), s => null));

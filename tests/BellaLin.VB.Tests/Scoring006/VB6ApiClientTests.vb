@@ -117,9 +117,12 @@ Namespace Scoring006
                 Assert.False(result.Success)
                 Assert.Equal("Not Found", result.Errors.Single())
             Next
-            ' the slow route answers after 3 s; the "?" turns the client's action into its query string
-            Dim slow = New VB6ApiClient(_endpoint & "/session/slowresponse?") With {.TimeOutInSeconds = 1}
+            ' a listener that takes the connection and never answers
+            Dim silent = New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            silent.Start()
+            Dim slow = New VB6ApiClient($"http://{silent.LocalEndpoint}") With {.TimeOutInSeconds = 1}
             Dim timedOut = Await slow.CreateSessionAsync(New SessionCreatorRequest With {.internalid = "f2"})
+            silent.Stop()
             Assert.False(timedOut.Success)
             Assert.StartsWith("External error:", timedOut.Errors.Single())
             Assert.Contains("Timeout", timedOut.Errors.Single())
