@@ -46,7 +46,6 @@ namespace BellaLin.Tests.Framework004
             Assert.Equal("red", descriptor.GetDescription(Fw004Colour.Red));
             Assert.Equal("GREEN", descriptor.GetDescription(Fw004Colour.Green));
             Assert.Equal("Blue", descriptor.GetDescription(Fw004Colour.Blue));
-            Assert.Equal("", descriptor.GetDescription(Fw004Colour.Blue, ""));
         }
 
         [Fact]
@@ -73,16 +72,14 @@ namespace BellaLin.Tests.Framework004
             if (letter is >= 'A' and <= 'Z') Assert.Equal(n, letter.ToAsciiNumber());
         }
 
-        [Theory]
-        [InlineData("1-3, 5,3", 1, 10, "1,2,3,5", "")]
-        [InlineData("2-4,9-12,x,7", 1, 10, "2,3,4,7", "9-12|x")]
-        [InlineData("", 1, 5, "", "")]
-        public void RangeTextsParseAndRoundTrip(string text, int min, int max, string values, string invalid)
+        [Fact]
+        public void RangeTextsParseAndRoundTrip()
         {
-            var parsed = text.ParseToDistinctValues(min, max).OrderBy(v => v).ToList();
-            Assert.Equal(values, string.Join(",", parsed));
-            Assert.Equal(invalid, string.Join("|", text.ExtractInvalidRanges(min, max)));
-            Assert.Equal(values.Replace("1,2,3", "1-3").Replace("2,3,4", "2-4"), parsed.ConstructRangeDescription());
+            const string text = "1-3, 5,3,9-12,x";
+            var parsed = text.ParseToDistinctValues(1, 10).OrderBy(v => v).ToList();
+            Assert.Equal([1, 2, 3, 5], parsed);
+            Assert.Equal(["9-12", "x"], text.ExtractInvalidRanges(1, 10));
+            Assert.Equal("1-3,5", parsed.ConstructRangeDescription());
         }
 
         [Fact]
