@@ -79,7 +79,7 @@ namespace BellaLin.Bridge.Net5
 			// Drawing again whenever the value is too large keeps the result uniform.
 			var randomBytes = new byte[13];
 
-			while (n > ImpossibleBook.NumberOfBridgeHands)
+			while (n >= ImpossibleBook.NumberOfBridgeHands)
 			{
 				// Generate random bytes
 				_cryptoProvider.GetBytes(randomBytes);

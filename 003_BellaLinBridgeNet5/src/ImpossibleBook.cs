@@ -57,8 +57,7 @@ namespace BellaLin.Bridge.Net5
 
 		public override int[] GetDeal(BigInteger dealNumber)
 		{
-			// A number equal to NumberOfBridgeHands still gets through this check.
-			if (dealNumber > NumberOfBridgeHands)
+			if (dealNumber >= NumberOfBridgeHands)
 			{
 				throw new ArgumentOutOfRangeException(dealNumber.ToString());
 			}

@@ -794,7 +794,7 @@ namespace BellaLin.Bridge.Net5.Domain
         {
             get
             {
-                int[] pairs = { North, East, South, West };
+                int[] pairs = HasSouthParticipant || HasWestParticipant ? new[] { North, East, South, West } : new[] { North, East };
 
                 // A table with no participants and no boardgroup is empty, not a wait table.
                 if ( pairs.All(p => p == 0) && BoardGroup == 0 )

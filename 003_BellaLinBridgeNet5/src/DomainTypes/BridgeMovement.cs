@@ -1054,8 +1054,8 @@ namespace DomainTypes
         }
 
         /// <summary>
-        /// For each pair of contestants that meets more than once, stores the number of extra
-        /// meetings. Three meetings give 2.
+        /// For each pair of contestants that meets more than once, stores the number of
+        /// meetings. Three meetings give 3.
         /// </summary>
         public IDictionary<OrderedCompositeKey, int> MultipleMeetingContestants()
         {

@@ -121,6 +121,7 @@ namespace BellaLin.Tests.Bridge003
                 Assert.Equal(number, book.GetDealNumber(deal));
             }
             Assert.NotEqual(book.GetDeal(BigInteger.One), book.GetDeal(BigInteger.Zero));
+            Assert.Throws<ArgumentOutOfRangeException>(() => book.GetDeal(ImpossibleBook.NumberOfBridgeHands));
             Assert.True(new CryptoBridgeDealByNumberGenerator().GetRandomHandrecord().IsNotEmptyAndValid());
         }
 
@@ -160,8 +161,12 @@ namespace BellaLin.Tests.Bridge003
             Assert.True(movement.FindSeatingForParticipantInRound(9, 2).IsNothing);
             Assert.Equal(new[] { 2, 4 }, movement.GetOtherPlayers(1, 1).Concat(movement.GetOtherPlayers(2, 1)));
             Assert.True(movement.ContestantsMeetOnce());
+            Assert.DoesNotContain(movement.GetSeatingsList(), seating => seating.HasWaitTable);
 
             movement.AddSeating(3, 1, 2, 1, 1, 0);
+            var validator = new MovementValidator(movement, ValidationScope.Direct);
+            validator.ContestantsMeetOnce(movement);
+            Assert.Equal("Contestants 1 and 2 meet more than once (2 meetings).", Assert.Single(validator.Warnings).ErrorMessage);
             Assert.Equal(2, movement.GetMeetings()[new BellaLin.Framework.Net5.SpecialTypes.OrderedCompositeKey(2, 1)]);
             Assert.False(movement.ContestantsMeetOnce());
             Assert.Throws<ArgumentException>(() => new MovementRound(1, movement.GetSeatingsList().Append(new Seating(5, 6, 1, 1, 1))));

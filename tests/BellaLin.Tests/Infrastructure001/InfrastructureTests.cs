@@ -103,6 +103,15 @@ public class InfrastructureTests
     }
 
     [Fact]
+    public void DealWithVoidsIsReadFromItsBytes()
+    {
+        // every rank: spades to North, hearts to East, diamonds to South, clubs to West
+        var deal = Enumerable.Repeat((byte)0x1B, 13).ToArray().ToHandrecord();
+        Assert.Equal(CardFlags.Void, deal.NorthHearts);
+        Assert.True(deal.IsNotEmptyAndValid());
+    }
+
+    [Fact]
     public void TdCallIsBuiltFromItsEvent()
     {
         var item = new CallTDEventQueueItem("guid", 4, B3I_Source.BM3, "B", 9, B3I_Direction.West, 3, true) { TDCallStatus = TDCallStatus.Launched };

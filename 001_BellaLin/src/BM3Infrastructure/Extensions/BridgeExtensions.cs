@@ -338,8 +338,9 @@ namespace BM3Infrastructure.Extensions
 
             //Once a a list of cards (ownerposition + suit + points per seed is assembled, we can easily assemble them into an bridgenet handrecord)
             var handRecord = new BridgeHandrecord();
+            handRecord.ClearToVoids();
             // Cards are regrouped by owner and then by suit, and each group's ranks are combined
-            // into one suit value. An owner or suit with no cards is never set.
+            // into one suit value. An owner or suit with no cards stays Void.
             foreach (var directionSuitOrder in cards.GroupBy(crd => crd.Owner).Select(cardsByOwner => new
                      {
                          Owner = cardsByOwner.Key,
