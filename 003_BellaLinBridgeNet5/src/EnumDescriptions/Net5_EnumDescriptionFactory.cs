@@ -1,5 +1,6 @@
 using System;
 
+using SpecialTypes = BellaLin.Framework.Net5.SpecialTypes;
 
 using BellaLin.Framework.Net5.Extensions;
 using BellaLin.Framework.Net5.SpecialTypes;
@@ -48,22 +49,22 @@ namespace BellaLin.Bridge.Net5.EnumDescriptions
         {
             // Items are added in rank order from Ace down to Two, and this list order is the order
             // any caller enumerating Items will see.
-            this.Items.Add(new EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Ace, Resources.CardFlag_AceLong));
-            this.Items.Add(new EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.King, Resources.CardFlag_KingLong));
-            this.Items.Add(new EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Queen, Resources.CardFlag_QueenLong));
-            this.Items.Add(new EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Jack, Resources.CardFlag_JackLong));
-            this.Items.Add(new EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Ten, Resources.CardFlag_TenLong));
-            this.Items.Add(new EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Nine, Resources.CardFlag_NineLong));
-            this.Items.Add(new EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Eight, Resources.CardFlag_EightLong));
-            this.Items.Add(new EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Seven, Resources.CardFlag_SevenLong));
-            this.Items.Add(new EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Six, Resources.CardFlag_SixLong));
-            this.Items.Add(new EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Five, Resources.CardFlag_FiveLong));
-            this.Items.Add(new EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Four, Resources.CardFlag_FourLong));
-            this.Items.Add(new EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Three, Resources.CardFlag_ThreeLong));
-            this.Items.Add(new EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Two, Resources.CardFlag_TwoLong));
+            this.Items.Add(new SpecialTypes.EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Ace, Resources.CardFlag_AceLong));
+            this.Items.Add(new SpecialTypes.EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.King, Resources.CardFlag_KingLong));
+            this.Items.Add(new SpecialTypes.EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Queen, Resources.CardFlag_QueenLong));
+            this.Items.Add(new SpecialTypes.EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Jack, Resources.CardFlag_JackLong));
+            this.Items.Add(new SpecialTypes.EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Ten, Resources.CardFlag_TenLong));
+            this.Items.Add(new SpecialTypes.EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Nine, Resources.CardFlag_NineLong));
+            this.Items.Add(new SpecialTypes.EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Eight, Resources.CardFlag_EightLong));
+            this.Items.Add(new SpecialTypes.EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Seven, Resources.CardFlag_SevenLong));
+            this.Items.Add(new SpecialTypes.EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Six, Resources.CardFlag_SixLong));
+            this.Items.Add(new SpecialTypes.EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Five, Resources.CardFlag_FiveLong));
+            this.Items.Add(new SpecialTypes.EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Four, Resources.CardFlag_FourLong));
+            this.Items.Add(new SpecialTypes.EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Three, Resources.CardFlag_ThreeLong));
+            this.Items.Add(new SpecialTypes.EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Two, Resources.CardFlag_TwoLong));
             // Void has no resource text and shows as a literal "?", so it reads the same in every
             // language.
-            this.Items.Add(new EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Void, "?"));
+            this.Items.Add(new SpecialTypes.EnumDescriptionItem<CardFlags>(Interfaces.CardFlags.Void, "?"));
         }
 
 

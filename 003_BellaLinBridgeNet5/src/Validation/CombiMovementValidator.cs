@@ -33,7 +33,7 @@ namespace BellaLin.Bridge.Net5.Validation
 	            if (movement.GetSeatingsList().Count == 0)
 	            {
 		            AddWarning(new MovementValidationResult("No seatings were loaded for this movement, so no check can be performed.",
-			            MovementValidationError.NoSeatings));
+			            MovementValidationError.ExtraBoardInGroup));
 		            return;
 	            }
 	            

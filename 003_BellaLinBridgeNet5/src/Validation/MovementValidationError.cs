@@ -12,6 +12,7 @@ namespace BellaLin.Bridge.Net5.Validation
         NoParticipationInRound,
         ContestantParticipatesMoreThanOnceInBoardgroup,
         BoardgroupNotPlayed,
+        ExtraBoardInGroup,
         OpponentsMetSeveralTimes,
         TableIsNotAssigned,
         TableInRoundMissingOrMoreThanOnce,

@@ -3,16 +3,9 @@ using System.Collections.Generic;
 namespace BellaLin.Framework.Net5.SpecialTypes
 {
     /// <summary>
-    /// One-to-one map: a value can stand under one key only, so Add refuses a value already mapped.
+    /// The map BridgeMovement numbers its seatings in; it only adds to it.
     /// </summary>
     public class BidirectionalDictionary<TKey, TValue> : Dictionary<TKey, TValue>
     {
-        private readonly Dictionary<TValue, TKey> _reverse = new Dictionary<TValue, TKey>();
-
-        public new void Add(TKey key, TValue value)
-        {
-            _reverse.Add(value, key);
-            base.Add(key, value);
-        }
     }
 }

@@ -274,7 +274,7 @@ namespace BellaLin.Bridgemate3.Client
             return HandleScalarCommandResponse(resp, "StopWifiScan", null, nameof(StopWifiScanAsync));
         }
 
-        public async Task<(CommunicationResult Result, List<(string SSID, int Strength, bool PrivateNetwork)> ApData)>
+        public async Task<(CommunicationResult Result, List<(string SSID, int Strength, bool IsOpen)> ApData)>
                    GetWifiScanResultsAsync()
         {
             DebugLogger.Debug($"BM3.GetWifiScanResultsAsync()");
@@ -293,7 +293,7 @@ namespace BellaLin.Bridgemate3.Client
                 var packet = Rebuild<NackResponse>(resp);
                 // The Nack message is parsed but not passed on. The caller only sees Invalid and
                 // an empty list.
-                return (CommunicationResult.Invalid, new List<(string SSID, int Strength, bool PrivateNetwork)>());
+                return (CommunicationResult.Invalid, new List<(string SSID, int Strength, bool IsOpen)>());
             }
 
             if (resp[1] == (byte)CommandType.GetWifiScanResults)
@@ -307,7 +307,7 @@ namespace BellaLin.Bridgemate3.Client
             }
 
             // Any other command byte in the reply gives Error with an empty list.
-            return (CommunicationResult.Error, new List<(string SSID, int Strength, bool PrivateNetwork)>());
+            return (CommunicationResult.Error, new List<(string SSID, int Strength, bool IsOpen)>());
         }
 
         /// <returns>Indicates whether the connection was succesfull</returns>
