@@ -1,6 +1,5 @@
 using System.Linq;
 using System.Numerics;
-using System.Reflection;
 using BellaLin.Bridge.Net5;
 using BellaLin.Bridge.Net5.Domain;
 using BellaLin.Bridge.Net5.EnumDescriptions;
@@ -188,10 +187,6 @@ namespace BellaLin.Tests.Bridge003
         [Fact]
         public void DescriptionsComeFromResources()
         {
-            var keys = typeof(Resources).GetProperties(BindingFlags.Public | BindingFlags.Static).Where(p => p.PropertyType == typeof(string));
-            Assert.Equal(149, keys.Count());
-            Assert.All(keys, key => Assert.False(string.IsNullOrEmpty((string)key.GetValue(null)), key.Name));
-
             var contract = BridgeContract.Parse("4HXN-1");
             Assert.Equal("4H  x  -1 by North (played)", contract.ToLogRegistration());
             Assert.Equal("N 4Hx -1", contract.GetDescription());

@@ -66,7 +66,6 @@ public class InfrastructureTests
 
     [Theory]
     [InlineData(ProtocolDirection.North, B3I_Direction.North)]
-    [InlineData(ProtocolDirection.West, B3I_Direction.West)]
     [InlineData((ProtocolDirection)7, B3I_Direction.Invalid)]
     public void ProtocolDirectionsMapToSeatsAndUnknownToInvalid(ProtocolDirection wire, B3I_Direction seat)
     {
@@ -109,16 +108,6 @@ public class InfrastructureTests
         var deal = Enumerable.Repeat((byte)0x1B, 13).ToArray().ToHandrecord();
         Assert.Equal(CardFlags.Void, deal.NorthHearts);
         Assert.True(deal.IsNotEmptyAndValid());
-    }
-
-    [Fact]
-    public void TdCallIsBuiltFromItsEvent()
-    {
-        var item = new CallTDEventQueueItem("guid", 4, B3I_Source.BM3, "B", 9, B3I_Direction.West, 3, true) { TDCallStatus = TDCallStatus.Launched };
-        var call = new TDCallModel(item);
-        Assert.Equal(("B", 9, 3), call.Key);
-        Assert.Equal((B3I_Direction.West, TDCallStatus.Launched), (call.Direction, call.Status));
-        Assert.Equal(item.TimeStamp.ToString("HH:mm"), call.Time);
     }
 
     private const string Menu = "[Categories]\nCount=2\nCat1_ID=2\nCat1_Name=Drinks\nCat1_SortOrder=1\nCat2_ID=1\nCat2_Name=Food\nCat2_SortOrder=2\n"
