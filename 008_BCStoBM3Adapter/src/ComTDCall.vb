@@ -1,4 +1,5 @@
 Imports BellaLin.Bridgemate3.Infrastructure.Models
+Imports BellaLin.Framework.Net5.SpecialTypes
 Imports System.Runtime.InteropServices
 
 ''' <summary>
@@ -73,13 +74,11 @@ Public Class ComTDCall
 
     Public Property TimeStamp As Date
         Get
-            ' The model stores a tick count, for example 0 reads as 1 January 0001 at 00:00. The
-            ' returned Date has Kind Unspecified, so a Utc or Local kind given to the setter is
-            ' not kept. A negative or oversized tick count makes New Date throw.
-            Return New Date(_model.Timestamp)
+            ' The model stores Unix seconds; the returned Date is local time.
+            Return UnixDateTime.FromUnixTimeSeconds(_model.Timestamp)
         End Get
         Set
-            _model.Timestamp = value.Ticks
+            _model.Timestamp = UnixDateTime.ToUnixTimeSeconds(value)
         End Set
     End Property
 
