@@ -19,8 +19,9 @@ Public Class ComBridgemateSettingsResponse2
 
     Public Sub New(ByVal sectionLetters As String, ByVal tableNumber As Integer, ByVal settings As Scripting.Dictionary)
         If settings Is Nothing Then Throw New ArgumentNullException("settings")
-        If String.IsNullOrWhiteSpace(sectionLetters) Then Throw New ArgumentNullException("sectionLetters")
-        If tableNumber < 1 Then Throw New ArgumentOutOfRangeException("tableNumber")
+        ' An empty section and table 0 are the event-wide and section-wide settings.
+        If sectionLetters Is Nothing Then Throw New ArgumentNullException("sectionLetters")
+        If tableNumber < 0 Then Throw New ArgumentOutOfRangeException("tableNumber")
 
         _sectionLetters = sectionLetters
         _tableNumber = tableNumber

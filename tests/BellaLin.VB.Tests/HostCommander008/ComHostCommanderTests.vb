@@ -122,6 +122,9 @@ Namespace HostCommander008
             Assert.Equal({"1", "nl"}, {CStr(settings("ShowResults")), CStr(settings("Language"))})
             Assert.Equal(Ok, _host.DeleteBridgemateSettings("N", 2, ComDirection.North))
             Assert.Equal({1}, _host.GetBridgemateSettings("N").Select(Function(s) s.TableNumber))
+            Assert.Equal({Ok, Ok}, {_host.PutBridgemateSettings({"Language", "en"}, "N"), _host.PutBridgemateSettings({"Language", "fr"})}) ' section- and event-wide
+            Assert.Equal({0, 1}, _host.GetBridgemateSettings("N").Select(Function(s) s.TableNumber).Order())
+            Assert.Contains("", _host.GetBridgemateSettings().Select(Function(s) s.SectionLetters))
             Assert.Throws(Of InvalidOperationException)(Function() _host.PutBridgemateSettings({"ShowResults"}, "N", 1))
 
             Assert.Equal(Ok, _host.PutHandRecord({Hand(61, 1), Hand(61, 2)}))
