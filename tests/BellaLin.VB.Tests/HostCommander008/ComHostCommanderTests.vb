@@ -80,6 +80,7 @@ Namespace HostCommander008
                                              New ComEventResponse With {.Guid = guid & "b", .EventName = "Tuesday", .EventDate = #2024-05-07#}}))
             Assert.Equal("Tuesday", _host.FindEvent(guid & "b").EventName)
             Assert.Equal(Ok, _host.DeleteEvent(guid & "b"))
+            Assert.Null(_host.FindEvent(guid & "b").Guid)
             Assert.Equal({"Monday"}, _host.GetEvents().Where(Function(e) e.Guid.StartsWith(guid)).Select(Function(e) e.EventName))
             Assert.Equal(ComCommunicationResult.NotExecuted, _host.DeleteEvent(guid & "b"))
 

@@ -190,6 +190,7 @@ public partial class BM3
             DebugLogger.Trace("Entering SendAndReceive");
             var returnbytes = await SendAndReceive(request,"FindEventAsync").ConfigureAwait(false);
             DebugLogger.Trace("Returning SendAndReceive");
+            if (returnbytes[1] != 0x11) return null; // an error reply: no such event
             var response = Rebuild<FindEventResponse>(returnbytes,"FindEventAsync");
             DebugLogger.Trace("LeavingFindEvent");
             return new SessionModel(response.Data.ev.SessionGuid, response.Data.ev.Name)
