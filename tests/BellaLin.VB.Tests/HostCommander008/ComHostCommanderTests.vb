@@ -46,6 +46,7 @@ Namespace HostCommander008
             Assert.Equal("4711", _host.GetServerRegistrationInfo().ClubId)
             Assert.Equal(Ok, _host.UnregisterServer("4711", "secret"))
             Assert.Equal(ComCommunicationResult.Error, _host.UnregisterServer("4711", "secret")) ' no longer registered
+            Assert.Contains("Not registered to club '4711'", _host.LastError)
             Assert.Equal(ComCommunicationResult.Error, _host.RegisterServer("", "secret"))      ' refused by the client
             Assert.Contains("Club ID may not be empty", _host.LastError)
 

@@ -324,7 +324,7 @@ public partial class BM3
                 var message = Rebuild<NackResponse>(bytes);
                 DebugLogger.Debug($"NackResponse:'{message?.Data?.ErrorMessage}'");
                 etId = 4;
-                return (DeviceRegistrationResult.Error, message!.Data.ErrorMessage, "", "");
+                return (DeviceRegistrationResult.Error, "", "", message!.Data.ErrorMessage);
             }
 
             if (bytes[1] == (byte)PacketType.Ack)
