@@ -37,13 +37,14 @@ Partial Public Class ComCommunicator2
     End Function
 
     ''' <summary>
-    ''' Names and country code go along only when IncludePlayerDetails is set.
+    ''' Names and country code go along only when both includePlayerDetails and IncludePlayerDetails are set.
     ''' </summary>
-    Friend Shared Function ConvertParticipation(participation As ComGetParticipationResponse) As ParticipationModel
+    Friend Shared Function ConvertParticipation(participation As ComGetParticipationResponse, includePlayerDetails As Boolean) As ParticipationModel
         With participation
+            Dim details = includePlayerDetails AndAlso .IncludePlayerDetails
             Return New ParticipationModel(.PlayerNumberID, .SectionLetterID, .TableNumberID, .RoundID, .Position, B3I_Source.BCS,
-                                          .Moment, If(.IncludePlayerDetails, .FirstName, ""), If(.IncludePlayerDetails, .LastName, ""),
-                                          If(.IncludePlayerDetails, .CountryCode, ""))
+                                          .Moment, If(details, .FirstName, ""), If(details, .LastName, ""),
+                                          If(details, .CountryCode, ""))
         End With
     End Function
 

@@ -166,7 +166,7 @@ Partial Public Class ComHostCommander
         DebugLogger.Debug($"{NameOf(PutParticipation)}({NameOf(participations)}.Count:={participations.Length}, {NameOf(includePlayerDetails)}:={includePlayerDetails}, {NameOf(chunkSize)}:={chunkSize})")
         ' Unlike the other Put methods, the models are built into a list here, before the server
         ' call starts.
-        Dim participationModels = participations.Select(AddressOf ComCommunicator2.ConvertParticipation).ToList()
+        Dim participationModels = participations.Select(Function(p) ComCommunicator2.ConvertParticipation(p, includePlayerDetails)).ToList()
         Return Me.ExecuteAsync(Function() _bm3.PutMultipleParticipationsAsync(New ParticipationsListModel(participationModels), chunkSize)).Result
     End Function
 

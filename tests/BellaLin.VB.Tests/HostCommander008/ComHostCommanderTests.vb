@@ -186,8 +186,11 @@ Namespace HostCommander008
             Assert.Equal({1}, _host.GetBoardResult("H").Select(Function(r) r.BoardID))
             Assert.Equal(ComCommunicationResult.NotExecuted, _host.DeleteBoardResult(False, "H", 1, 1, 2))
 
-            Assert.Equal(Ok, _host.PutParticipation({Seat(ComDirection.North, "H11", "Ann"), Seat(ComDirection.South, "H12", "Bob")}))
+            Assert.Equal(Ok, _host.PutParticipation({Seat(ComDirection.North, "H11", "Ann"), Seat(ComDirection.South, "H12", "Bob")}, includePlayerDetails:=True))
             Assert.Equal({"Ann", "Bob"}, _host.GetParticipation("H", 1, 1).Select(Function(p) p.FirstName).Order())
+            Assert.Equal({ComMoment.BeforePlay}, _host.GetParticipation("H", 1, 1).Select(Function(p) p.Moment).Distinct())
+            Assert.Equal(Ok, _host.PutParticipation({Seat(ComDirection.North, "H13", "Cid")})) ' one seat, no details: South stays
+            Assert.Equal({"", "Bob"}, _host.GetParticipation("H", 1, 1).Select(Function(p) p.FirstName).Order())
             Assert.Equal(Ok, _host.DeleteParticipation(False, "H", 1, 1, ComDirection.North))
             Assert.Equal(Ok, _host.DeleteParticipation(False, "H12", 1))
             Assert.Empty(_host.GetParticipation("H"))

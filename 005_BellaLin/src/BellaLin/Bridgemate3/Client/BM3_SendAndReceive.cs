@@ -15,9 +15,9 @@ namespace BellaLin.Bridgemate3.Client
             => SendPacket(packet, caller);
 
         /// <summary>
-        /// The form of PutMultiple the put methods call by name. With deleteBeforeChunks the existing
-        /// participations are deleted before the chunks go out; a failed delete is logged and the put
-        /// still goes ahead, as in PutParticipationAsync.
+        /// The form of PutMultiple the put methods call by name. With deleteBeforeChunks the seats being
+        /// put are cleared before the chunks go out; a failed delete is logged and the put still goes
+        /// ahead, as in PutParticipationAsync.
         /// </summary>
         private async Task<(CommunicationResult, string)> PutMultiple<TModel, TPutRequest>(
             ModelList<TModel> listModel,
@@ -30,9 +30,9 @@ namespace BellaLin.Bridgemate3.Client
             where TModel : Model
             where TPutRequest : DataPayload
         {
-            if (deleteBeforeChunks && listModel.Count > 0)
+            foreach (var seat in deleteBeforeChunks ? listModel.OfType<ParticipationModel>() : [])
             {
-                var deleteResult = await DeleteParticipationAsync(null, null, null, null, false, null, null).ConfigureAwait(false);
+                var deleteResult = await DeleteParticipationAsync(seat).ConfigureAwait(false);
                 if (deleteResult.result != CommunicationResult.Success)
                 {
                     CompositeErrorLogger.Warn($"Deletion of participations before {callingMethodName} failed: '{deleteResult.error}'");

@@ -43,7 +43,7 @@ public class PutParticipationRequest : DataPayload
     public static PutParticipationRequest Create(ParticipationModel participationModel)
         => CreatePutParticipationRequest(participationModel.IncludePlayerDetails,
                                          participationModel.SectionLetterId , participationModel.TableNumberId, participationModel.RoundId, participationModel.Position,
-                                         participationModel.PlayerNumberId, playerFirstName: participationModel.PlayerFirstName, playerLastName: participationModel.PlayerLastName, playerCountryCode: participationModel.PlayerCountryCode);
+                                         participationModel.PlayerNumberId, participationModel.Moment, playerFirstName: participationModel.PlayerFirstName, playerLastName: participationModel.PlayerLastName, playerCountryCode: participationModel.PlayerCountryCode);
 
     /// <summary>
     /// Creates a request to be sent to the BridgeMate 3 server.
