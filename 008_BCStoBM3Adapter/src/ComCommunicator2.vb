@@ -1229,7 +1229,7 @@ Public Class ComCommunicator2
 
             For Each movement In movements
 
-                Dim intbstarts = boards.GetBoards(sectionLetters, movement.TableNumberId, movement.RoundId).
+                Dim intbstarts = boards.GetBoards(movement.SectionLetterId, movement.TableNumberId, movement.RoundId).
                                  GetBoardNumbers
 
                 ' DefaultIfEmpty(0) keeps Min and Max from throwing when a round has no boards.

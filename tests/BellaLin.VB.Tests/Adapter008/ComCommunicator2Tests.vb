@@ -101,6 +101,7 @@ Namespace Adapter008
             Dim movements = c.GetMovements("M").OrderBy(Function(m) m.RoundNumber).ToArray() ' the stand-in answers in store order
             Assert.Equal({1, 2}, movements.Select(Function(m) m.RoundNumber))
             Assert.Equal({1, 2}, movements(0).GetBoardNumbers())
+            Assert.Equal({1, 2}, c.GetMovements().Single(Function(m) m.SectionLetters = "M" AndAlso m.RoundNumber = 1).GetBoardNumbers())
             Dim second = c.GetMovement("M", 1, 2)
             Assert.Equal({1, 3}, {second.NorthSouth, second.EastWest})
             Assert.Equal({3, 4}, second.GetBoardNumbers())
