@@ -811,10 +811,10 @@ Public Class ComCommunicator2
         ' finished.
         Dim connectionResult = ConnectToServiceAsync().Result
 
-        ' Only the fixed text "Connection failed" is passed on. The message from
+        ' Only NoConnection and the fixed text "Connection failed" are passed on. The message from
         ' ConnectToServiceAsync, including any exception text, is not used.
         If connectionResult.Item1 <> CommunicationResult.Executed Then
-            Return HandleError((connectionResult.Item1, "Connection failed"))
+            Return HandleError((ResultCode.NoConnection, "Connection failed"))
         End If
 
         Return ComCommunicationResult.Executed

@@ -41,6 +41,7 @@ Namespace Adapter008
                 Dim none = New ComCommunicatorFactory2().GetUsbCommunicator()
                 Assert.ThrowsAny(Of Exception)(Function() none.Connect()) ' no device: Connect reports to the caller
                 Assert.Equal("Connection failed", none.LastError)
+                Assert.Equal(ComCommunicationResult.NoConnection, none.LastErrorCode)
             Finally
                 Environment.SetEnvironmentVariable(LibUsbDotNet.UsbDevice.StandInVariable, Nothing)
             End Try
