@@ -46,6 +46,7 @@ Namespace HostCommander008
             Assert.Equal("4711", _host.GetServerRegistrationInfo().ClubId)
             Assert.Equal(Ok, _host.UnregisterServer("4711", "secret"))
             Assert.Equal(ComCommunicationResult.Error, _host.UnregisterServer("4711", "secret")) ' no longer registered
+            Assert.Contains("Not registered to club '4711'", _host.LastError)
             Assert.Equal(ComCommunicationResult.Error, _host.RegisterServer("", "secret"))      ' refused by the client
             Assert.Contains("Club ID may not be empty", _host.LastError)
 
@@ -80,6 +81,7 @@ Namespace HostCommander008
                                              New ComEventResponse With {.Guid = guid & "b", .EventName = "Tuesday", .EventDate = #2024-05-07#}}))
             Assert.Equal("Tuesday", _host.FindEvent(guid & "b").EventName)
             Assert.Equal(Ok, _host.DeleteEvent(guid & "b"))
+            Assert.Null(_host.FindEvent(guid & "b").Guid)
             Assert.Equal({"Monday"}, _host.GetEvents().Where(Function(e) e.Guid.StartsWith(guid)).Select(Function(e) e.EventName))
             Assert.Equal(ComCommunicationResult.NotExecuted, _host.DeleteEvent(guid & "b"))
 
@@ -122,6 +124,9 @@ Namespace HostCommander008
             Assert.Equal({"1", "nl"}, {CStr(settings("ShowResults")), CStr(settings("Language"))})
             Assert.Equal(Ok, _host.DeleteBridgemateSettings("N", 2, ComDirection.North))
             Assert.Equal({1}, _host.GetBridgemateSettings("N").Select(Function(s) s.TableNumber))
+            Assert.Equal({Ok, Ok}, {_host.PutBridgemateSettings({"Language", "en"}, "N"), _host.PutBridgemateSettings({"Language", "fr"})}) ' section- and event-wide
+            Assert.Equal({0, 1}, _host.GetBridgemateSettings("N").Select(Function(s) s.TableNumber).Order())
+            Assert.Contains("", _host.GetBridgemateSettings().Select(Function(s) s.SectionLetters))
             Assert.Throws(Of InvalidOperationException)(Function() _host.PutBridgemateSettings({"ShowResults"}, "N", 1))
 
             Assert.Equal(Ok, _host.PutHandRecord({Hand(61, 1), Hand(61, 2)}))
@@ -181,8 +186,11 @@ Namespace HostCommander008
             Assert.Equal({1}, _host.GetBoardResult("H").Select(Function(r) r.BoardID))
             Assert.Equal(ComCommunicationResult.NotExecuted, _host.DeleteBoardResult(False, "H", 1, 1, 2))
 
-            Assert.Equal(Ok, _host.PutParticipation({Seat(ComDirection.North, "H11", "Ann"), Seat(ComDirection.South, "H12", "Bob")}))
+            Assert.Equal(Ok, _host.PutParticipation({Seat(ComDirection.North, "H11", "Ann"), Seat(ComDirection.South, "H12", "Bob")}, includePlayerDetails:=True))
             Assert.Equal({"Ann", "Bob"}, _host.GetParticipation("H", 1, 1).Select(Function(p) p.FirstName).Order())
+            Assert.Equal({ComMoment.BeforePlay}, _host.GetParticipation("H", 1, 1).Select(Function(p) p.Moment).Distinct())
+            Assert.Equal(Ok, _host.PutParticipation({Seat(ComDirection.North, "H13", "Cid")})) ' one seat, no details: South stays
+            Assert.Equal({"", "Bob"}, _host.GetParticipation("H", 1, 1).Select(Function(p) p.FirstName).Order())
             Assert.Equal(Ok, _host.DeleteParticipation(False, "H", 1, 1, ComDirection.North))
             Assert.Equal(Ok, _host.DeleteParticipation(False, "H12", 1))
             Assert.Empty(_host.GetParticipation("H"))
@@ -199,6 +207,7 @@ Namespace HostCommander008
             Assert.Equal(Ok, _host.AckEventData(id))
             Assert.Equal({id + 1}, _host.PollNewEventData().Select(Function(i) i.Id))
             _device.Terminal("tdcall J 5 W 3")
+            Assert.InRange(_host.GetTDCalls("J", 5).Single().TimeStamp, Date.Now.AddDays(-1), Date.Now.AddDays(1))
             Assert.Equal({(4, ComDirection.East, 2), (5, ComDirection.West, 3)}, _host.GetTDCalls("J").Select(Function(c) (c.TableNumberID, c.Direction, c.RoundID)).Order())
 
             For number = 4 To 5
