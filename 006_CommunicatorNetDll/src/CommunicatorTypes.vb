@@ -10,6 +10,8 @@ Namespace Global.CommunicatorTypes
     Public Class CommunicationResult
         Public Property Success As Boolean
         Public Property Errors As List(Of String)
+        ' What the service sends back (a session, the online sessions' ids) as Json.NET reads it; its ToString gives the JSON.
+        Public Property Data As Object
     End Class
 
     Public Class IsSessionAliveRequest : Inherits CommunicationRequest : End Class

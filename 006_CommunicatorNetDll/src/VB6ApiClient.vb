@@ -206,6 +206,7 @@ Public Class VB6ApiClient
         For Each rule As LoggingRule In rules.Where(Function(x) ennr.IsMatch(x.Targets(0).Name))
             If Not rule.IsLoggingEnabledForLevel(logLevel) Then rule.EnableLoggingForLevel(logLevel)
         Next
+        LogManager.ReconfigExistingLoggers()
 
         ' This is logged at Debug, so it appears only if Debug is enabled for this class's logger.
         Logger.Log(NLog.LogLevel.Debug, "RCW:  Just changed NLog LogLevel in RestClientWrapper")

@@ -314,7 +314,7 @@ public class UpdateChecker : IUpdateChecker
             var destinationPath = Path.Combine(stagingFolder, fileName);
 
             // Create progress reporter
-            var progress = new Progress<DownloadProgress>(p =>
+            var progress = new SyncProgress(p =>
             {
                 OnProgressChanged(p);
             });
@@ -693,6 +693,12 @@ public class UpdateChecker : IUpdateChecker
             targetFolder,
             executableName,
             _logger);
+    }
+
+    // Reports on the downloading thread; Progress<T> would post each report to the thread pool, out of order and after completion.
+    private sealed class SyncProgress(Action<DownloadProgress> report) : IProgress<DownloadProgress>
+    {
+        public void Report(DownloadProgress value) => report(value);
     }
 
     private void OnProgressChanged(DownloadProgress progress)

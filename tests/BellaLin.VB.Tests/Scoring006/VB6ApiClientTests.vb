@@ -70,7 +70,9 @@ Namespace Scoring006
                 Assert.True((Await _client.InitializeSessionAsync(New SessionInitializerRequest With {.internalid = id})).Success)
                 Assert.True((Await _client.IsSessionAliveAsync(New IsSessionAliveRequest With {.internalid = id})).Success)
             Next
-            Assert.True((Await _client.RetrieveSessionAsync(New SessionRetrievalRequest With {.internalid = "s1"})).Success)
+            Dim retrieved = Await _client.RetrieveSessionAsync(New SessionRetrievalRequest With {.internalid = "s1"})
+            Assert.True(retrieved.Success)
+            Assert.Equal("Session s1", retrieved.Data("name").ToString())
             Assert.True((Await _client.FinishSessionAsync(New SessionFinisherRequest With {.internalid = "s1"})).Success)
             Assert.False((Await _client.IsSessionAliveAsync(New IsSessionAliveRequest With {.internalid = "s1"})).Success)
             Assert.True((Await _client.IsSessionAliveAsync(New IsSessionAliveRequest With {.internalid = "s2"})).Success)
@@ -84,15 +86,22 @@ Namespace Scoring006
             Assert.True((Await _client.UpdateBoardResultsAsync(New BoardResultsUpdaterRequest With {.internalid = "u1", .boardresults = results})).Success)
             Assert.True((Await _client.UpdateSessionRankingsAsync(New SessionRankingsUpdaterRequest With {.internalid = "u1", .rankings = New List(Of Object) From {New With {.pair = 1, .rank = 1}}})).Success)
             Assert.True((Await _client.UpdateTdCallsAsync(New TdCallRequest With {.internalid = "u1", .tdCalls = New List(Of Object) From {New With {.table = 3}}})).Success)
+            Dim boardResults = (Await _client.RetrieveSessionAsync(New SessionRetrievalRequest With {.internalid = "u1"})).Data("boardresults")
+            Assert.Equal(40, boardResults.Count)
+            Assert.Equal("3NT", boardResults(0)("contract").ToString())
         End Function
 
         <Fact>
         Public Async Function OnlineEventAnswersItsQueries() As Task
             Await Create("o1")
             Assert.True((Await _client.InitializeOnlineEventAsync(New SessionInitializeOnlineEventRequest With {.internalid = "o1"})).Success)
-            Assert.True((Await _client.GetOnlineSessionsAsync(New RetrieveOnlineSessionsRequest())).Success)
-            Assert.True((Await _client.GetOnlineBoardResultsAsync(New SessionBoardResultsRetrievalRequest With {.internalid = "o1", .clubNumber = "12", .verificationCode = "a&b=c", .resultQueue = "0"})).Success)
-            Assert.True((Await _client.RetrieveOnlineDataAsync(New SessionOnlineDataRetrievalRequest With {.internalid = "o1", .clubNumber = "12", .verificationCode = "x", .players = "true", .boardResults = "true"})).Success)
+            Dim online As String() = (Await _client.GetOnlineSessionsAsync(New RetrieveOnlineSessionsRequest())).Data.ToObject(Of String())()
+            Assert.Equal({"o1"}, online)
+            For Each result As CommunicationResult In {Await _client.GetOnlineBoardResultsAsync(New SessionBoardResultsRetrievalRequest With {.internalid = "o1", .clubNumber = "12", .verificationCode = "a&b=c", .resultQueue = "0"}),
+                                                       Await _client.RetrieveOnlineDataAsync(New SessionOnlineDataRetrievalRequest With {.internalid = "o1", .clubNumber = "12", .verificationCode = "x", .players = "true", .boardResults = "true"})}
+                Assert.True(result.Success)
+                Assert.Equal("Session o1", result.Data("name").ToString())
+            Next
         End Function
 
         <Fact>
@@ -124,6 +133,26 @@ Namespace Scoring006
             Assert.StartsWith("External error:", timedOut.Errors.Single())
             Assert.Contains("Timeout", timedOut.Errors.Single())
         End Function
+    End Class
+
+    ' NLog's configuration is global, and the adapter's tests replace it, so this runs alone.
+    <CollectionDefinition(NameOf(VB6ApiClientLoggingTests), DisableParallelization:=True)>
+    <Collection(NameOf(VB6ApiClientLoggingTests))>
+    Public Class VB6ApiClientLoggingTests
+        <Fact>
+        Public Sub SetLogLevelEnablesTheLevelOnTheMatchingRules()
+            Dim memory As New NLog.Targets.MemoryTarget("memory")
+            Dim config As New NLog.Config.LoggingConfiguration()
+            config.AddRule(NLog.LogLevel.Info, NLog.LogLevel.Fatal, memory)
+            NLog.LogManager.Configuration = config
+            Try
+                Dim client As New VB6ApiClient("http://127.0.0.1:1")
+                client.setLogLevel(NLog.LogLevel.Debug, "^mem")
+                Assert.Contains(memory.Logs, Function(line) line.Contains("DEBUG") AndAlso line.Contains("Just changed NLog LogLevel"))
+            Finally
+                NLog.LogManager.Configuration = Nothing
+            End Try
+        End Sub
     End Class
 
 End Namespace

@@ -40,10 +40,17 @@ Namespace Updater008
 
         <Fact>
         Public Async Function FindsAndDownloadsAnUpdate() As Task
-            Dim full As New TaskCompletionSource()
-            AddHandler _checker.OnDownloadProgress, Sub(percent) If percent = 100 Then full.TrySetResult()
+            Dim progress As New List(Of Integer)
+            Dim atCompletion As New TaskCompletionSource(Of Integer())
+            AddHandler _checker.OnDownloadProgress, Sub(percent)
+                                                        Threading.Thread.Sleep(20) ' as a host's handler takes its time
+                                                        progress.Add(percent)
+                                                    End Sub
+            AddHandler _checker.OnUpdateCheckCompleted, Sub(status, latest, required) atCompletion.TrySetResult(progress.ToArray())
             Assert.Equal("Downloaded 2.0.0.0 True", Await Check("1.0.0.0"))
-            Await full.Task.WaitAsync(TimeSpan.FromSeconds(20)) ' progress is posted to the thread pool and may come after completion
+            Dim seen = Await atCompletion.Task ' the progress raised before completion, in order up to 100
+            Assert.Equal(seen.Order(), seen)
+            Assert.Equal(100, seen.Last())
             Dim staged = Path.Combine(_staging, _id & "_2.0.0.0.exe")
             Assert.Equal({"Downloaded", staged, "2.0.0.0", "notes", "True", ""},
                          {_checker.GetLastStatus(), _checker.GetDownloadedFilePath(), _checker.GetLatestVersion(), _checker.GetReleaseNotes(), _checker.GetIsRequired().ToString(), _checker.GetLastError()})
