@@ -22,7 +22,7 @@ Namespace Adapter008
             Dim c = New ComCommunicatorFactory2().GetTcpCommunicator()
             Assert.Equal(ComCommunicationResult.Executed, c.Connect()) ' connect, heartbeat echo, then the clock update
             _device.Terminal("tdcall C 1 N") ' stamped with the device clock
-            Assert.InRange(c.BM3.GetTDCalls("C", Nothing).Result.Single().Timestamp, DateTimeOffset.UtcNow.AddDays(-1).ToUnixTimeSeconds(), Long.MaxValue)
+            Assert.InRange(c.BM3.GetTDCalls("C", Nothing).Result.Single().Timestamp, DateTimeOffset.UtcNow.AddMinutes(-1).ToUnixTimeSeconds(), Long.MaxValue)
             Dim info = c.GetServerInfo()
             Assert.Equal({1, 1}, {info.ServerVersion, info.CommandVersion})
             Assert.Equal({"standin", "BM3-STANDIN", "0.3"}, {info.Build, info.SerialNumber, info.HardwareVersion})

@@ -208,6 +208,7 @@ Namespace HostCommander008
             Assert.Equal({id + 1}, _host.PollNewEventData().Select(Function(i) i.Id))
             _device.Terminal("tdcall J 5 W 3")
             Assert.InRange(_host.GetTDCalls("J", 5).Single().TimeStamp, Date.Now.AddDays(-1), Date.Now.AddDays(1))
+            Assert.False(_host.GetTDCalls("J", 4).Single().Connected) ' no bridgemate at that seat
             Assert.Equal({(4, ComDirection.East, 2), (5, ComDirection.West, 3)}, _host.GetTDCalls("J").Select(Function(c) (c.TableNumberID, c.Direction, c.RoundID)).Order())
 
             For number = 4 To 5
