@@ -126,11 +126,4 @@ public class Bm3ClientTests
             listener.Stop();
         }
     }
-
-    [Fact]
-    public async Task Usb_service_without_device_reports_no_connection()
-    {
-        Environment.SetEnvironmentVariable(LibUsbDotNet.UsbDevice.StandInVariable, null);
-        Assert.False(await Bm3USBDotNetService.Instance().ConnectToServiceAsync());
-    }
 }

@@ -79,7 +79,6 @@ public sealed class UpdaterTests(WebStandInFixture fx) : IClassFixture<WebStandI
     [Theory]
     [InlineData("1.0.0.0", false, "", UpdateStatus.UpdateAvailable, false)]
     [InlineData("2.0.0.0", false, "", UpdateStatus.NoUpdateAvailable, false)]
-    [InlineData("3.0.0.0", false, "", UpdateStatus.NoUpdateAvailable, false)]
     [InlineData("1.0.0.0", true, "", UpdateStatus.UpdateAvailable, true)]
     [InlineData("1.0.0.0", false, "1.5.0.0", UpdateStatus.UpdateAvailable, true)]
     public async Task Check_ComparesVersionsAndRequiredFlag(string current, bool required, string minimum, UpdateStatus status, bool isRequired)

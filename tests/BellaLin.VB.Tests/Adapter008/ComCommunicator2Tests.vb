@@ -99,7 +99,7 @@ Namespace Adapter008
                 c.BM3.PutMovementAsync("M", 1, round, B3I_Moment.NotSet, 1, round + 1, Nothing, Nothing, Nothing, Nothing, 0, 0, "", 0, 0).Wait()
                 c.BM3.PutBoardAsync("M", 1, round, New List(Of Integer) From {2 * round - 1, 2 * round}).Wait()
             Next
-            Dim movements = c.GetMovements("M").OrderBy(Function(m) m.RoundNumber).ToArray() ' the stand-in answers in store order
+            Dim movements = c.GetMovements("M").ToArray() ' the stand-in answers in key order
             Assert.Equal({1, 2}, movements.Select(Function(m) m.RoundNumber))
             Assert.Equal({1, 2}, movements(0).GetBoardNumbers())
             Assert.Equal({1, 2}, c.GetMovements().Single(Function(m) m.SectionLetters = "M" AndAlso m.RoundNumber = 1).GetBoardNumbers())

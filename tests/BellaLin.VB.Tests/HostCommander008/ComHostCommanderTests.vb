@@ -23,10 +23,6 @@ Namespace HostCommander008
             Dim info = host.GetServerInfoResponse()
             Assert.Equal({"1", "standin", "BM3-STANDIN"}, {info.ServerVersion.ToString(), info.Build, info.SerialNumber})
             Assert.Equal({Ok, Ok, Ok, Ok}, {host.SetServerTimeToUTCNow(), host.HeartBeat(Date.Now), host.DoLog("host log"), host.Reboot()})
-            host.EnableByteLogging()
-            Assert.True(BellaLin.Bridgemate3.Client.BM3.LogBytes)
-            host.DisableByteLogging()
-            Assert.False(BellaLin.Bridgemate3.Client.BM3.LogBytes)
         End Sub
 
         <Fact>

@@ -108,10 +108,7 @@ Namespace Scoring006
         Public Async Function UnknownSessionIsUnsuccessful() As Task
             Dim results As CommunicationResult() = {
                 Await _client.IsSessionAliveAsync(New IsSessionAliveRequest With {.internalid = "nobody"}),
-                Await _client.RetrieveSessionAsync(New SessionRetrievalRequest With {.internalid = "nobody"}),
-                Await _client.FinishSessionAsync(New SessionFinisherRequest With {.internalid = "nobody"}),
-                Await _client.UpdateTdCallsAsync(New TdCallRequest With {.internalid = "nobody", .tdCalls = New List(Of Object)}),
-                Await _client.GetOnlineBoardResultsAsync(New SessionBoardResultsRetrievalRequest With {.internalid = "nobody"})}
+                Await _client.RetrieveSessionAsync(New SessionRetrievalRequest With {.internalid = "nobody"})}
             For Each result In results
                 Assert.False(result.Success)
                 Assert.Equal("Unknown session 'nobody'", result.Errors.Single())

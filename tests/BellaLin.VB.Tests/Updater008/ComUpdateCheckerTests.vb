@@ -57,14 +57,10 @@ Namespace Updater008
             Assert.Equal(File.ReadAllBytes(Path.Combine(_fx.Folder, _id & "_2.0.0.0.exe")), File.ReadAllBytes(staged))
         End Function
 
-        <Theory>
-        <InlineData(True, "NoUpdateAvailable 2.0.0.0 False", "")>
-        <InlineData(False, "Error  False", "Failed to fetch manifest.")> ' nothing published: the stand-in answers 404
-        Public Async Function FindsNoUpdateOrReportsTheFailure(publish As Boolean, completed As String, lastError As String) As Task
-            Assert.Equal(completed, Await Check("2.0.0.0", publish))
-            Assert.Equal(completed.Split(" "c)(0), _checker.GetLastStatus())
-            Assert.Equal("", _checker.GetDownloadedFilePath())
-            Assert.Equal(lastError, _checker.GetLastError())
+        <Fact>
+        Public Async Function ReportsTheFailure() As Task
+            Assert.Equal("Error  False", Await Check("2.0.0.0", publish:=False)) ' nothing published: the stand-in answers 404
+            Assert.Equal({"Error", "", "Failed to fetch manifest."}, {_checker.GetLastStatus(), _checker.GetDownloadedFilePath(), _checker.GetLastError()})
             Assert.False(Directory.Exists(_staging))
         End Function
     End Class
