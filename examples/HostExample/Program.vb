@@ -19,7 +19,12 @@ Module Program
         ' Bridgemate 3 communicator (008) over TCP to the device on port 8999
         Dim communicator = New ComCommunicatorFactory2().GetTcpCommunicator()
         Console.WriteLine($"Adapter version: {communicator.GetVersionInfo()}")
-        Console.WriteLine($"Connect: {communicator.Connect()} {communicator.LastError}")
+        Try
+            Console.WriteLine($"Connect: {communicator.Connect()}")
+        Catch ex As Exception ' a failed connect raises an error to the host, as COM does
+            Console.WriteLine($"Connect: {communicator.LastErrorCode} {communicator.LastError}")
+            Return
+        End Try
         Dim info = communicator.GetServerInfo()
         If info IsNot Nothing Then
             Console.WriteLine($"Server version {info.ServerVersion}, protocol {info.CommandVersion}, hardware {info.HardwareVersion}")
