@@ -6,7 +6,6 @@ namespace BellaLin.Framework.Net5.Interfaces
 
     public interface ILoggingService
     {
-        string Name { get; }
         bool IsDebugEnabled { get; }
         bool IsErrorEnabled { get; }
         bool IsFatalEnabled { get; }
@@ -14,7 +13,6 @@ namespace BellaLin.Framework.Net5.Interfaces
         bool IsTraceEnabled { get; }
         bool IsWarnEnabled { get; }
         bool SupportsDynamicLoggingPath { get; }
-        event EventHandler<string> MessageLogged;
         void Debug(Exception exception);
         void Debug(string format, params object[] args);
         void Debug(Exception exception, string format, params object[] args);
@@ -38,20 +36,10 @@ namespace BellaLin.Framework.Net5.Interfaces
 
     public interface ILoggingService<TSource, TCategory> : ILoggingService
     {
-        void Debug(TSource source, TCategory category, string message);
-        void Error(TSource source, TCategory category, string message);
-        void Error(TSource source, TCategory category, Exception ex);
-        void Fatal(TSource source, TCategory category, string message);
-        void Fatal(TSource source, TCategory category, Exception ex);
-        void Info(TSource source, TCategory category, string message);
-        void Trace(TSource source, TCategory category, string message);
-        void Warn(TSource source, TCategory category, string message);
-        void Warn(TSource source, TCategory category, Exception ex);
     }
 
     public interface IErrorHandler
     {
-        void HandleError(object sender, Exception ex);
     }
 
     public interface IGlobalEventConsumer<TEventArgs> where TEventArgs : EventArgs
@@ -60,8 +48,5 @@ namespace BellaLin.Framework.Net5.Interfaces
 
     public interface IEventNotification<TEventArgs> where TEventArgs : EventArgs
     {
-        void Subscribe(IGlobalEventConsumer<TEventArgs> subscriber);
-        void Unsubscribe(IGlobalEventConsumer<TEventArgs> subscriber);
-        System.Threading.Tasks.Task Notify(TEventArgs args);
     }
 }

@@ -10,8 +10,6 @@ namespace BellaLin.Framework.Net5.Logging
     {
         public bool SupportsDynamicLoggingPath => true;
 
-        public event EventHandler<string> MessageLogged;
-
         public void Debug(Exception exception) => Debug(exception, exception?.Message);
         public void Error(Exception exception) => Error(exception, exception?.Message);
         public void Error(object sender, Exception exception) => Error(exception, "{0}: {1}", sender, exception?.Message);
