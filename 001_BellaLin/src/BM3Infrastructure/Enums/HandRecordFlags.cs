@@ -8,7 +8,7 @@ namespace BM3Infrastructure.Enums
     /// no trump.
     /// </summary>
     [Flags]
-    public enum HandRecordFlags
+    public enum HandRecordFlags : long
     {
         none = 0,
         northSpadesFlag = 1 << 0,
@@ -50,11 +50,11 @@ namespace BM3Infrastructure.Enums
         dd_southClubsFlag = 1 << 29,
         dd_southNoTrumpFlag = 1 <<30,
 
-        dd_westSpadesFlag = 1 <<31,
-        dd_westHeartsFlag = 1 <<32,
-        dd_westDiamondsFlag = 1 <<33,
-        dd_westClubsFlag = 1 <<34,
-        dd_westNoTrumpFlag = 1 <<35,
+        dd_westSpadesFlag = 1L <<31,
+        dd_westHeartsFlag = 1L <<32,
+        dd_westDiamondsFlag = 1L <<33,
+        dd_westClubsFlag = 1L <<34,
+        dd_westNoTrumpFlag = 1L <<35,
 
         /// <summary>
         /// Combines all sixteen card-holding flags for the four hands.
