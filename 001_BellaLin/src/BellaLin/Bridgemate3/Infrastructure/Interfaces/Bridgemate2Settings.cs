@@ -349,8 +349,11 @@ public class Bridgemate2Settings : IBridgemate2Settings, System.ComponentModel.D
         AutoShutDownBPC = AutoShutDownBPC ?? defaults.AutoShutDownBPC;
         BM2AutoBoardNumber = BM2AutoBoardNumber ?? defaults.BM2AutoBoardNumber;
         // The recap getters never return null, so these assignments never take the default. They
-        // still run the setters and rewrite ScoreRecapOption from the private flags. This happens
-        // before the ScoreRecapOption line below, so that line rarely finds null.
+        // still run the setters and rewrite ScoreRecapOption from the private flags, so the option
+        // is filled first and the flags are set to match it.
+        ScoreRecapOption ??= defaults.ScoreRecapOption;
+        _bm2ScoreRecap = ScoreRecapOption is Bm2ScoreRecapOption.UseScoreRecap or Bm2ScoreRecapOption.AutomaticScoreRecap;
+        _bmAutoScoreRecap = ScoreRecapOption == Bm2ScoreRecapOption.AutomaticScoreRecap;
         BM2AutoShowScoreRecap = BM2AutoShowScoreRecap ?? defaults.BM2AutoShowScoreRecap;
         BM2ConfirmNP = BM2ConfirmNP ?? defaults.BM2ConfirmNP;
         BM2EnterHandRecord = BM2EnterHandRecord ?? defaults.BM2EnterHandRecord;
@@ -374,8 +377,8 @@ public class Bridgemate2Settings : IBridgemate2Settings, System.ComponentModel.D
         BM2ResultsOverview = BM2ResultsOverview ?? defaults.BM2ResultsOverview;
         BM2ScoreCorrection = BM2ScoreCorrection ?? defaults.BM2ScoreCorrection;
         ScoreRecapOption = ScoreRecapOption ?? defaults.ScoreRecapOption;
-        // Reassigning here runs SetScoreRecap again with the current private flags, so the
-        // ScoreRecapOption filled in just above can change.
+        // Reassigning here runs SetScoreRecap again with the current private flags, which
+        // match the ScoreRecapOption filled in earlier.
         BM2ScoreRecap = BM2ScoreRecap ?? defaults.BM2ScoreRecap;
         BM2ShowPlayerNames = BM2ShowPlayerNames ?? defaults.BM2ShowPlayerNames;
         BM2SummaryPoints = BM2SummaryPoints ?? defaults.BM2SummaryPoints;
