@@ -514,11 +514,11 @@ public class DefaultBridgemate3Options : IBridgemate3Settings, IBridgemateSettin
     public bool IsDefault => true;
 
     /// <summary>
-    /// Returns a shallow copy of this instance, cast to CompositeBridgemate3Options.
+    /// Returns a shallow copy of this instance, cast to IBridgemate3Settings.
     /// </summary>
     public virtual IBridgemate3Settings DefaultBM3Settings()
     {
-        return (CompositeBridgemate3Options)this.MemberwiseClone();
+        return (IBridgemate3Settings)this.MemberwiseClone();
     }
 
     /// <summary>
