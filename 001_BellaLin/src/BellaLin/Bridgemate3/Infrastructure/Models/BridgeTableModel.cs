@@ -113,9 +113,9 @@ public class BridgeTableModel : Model, IEquatable<BridgeTableModel>
         return other.TableNumberId == TableNumberId && other.SectionLetterId == SectionLetterId;
     }
     /// <summary>
-    /// A non-null object of another type makes the cast throw instead of returning false.
+    /// A non-null object of another type returns false.
     /// </summary>
-    public override bool Equals(object? obj) => Equals((BridgeTableModel)obj);
+    public override bool Equals(object? obj) => Equals(obj as BridgeTableModel);
 
     public override int GetHashCode() => TableNumberId;
 
