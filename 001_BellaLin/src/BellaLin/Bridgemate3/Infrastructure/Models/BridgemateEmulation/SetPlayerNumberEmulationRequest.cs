@@ -24,7 +24,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models.BridgemateEmulation
 
         public SetPlayerNumberEmulationRequest(string playerNumber, byte roundNumber, ExtendedEmulationDirection direction, EmulationMoment moment)
         {
-            var isPlayerNumberRegex = new Regex(PlayerNumberRegex);
+            var isPlayerNumberRegex = new Regex($@"^(?:{PlayerNumberRegex})\z");
             if (!isPlayerNumberRegex.IsMatch(playerNumber))
             {
                 throw new ArgumentException($"Invalid playernumber: '{playerNumber}'");
