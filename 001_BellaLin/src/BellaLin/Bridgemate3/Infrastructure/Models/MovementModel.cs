@@ -206,16 +206,15 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
 
         public List<(int number, B3I_Direction direction)> GetAllParticipants()
         {
-            // Individual movements need all four seats set; a null seat throws
-            // InvalidOperationException on .Value.
+            // In individual movements an empty seat is listed as NoParticipant.
             if (this.IsIndividual())
             {
                 return new[]
                     {
-                        (this.North.Value, B3I_Direction.North),
-                        (this.East.Value, B3I_Direction.East),
-                        (this.South.Value, B3I_Direction.South),
-                        (this.West.Value, B3I_Direction.West),
+                        (this.North ?? NoParticipant, B3I_Direction.North),
+                        (this.East ?? NoParticipant, B3I_Direction.East),
+                        (this.South ?? NoParticipant, B3I_Direction.South),
+                        (this.West ?? NoParticipant, B3I_Direction.West),
                     }
                     .ToList();
             }
