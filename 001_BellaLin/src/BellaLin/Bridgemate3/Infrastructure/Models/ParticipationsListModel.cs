@@ -116,6 +116,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
                     if (winners == WinnersType.One)
                     {
                         movementsToScan.AddRange(movements.Where(m => m.RoundId > participationModel.RoundId
+                        && m.SectionLetterId == participationModel.SectionLetterId
                         && (m.PairNorthSouth == pairNumber || m.PairEastWest == pairNumber)));
                     }
                     else if (winners == WinnersType.Two)
@@ -123,11 +124,13 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
                         if (participationModel.ScoringSide == B3I_ScoringSide.NorthSouth)
                         {
                             movementsToScan.AddRange(movements.Where(m => m.RoundId > participationModel.RoundId
+                            && m.SectionLetterId == participationModel.SectionLetterId
                             && m.PairNorthSouth == pairNumber));
                         }
                         if (participationModel.ScoringSide == B3I_ScoringSide.EastWest)
                         {
                             movementsToScan.AddRange(movements.Where(m => m.RoundId > participationModel.RoundId
+                            && m.SectionLetterId == participationModel.SectionLetterId
                             && m.PairEastWest == pairNumber));
                         }
                     }
