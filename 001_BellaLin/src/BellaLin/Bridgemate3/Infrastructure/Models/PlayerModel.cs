@@ -183,9 +183,9 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
             {
                 return false;
             }
-            // Names are compared exactly and case-sensitively. If either FirstName is null, this
-            // throws.
-            if (FirstName.Equals(otherPlayer.FirstName) && LastName.Equals(otherPlayer.LastName))
+            // Names are compared exactly and case-sensitively. Names that were never assigned
+            // match only other unassigned names.
+            if (string.Equals(FirstName, otherPlayer.FirstName) && string.Equals(LastName, otherPlayer.LastName))
             {
                 // A null country code counts the same as an empty one.
                 if ((CountryCode ?? "").Equals((otherPlayer.CountryCode ?? "")))
