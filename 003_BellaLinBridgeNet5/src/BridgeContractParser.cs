@@ -22,8 +22,13 @@ namespace BellaLin.Bridge.Net5
         public BridgeContract Parse(string contractString)
         {
             // Upper-casing here lets every later switch compare against capitals only; an empty or
-            // whitespace-only input throws at the Substring call below.
+            // whitespace-only input gives null before the Substring call below.
             var contract = contractString.Trim().ToUpper();
+            if (contract.Length == 0)
+            {
+                return null;
+            }
+
             var result = new BridgeContract();
             switch (contract.Substring(0,1))
             {
@@ -141,7 +146,7 @@ namespace BellaLin.Bridge.Net5
             // The pattern is not anchored at the end, so trailing text after a valid contract is
             // ignored; the result part accepts = or C for made, +1 to +6, and -1 to -13.
             var regex = new Regex(
-                @"(?<level>^[1-7])(?<denomination>[kcrdhs]|(s?a)|(nt?))\s*(?<stake>([dr]|xx?)?)(?<direction>(n(z|s)?)|((e|o)w?)|[zsw])?\s*(?<result>[c=]|(\+[1-6])|(-([2-9]|1[0-3]?)))(?<leadsuit>[ckdrhs])?(?<leadcard>([a23456789bjvqhk])|10)?",
+                @"(?<level>^[1-7])(?<denomination>[kcrdhs]|(s?a)|(nt?))\s*(?<stake>([dr]|xx?)?)(?<direction>(n(z|s)?)|((e|o)w?)|[zsw])?\s*(?<result>[c=]|(\+[1-6])|(-([2-9]|1[0-3]?)))(?<leadsuit>[ckdrhs])?(?<leadcard>([a23456789tbjvqhk])|10)?",
                 RegexOptions.IgnoreCase);
             var match = regex.Match(parseString);
             if (!match.Success)

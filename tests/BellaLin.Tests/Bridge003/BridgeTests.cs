@@ -48,6 +48,7 @@ namespace BellaLin.Tests.Bridge003
 
         [Theory]
         [InlineData("4HXN-1SA", "4 H x", "-1", "SA", "N", "")]
+        [InlineData("4HXN-1ST", "4 H x", "-1", "S10", "N", "")]
         [InlineData("3nts+1", "3 NT", "+1", "", "S", "")]
         [InlineData("6SNS=", "6 S", "=", "", "NS", "")]
         [InlineData("2KxxO=", "2 C xx", "=", "", "E", "")]
@@ -65,6 +66,7 @@ namespace BellaLin.Tests.Bridge003
         [Theory]
         [InlineData("8HN=")]   // no such level
         [InlineData("4S=")]    // no declarer
+        [InlineData("  ")]     // nothing typed
         public void MalformedContractIsRejected(string text)
         {
             Assert.Null(BridgeContract.Parse(text));
