@@ -299,10 +299,9 @@ namespace BellaLin.Bridge.Net5.Domain
             }
             if (contract.Level == ContractLevel.Artificial)
             {
-                // Only the own artificial level is copied, so the source's opponent level is
-                // dropped. The Denomination and Stake assignments below then overwrite what
-                // SetArtificialResult reset.
-                SetArtificialResult(contract.ArtificialResultLevel);
+                // Both the own and the opponent artificial levels are copied. The Denomination and
+                // Stake assignments below then overwrite what SetArtificialResult reset.
+                SetArtificialResult(contract.ArtificialResultLevel, contract.OpponentArtificialResultLevel);
             }
             else
             {
