@@ -40,7 +40,7 @@ namespace BellaLin.Bridge.Net5.Domain
         public const int TenHCP = 0;
 
         /// <summary>
-        /// Cached hash code, filled on the first GetHashCode call. Clear, ClearToVoids and the suit
+        /// Last hash code, refreshed on every GetHashCode call. Clear, ClearToVoids and the suit
         /// setters never reset it, and Clone copies it along with everything else.
         /// </summary>
         private int? _hash;
@@ -946,7 +946,7 @@ namespace BellaLin.Bridge.Net5.Domain
         {
             foreach (BridgeCards card in this.NextSuitOfCards())
             {
-                target.SetSuit(card.Owner, card.Suit, card.Value);
+                target.SetSuit(card.Owner, card.Suit, this.GetSuit(card.Owner, card.Suit));
             }
         }
 
@@ -1204,22 +1204,19 @@ namespace BellaLin.Bridge.Net5.Domain
         /// </returns>
         public override int GetHashCode()
         {
-            // The hash is computed once. Later changes to the holdings do not alter the returned
-            // value.
-            if (!this._hash.HasValue)
+            // The hash is computed from the current holdings on every call, so it follows later
+            // changes to the holdings.
+            // Multiplication may overflow, and unchecked lets it wrap instead of throwing.
+            unchecked
             {
-                // Multiplication may overflow, and unchecked lets it wrap instead of throwing.
-                unchecked
-                {
-                    // Only four holdings feed the hash, one per player. Equal records share all of
-                    // them, so equal records still hash alike.
-                    int hash = 23;
-                    hash = (hash * 31) + (int)this.NorthClubs.ToCardFlags();
-                    hash = (hash * 31) + (int)this.EastDiamonds.ToCardFlags();
-                    hash = (hash * 31) + (int)this.SouthHearts.ToCardFlags();
-                    hash = (hash * 31) + (int)this.WestSpades.ToCardFlags();
-                    this._hash = hash;
-                }
+                // Only four holdings feed the hash, one per player. Equal records share all of
+                // them, so equal records still hash alike.
+                int hash = 23;
+                hash = (hash * 31) + (int)this.NorthClubs.ToCardFlags();
+                hash = (hash * 31) + (int)this.EastDiamonds.ToCardFlags();
+                hash = (hash * 31) + (int)this.SouthHearts.ToCardFlags();
+                hash = (hash * 31) + (int)this.WestSpades.ToCardFlags();
+                this._hash = hash;
             }
 
             return this._hash.Value;

@@ -136,6 +136,9 @@ namespace BellaLin.Tests.Bridge003
             Assert.Equal(PlayerDirection.West, handrecord.GetOwnerForCards()[(Suit.Clubs, CardFlags.Ten)]);
             Assert.Equal(new[] { 17, 13, 9, 1 }, handrecord.GetHonourCountPointsDictionary().Values);
             Assert.Equal(handrecord, Deal(pbn));
+            var copy = new BridgeHandrecord();
+            handrecord.CopySuitsTo(copy);
+            Assert.Equal(handrecord, copy);
             Assert.Equal(CardFlags.Ace | CardFlags.Eight | CardFlags.Four,
                 BridgeHandrecord.CalculateRemainingHand(handrecord.EastClubs, handrecord.SouthClubs, handrecord.WestClubs));
 
