@@ -363,7 +363,7 @@ namespace BellaLin.Bridge.Net5.Validation
                     AddError(new MovementValidationResult(
                         string.Format(Resources.MovementValidator_Error_BoardgroupNumberMoreThanNumberOfBoardgroupsInMovement,
                             seating.BoardGroup,
-                            Seating.BoardGroups[seating.BoardGroup],
+                            Seating.BoardGroups.SafeGet(seating.BoardGroup),
                             movement.NumberOfBoardGroups),
                         MovementValidationError.SeatingValueIsOutOfRange, boardgroupNumber: seating.BoardGroup));
                 }
