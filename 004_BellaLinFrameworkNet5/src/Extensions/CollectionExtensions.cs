@@ -498,14 +498,14 @@ namespace BellaLin.Framework.Net5.Extensions
 
 			foreach (var existingItem in collection)
 			{
-				// A result of exactly ±1 is assumed; comparers that return other magnitudes never
-				// match, so the item is appended at the end.
+				// Only the sign of the result is used, so comparers that return other magnitudes
+				// match as well.
 				var compareResult = existingItem.CompareTo(itemToInsert);
 				
 				if (doNotInsertIfExists && compareResult == 0)
 					return;
 				
-				if (compareResult == directionFactor)
+				if (Math.Sign(compareResult) == directionFactor)
 				{
 					beforeItem = existingItem;
 					foundPreviousItem = true;
