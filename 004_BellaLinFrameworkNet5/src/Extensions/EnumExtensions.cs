@@ -177,9 +177,8 @@ namespace BellaLin.Framework.Net5.Extensions
             var test = enumValue & mask;
             // The mask must be one run of ones, otherwise CountSetBits throws.
             var numberOfScores = mask.CountSetBits(true);
-            var fist = test.GetHighestSetBit();
-            // With a mask that selects no set bits, test is zero and the shift distance is
-            // computed from highest bit zero.
+            var fist = mask.GetHighestSetBit();
+            // With a mask that selects no set bits, test is zero and so is the result.
             var result = (test >> (fist - numberOfScores + 1));
             return result;
         }
@@ -194,9 +193,9 @@ namespace BellaLin.Framework.Net5.Extensions
             {
                 throw new ArgumentOutOfRangeException(string.Format("The position {0} is out of range for a 32 bit integer.", position));
             }
-            if (bits > (2 << position))
+            if (bits > (2L << position))
             {
-                throw new ArgumentOutOfRangeException(string.Format("The bits {0} must be smaler than or equal to {1}.", bits, (2 << position)));
+                throw new ArgumentOutOfRangeException(string.Format("The bits {0} must be smaler than or equal to {1}.", bits, (2L << position)));
             }
             // With a length of 32 or more the shift count wraps in C#, so the mask is only right
             // for lengths below 32.
