@@ -151,7 +151,12 @@ namespace BellaLin.Framework.Net5.IO
 		/// <param name="parentPath">The parent path.</param>
 		/// <returns>Whether the target is within the parent.</returns>
 		public static bool IsInPath(this string fullPath, string parentPath) =>
-			fullPath.StartsWith(parentPath);
+			fullPath.StartsWith(parentPath, StringComparison.Ordinal) &&
+			(fullPath.Length == parentPath.Length ||
+			 parentPath.EndsWith(Path.DirectorySeparatorChar) ||
+			 parentPath.EndsWith(Path.AltDirectorySeparatorChar) ||
+			 fullPath[parentPath.Length] == Path.DirectorySeparatorChar ||
+			 fullPath[parentPath.Length] == Path.AltDirectorySeparatorChar);
 
 		/// <summary>
 		/// Attempts to find a related file with a different extension.
