@@ -17,8 +17,8 @@ namespace BellaLin.Framework.Net5.Interfaces
 		}
 
 		/// <summary>
-		/// Returns a null Task, not a completed one, so awaiting the result throws.
+		/// Returns a completed Task, so awaiting the result finishes immediately.
 		/// </summary>
-		public Task Notify(TEventArgs args) => null;
+		public Task Notify(TEventArgs args) => Task.CompletedTask;
 	}
 }
