@@ -52,9 +52,9 @@ namespace BellaLin.Framework.Net5.Logging
         {
             var nLogLevel = ToNlogLogLevel(minLevel);
 
-            // Starts from LogManager's global configuration and must not be null; the overload
-            // below creates an empty one first. The result is given to LogFactory.
-            var currentConfig = LogManager.Configuration;
+            // Starts from LogManager's global configuration, or from an empty one when none is
+            // loaded. The result is given to LogFactory.
+            var currentConfig = LogManager.Configuration ?? new NLog.Config.LoggingConfiguration();
 
             // Writes one file per logger name per day, e.g. "<newPath>/Orders_<yyyy-MM-dd>.log".
             // With both flags set, a line reads "longdate|LEVEL|message exception".
