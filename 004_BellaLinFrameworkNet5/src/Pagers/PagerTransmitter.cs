@@ -29,6 +29,11 @@ namespace BellaLin.Framework.Net5.Pagers
 
         public event EventHandler<string> OnChange;
 
+        public PagerTransmitter()
+        {
+            Class_Initialize();
+        }
+
         /* Class initializer and terminator subs */
         private void  Class_Initialize()
         {
