@@ -89,14 +89,17 @@ public class CommandProcessor
                 if (Bm3ServerClass.Bm3Server != null)
                     Bm3ServerClass.Bm3Server.send(p);
                 else
+                {
                     item.Item2(null);
+                    continue;
+                }
             }
             catch (Exception ex)
             {
                 DebugLogger.Error(ex);
-                // A failed send still falls through to the receive block, so the callback may be
-                // invoked twice for one item: once with null here and again after receive.
+                // A failed send skips the receive block, so the callback is invoked once with null.
                 item.Item2(null);
+                continue;
             }
 
             try
