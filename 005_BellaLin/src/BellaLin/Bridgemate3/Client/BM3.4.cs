@@ -211,10 +211,9 @@ public partial class BM3
             {
                 result.Add(bridgemate);
             }
-            // Single throws if the reply lists no bridgemate or more than one, so a MAC that
-            // matches nothing raises instead of returning null; null comes only from a reply of
-            // another type.
-            return result.Single();
+            // SingleOrDefault throws if the reply lists more than one bridgemate; a MAC that
+            // matches nothing returns null, as does a reply of another type.
+            return result.SingleOrDefault();
         }
 
         return null;
