@@ -86,11 +86,11 @@ public class Bm3UDPService : IBm3Services
     {
         var totalBytes = new List<byte>();
         // Get raw input from the answer
-        var bytes = new byte[255];
+        var bytes = new byte[64 * Kilobyte];
         try
         {
-            // One Receive returns a single datagram; bytes beyond the 255-byte buffer are not
-            // returned by this call.
+            // One Receive returns a single datagram; the buffer is large enough for any UDP
+            // datagram.
             int numBytes = Service.Receive(bytes);
             bytes = bytes.SubArray(0, numBytes);
         }
