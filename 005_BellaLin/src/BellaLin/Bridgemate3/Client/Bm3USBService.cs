@@ -182,8 +182,7 @@ public class Bm3USBService : IBm3Services
             connectSw.Start();
 
             var attempt = 1;
-            // Polls at most four times with 100 ms sleeps, about 0.4 s in all; the timeOut
-            // argument is not used to bound the wait.
+            // Polls with 100 ms sleeps until timeOut milliseconds have elapsed.
             do
             {
                 if (IsBM3ServerConnected())
@@ -196,7 +195,7 @@ public class Bm3USBService : IBm3Services
                 attempt++;
                 // Thread.Sleep blocks the calling thread even inside this async method.
                 Thread.Sleep(100);
-            } while (attempt < 5);
+            } while (connectSw.ElapsedMilliseconds < timeOut);
 
             // The count logged here is one higher than the attempts made, because attempt is
             // incremented after each failure.
