@@ -105,7 +105,7 @@ Namespace HostCommander008
             Dim first = _host.GetBridgemate("L", 1).Single()
             Assert.Equal((True, True), (first.ConnectedState, first.LockedState))
             Assert.Equal(1, _host.GetBridgemateByMac("02:00:00:00:00:41").TableNumberId)
-            Assert.Equal({Ok, Ok}, {_host.ForceBridgemateRefresh("L", 1), _host.LogOffBridgemate("L", 1, ComDirection.North)})
+            Assert.Equal({Ok, Ok, Ok}, {_host.ForceBridgemateRefresh("L", 1), _host.ForceBridgemateRefresh("", 1), _host.LogOffBridgemate("L", 1, ComDirection.North)})
             Assert.False(_host.GetBridgemate("L", 1).Single().ConnectedState)
             Assert.Equal(ComCommunicationResult.ValidationFailed, _host.LogOffBridgemate("", 1)) ' a table without its section
             Assert.Equal(Ok, _host.DeleteBridgemate("L", 2))

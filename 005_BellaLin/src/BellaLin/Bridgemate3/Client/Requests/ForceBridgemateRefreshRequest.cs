@@ -66,14 +66,13 @@ namespace BellaLin.Bridgemate3.Client.Requests
                         stream.Write8(SectionLetterId);
                     }
 
-                    // The value fields are checked one by one, independently of how the flags were
-                    // built above.
-                    if (TableNumberId.HasValue)
+                    // The value fields are written only when their flag was set above.
+                    if ((parameters & IncludedParameters.TableNumber) != 0)
                     {
                         stream.Write(BigEndian.ToBigEndian(TableNumberId.Value));
                     }
 
-                    if (Direction.HasValue)
+                    if ((parameters & IncludedParameters.Position) != 0)
                     {
                         stream.Write((byte)Direction.Value);
                     }
