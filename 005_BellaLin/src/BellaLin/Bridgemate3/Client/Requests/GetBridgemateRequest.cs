@@ -61,6 +61,7 @@ namespace BellaLin.Bridgemate3.Client.Requests
             this.ParameterFlags = inputStream.ReadByte();
             this.SectionLetterId = inputStream.ReadString8();
             this.TableNumberId = inputStream.ReadBigEndianInt32();       
+            this.Direction = (B3I_Direction)inputStream.ReadByte();
         }
     }
 }
