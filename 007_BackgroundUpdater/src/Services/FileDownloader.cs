@@ -89,11 +89,18 @@ namespace BackgroundUpdater.Services
                     var totalBytes = response.Content.Headers.ContentLength ?? expectedSize;
                     await DownloadToFileAsync(response, partialPath, FileMode.Create, 0, totalBytes, progress, cancellationToken).ConfigureAwait(false);
                 }
+                else if (existingLength > 0
+                    && response.StatusCode == HttpStatusCode.RequestedRangeNotSatisfiable
+                    && (response.Content.Headers.ContentRange?.Length ?? expectedSize) == existingLength)
+                {
+                    // The partial file already holds the whole body; only the rename remains.
+                    _logger.LogInfo($"Partial download already complete ({existingLength} bytes)");
+                }
                 else
                 {
-                    // Reached for fresh downloads and for resume replies other than 206 or 200; an
-                    // error status throws here and leaves any partial file untouched for the next
-                    // attempt.
+                    // Reached for fresh downloads and for other resume replies than 206, 200 or a
+                    // 416 for a complete file; an error status throws here and leaves any partial
+                    // file untouched for the next attempt.
                     response.EnsureSuccessStatusCode();
                     var totalBytes = response.Content.Headers.ContentLength ?? expectedSize;
                     await DownloadToFileAsync(response, partialPath, FileMode.Create, 0, totalBytes, progress, cancellationToken).ConfigureAwait(false);

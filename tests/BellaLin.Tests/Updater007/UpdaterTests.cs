@@ -94,12 +94,13 @@ public sealed class UpdaterTests(WebStandInFixture fx) : IClassFixture<WebStandI
     [InlineData(0, true)]   // fresh download
     [InlineData(1, true)]   // resumes from the right leading bytes
     [InlineData(2, false)]  // resumes after wrong leading bytes: the hash rejects the file
+    [InlineData(3, true)]   // the partial file already holds the whole body
     public async Task CheckAndDownload_DownloadsResumesAndVerifiesHash(int partial, bool ok)
     {
         var bytes = File.ReadAllBytes(Publish(fx.Folder, fx.BaseUrl));
         var dest = Path.Combine(_staging, _id + "_2.0.0.0.exe");
         Directory.CreateDirectory(_staging);
-        if (partial > 0) File.WriteAllBytes(dest + ".partial", partial == 1 ? bytes[..70_000] : new byte[70_000]);
+        if (partial > 0) File.WriteAllBytes(dest + ".partial", partial switch { 1 => bytes[..70_000], 2 => new byte[70_000], _ => bytes });
         var r = await Checker("1.0.0.0").CheckAndDownloadAsync();
         Assert.Equal(ok ? UpdateStatus.Downloaded : UpdateStatus.Error, r.Status);
         Assert.Equal(ok, File.Exists(dest));
