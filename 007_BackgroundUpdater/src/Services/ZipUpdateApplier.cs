@@ -88,6 +88,7 @@ public static class ZipUpdateApplier
         var scriptZipPath = zipFilePath.Replace("%", "%%");
 
         var scriptContent = $@"@echo off
+chcp 65001 >nul
 REM BackgroundUpdater - Apply zip update
 REM Waiting for process {currentPid} to exit...
 :wait
