@@ -32,6 +32,7 @@ public unsafe class UnmanagedBuffer : IDisposable {
 			// The 12 passed here is the size given for the native object being deleted; it must
 			// agree with how the object was allocated.
 			Module1.delete(a, (uint)12);
+			NativePointer = null;
 		}
 	}
 	private void ReleaseOnFinalize() {
