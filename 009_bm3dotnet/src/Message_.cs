@@ -18,6 +18,7 @@ namespace bm3dotnet {
 				// the whole 24-byte block is deleted.
 				Module1.tp((std.be*)((byte*)a + 8));
 				Module1.delete(a, (uint)24);
+				MessagePointer = null;
 			}
 		}
 		private void ReleaseOnFinalize() {
