@@ -186,7 +186,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
         {
             // Table 3501 itself is not a ghost here, while RoundModel.IsGhostRound does count
             // 3501; keep both in mind when changing either threshold.
-            get { return this.TableNumberId > 3501; }
+            get { return this.TableNumberId > BridgeTableModel.GhostTableThreshold; }
         }
 
         public ParticipationsListModel Participations { get; set; }

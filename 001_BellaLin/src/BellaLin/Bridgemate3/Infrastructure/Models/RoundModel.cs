@@ -96,7 +96,7 @@ public class RoundModel : Model
     /// </summary>
     public bool IsEmpty => !this.Movements.Any() || this.Movements.All(mov => mov.IsEmpty) || !this.BoardModel.BoardIds.Any();
 
-    public bool IsGhostRound => this.TableNumberId >= 3501;
+    public bool IsGhostRound => this.TableNumberId >= BridgeTableModel.GhostTableThreshold;
 
     public MovementListModel Movements { get; set; }
 
