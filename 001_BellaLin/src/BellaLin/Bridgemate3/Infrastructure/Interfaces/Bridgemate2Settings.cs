@@ -268,7 +268,7 @@ public class Bridgemate2Settings : IBridgemate2Settings, System.ComponentModel.D
         {
             _bm2ScoreRecap = value;
             // An auto flag that was never set counts as false, so setting only this property to
-            // true gives ManualScoreRecap.
+            // true gives UseScoreRecap.
             SetScoreRecap(_bm2ScoreRecap, _bmAutoScoreRecap ?? false);
         }
     }
