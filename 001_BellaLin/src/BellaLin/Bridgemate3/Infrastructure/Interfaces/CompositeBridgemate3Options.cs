@@ -165,7 +165,7 @@ public class CompositeBridgemate3Options : IBridgemate3Settings
     public virtual byte? SleepMode
     {
         // SleepMode is capped at MaxSleepModeValue, so a stored 200 reads back as 120.
-        get => Math.Min((byte)MaxSleepModeValue, _prioritySettings.SleepMode ?? _fallbackSettings.SleepMode ?? _defaultSettings.SleepMode!.Value);
+        get => Math.Min(MaxSleepModeValue, _prioritySettings.SleepMode ?? _fallbackSettings.SleepMode ?? _defaultSettings.SleepMode!.Value);
         set => _prioritySettings.SleepMode = value;
     }
 

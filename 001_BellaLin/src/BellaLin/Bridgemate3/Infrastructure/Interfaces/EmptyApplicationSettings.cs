@@ -170,7 +170,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Interfaces
             await Task.CompletedTask;
             return new Dictionary<(string SectionLetters, int? TableNumber), IBridgemate3Settings>()
             {
-                {  (sectionLetters, tableNumber), (IBridgemate3Settings) new DefaultBridgemate3Options()}
+                {  (sectionLetters, tableNumber), new DefaultBridgemate3Options()}
             };
         }
     }

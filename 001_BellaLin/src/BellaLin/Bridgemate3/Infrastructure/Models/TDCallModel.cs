@@ -68,7 +68,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
             // The DTO carries only hour and minute, so the date is today's and the seconds are
             // zero. The unspecified-kind DateTime gets the local offset.
             var timestamp = new DateTimeOffset(new DateTime(now.Year, now.Month, now.Day, dto.Hour, dto.Minute, 0));            
-            this.Timestamp = UnixDateTime.ToUnixTimeSeconds((DateTimeOffset)timestamp);
+            this.Timestamp = UnixDateTime.ToUnixTimeSeconds(timestamp);
 
             this.Status = (TDCallStatus)dto.Status;
         }
