@@ -191,9 +191,9 @@ namespace BM3Infrastructure.Extensions
                 case ContractLevel.NotPlayed:
                     // Not played and pass both use a zero first byte, which ToContract reads as
                     // special. They differ only in the third byte, 0x00 versus 0x0F.
-                    return (SpecialCaseNotPlayed, declarer, SpecialCaseNotPlayed);
+                    return (SpecialCaseContract, declarer, SpecialCaseNotPlayed);
                 case ContractLevel.Pass:
-                    return (SpecialCaseNotPlayed, declarer, SpecialCasePass);
+                    return (SpecialCaseContract, declarer, SpecialCasePass);
                 case ContractLevel.AverageOrAverageMinus:
                 {
                     // Bit 4 marks an artificial score. The NS result is placed in bits 3–2 and the

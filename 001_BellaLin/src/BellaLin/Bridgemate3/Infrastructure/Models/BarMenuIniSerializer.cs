@@ -82,8 +82,8 @@ public static class BarMenuIniSerializer
 
         if (!TryGetNumber(sections, CategoriesSection, "Count", out int categoryCount))
             return BarMenuParseResult.Fail($"Invalid menu file: [{CategoriesSection}] Count is missing or not a number.");
-        if (categoryCount < 1 || categoryCount > 4)
-            return BarMenuParseResult.Fail($"Invalid menu file: Category count must be between 1 and {4} (found: {categoryCount}).");
+        if (categoryCount < 1 || categoryCount > BarConstants.MaxCategories)
+            return BarMenuParseResult.Fail($"Invalid menu file: Category count must be between 1 and {BarConstants.MaxCategories} (found: {categoryCount}).");
 
         List<BarCategoryModel> categories = new();
         // Keys are looked up by position Cat1..CatN. Extra CatN entries above Count are ignored,
@@ -93,8 +93,8 @@ public static class BarMenuIniSerializer
             string prefix = $"Cat{i}";
             if (!TryGetNumber(sections, CategoriesSection, $"{prefix}_ID", out int categoryId))
                 return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_ID is missing or not a number.");
-            if (categoryId < 1 || categoryId > 4)
-                return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_ID must be between {1} and {4}.");
+            if (categoryId < BarConstants.MinCategoryId || categoryId > BarConstants.MaxCategoryId)
+                return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_ID must be between {BarConstants.MinCategoryId} and {BarConstants.MaxCategoryId}.");
             // The check runs against categories already accepted, so the second of two equal IDs
             // is the one reported.
             if (categories.Any(c => c.CategoryId == categoryId))
@@ -103,8 +103,8 @@ public static class BarMenuIniSerializer
             string name = GetValue(sections, CategoriesSection, $"{prefix}_Name");
             if (string.IsNullOrEmpty(name))
                 return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_Name is empty.");
-            if (name.Length > 20)
-                return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_Name exceeds {20} characters.");
+            if (name.Length > BarConstants.MaxCategoryNameLength)
+                return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_Name exceeds {BarConstants.MaxCategoryNameLength} characters.");
 
             if (!TryGetNumber(sections, CategoriesSection, $"{prefix}_SortOrder", out int sortOrder))
                 return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_SortOrder is missing or not a number.");
@@ -130,8 +130,8 @@ public static class BarMenuIniSerializer
             string prefix = $"Item{i}";
             if (!TryGetNumber(sections, ItemsSection, $"{prefix}_ID", out int itemId))
                 return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_ID is missing or not a number.");
-            if (itemId < 1 || itemId > 255)
-                return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_ID must be between {1} and {255}.");
+            if (itemId < BarConstants.MinItemId || itemId > BarConstants.MaxItemId)
+                return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_ID must be between {BarConstants.MinItemId} and {BarConstants.MaxItemId}.");
             if (items.Any(it => it.ItemId == itemId))
                 return BarMenuParseResult.Fail($"Invalid menu file: duplicate item ID {itemId}.");
 
@@ -145,14 +145,14 @@ public static class BarMenuIniSerializer
             string name = GetValue(sections, ItemsSection, $"{prefix}_Name");
             if (string.IsNullOrEmpty(name))
                 return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_Name is empty.");
-            if (name.Length > 25)
-                return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_Name exceeds {25} characters.");
+            if (name.Length > BarConstants.MaxItemNameLength)
+                return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_Name exceeds {BarConstants.MaxItemNameLength} characters.");
 
             if (!TryGetNumber(sections, ItemsSection, $"{prefix}_Price", out int price))
                 return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_Price is missing or not a number.");
             // Price must be positive and below 16777216 (2^24), so the largest accepted price is
             // 16777215.
-            if (price <= 0 || price >= 16777216)
+            if (price <= 0 || price >= BarConstants.MaxPriceExclusive)
                 return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_Price is out of range.");
 
             if (!TryGetNumber(sections, ItemsSection, $"{prefix}_SortOrder", out int sortOrder))

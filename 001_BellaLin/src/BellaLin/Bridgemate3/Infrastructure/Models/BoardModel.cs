@@ -58,7 +58,7 @@ public class BoardModel : Model
                    // Get the board results for the current table with the current boardnumber - Potentially multiple (DNF, multi-match)
                from br in BoardResults
                               .Where(br => br.BoardNumber == id).DefaultIfEmpty(
-                                  TwinnedBoardResult.Create(new BoardResultModel(DateTime.Now.Ticks, 0, this.SectionLetterId, this.TableNumberId, this.RoundId, id, BM3Infrastructure.Enums.B3I_ScoringSide.NorthSouth, BM3Infrastructure.Enums.B3I_Source.NotSet, false))) // If none, make default result entry
+                                  TwinnedBoardResult.Create(new BoardResultModel(DateTime.Now.Ticks, BoardResultModel.NoDatabaseId, this.SectionLetterId, this.TableNumberId, this.RoundId, id, BM3Infrastructure.Enums.B3I_ScoringSide.NorthSouth, BM3Infrastructure.Enums.B3I_Source.NotSet, false))) // If none, make default result entry
                select br;
     }
 

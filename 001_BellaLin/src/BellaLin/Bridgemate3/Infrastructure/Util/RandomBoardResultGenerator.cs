@@ -48,7 +48,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Util
 
             // The current tick count is used as the first constructor value, so results created in
             // the same tick share it.
-            BoardResultModel boardResult = new BoardResultModel(DateTime.Now.Ticks, 0L, sectionLetters, tableNumber, roundNumber, boardNumber, scoringSide, B3I_Source.Mock, false)
+            BoardResultModel boardResult = new BoardResultModel(DateTime.Now.Ticks, BoardResultModel.NoDatabaseId, sectionLetters, tableNumber, roundNumber, boardNumber, scoringSide, B3I_Source.Mock, false)
             {
                 Denomination = denomination,
                 Level = level,

@@ -9,14 +9,14 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models.EventQueue
     /// </summary>
     public abstract class HandrecordBoardEventQueueItem : BoardEventQueueItem
     {
-        protected HandrecordBoardEventQueueItem(string eventGuid, int id, B3I_Source source, string sectionLetters, int tableNumber, B3I_Direction direction, int boardNumber, DateTime? timeStamp = null) : base(eventGuid, id, source, sectionLetters, tableNumber, direction, 0, boardNumber, timeStamp)
+        protected HandrecordBoardEventQueueItem(string eventGuid, int id, B3I_Source source, string sectionLetters, int tableNumber, B3I_Direction direction, int boardNumber, DateTime? timeStamp = null) : base(eventGuid, id, source, sectionLetters, tableNumber, direction, Irrelevant, boardNumber, timeStamp)
         {
         }
         /// <summary>
         /// Scoring-group form: section is null, table 0 and direction North.
         /// IsDefinedByScoringGroup tells the two forms apart.
         /// </summary>
-        protected HandrecordBoardEventQueueItem(string eventGuid, int id, B3I_Source source, int scoringGroupId, int boardNumber, DateTime? timeStamp = null) : base(eventGuid, id, source, null, 0, B3I_Direction.North, 0, boardNumber, timeStamp)
+        protected HandrecordBoardEventQueueItem(string eventGuid, int id, B3I_Source source, int scoringGroupId, int boardNumber, DateTime? timeStamp = null) : base(eventGuid, id, source, null, 0, B3I_Direction.North, Irrelevant, boardNumber, timeStamp)
         {
             ScoringGroupId = scoringGroupId;
         }
