@@ -25,8 +25,8 @@ namespace BM3Infrastructure.Extensions
         private static readonly byte LeadSuitMask = Convert.ToByte("00110000", 2);
         private static readonly byte LeadCardMask = Convert.ToByte("00001111", 2);
         private static readonly byte IsArtificialScoreMask = Convert.ToByte("00010000", 2);
-        private static readonly byte NSArticicialScoreMask = Convert.ToByte("00001100", 2);
-        private static readonly byte EWArticicialScoreMask = Convert.ToByte("00000011", 2);
+        private static readonly byte NSArtificialScoreMask = Convert.ToByte("00001100", 2);
+        private static readonly byte EWArtificialScoreMask = Convert.ToByte("00000011", 2);
         private static readonly byte ClubsMask = Convert.ToByte("00000011", 2);
         private static readonly byte DiamondsMask = Convert.ToByte("00001100", 2);
         private static readonly byte HeartsMask = Convert.ToByte("00110000", 2);
@@ -60,8 +60,8 @@ namespace BM3Infrastructure.Extensions
             if ((contractBytes.Item3 & IsArtificialScoreMask) > 0u)
             {
                 var contract = new BridgeContract();
-                var nsResult = ConvertArtificialResult((ProtocolArtificialResult)((contractBytes.Item3 & NSArticicialScoreMask) >> 2));
-                var ewResult = ConvertArtificialResult((ProtocolArtificialResult)(contractBytes.Item3 & EWArticicialScoreMask));
+                var nsResult = ConvertArtificialResult((ProtocolArtificialResult)((contractBytes.Item3 & NSArtificialScoreMask) >> 2));
+                var ewResult = ConvertArtificialResult((ProtocolArtificialResult)(contractBytes.Item3 & EWArtificialScoreMask));
 
                 // SetArtificialResult takes the declaring side's result first. The declarer bits
                 // therefore choose the order, and any non-NS value is treated as EW.
@@ -86,7 +86,7 @@ namespace BM3Infrastructure.Extensions
                 _ => throw new InvalidOperationException($"Invalid lead byte for special contract:{contractBytes.Item3}")
             };
 
-            var (pairDirection, playerDirection) = ExtractDeclaringside(direction);
+            var (pairDirection, playerDirection) = ExtractDeclaringSide(direction);
             // Special contracts carry no denomination, tricks, lead or vulnerability. Only the
             // seat from the second byte is kept, so the side that passed can be reported.
             return (new BridgeContract(level, Denomination.NotSetOrDefault, ContractStake.Normal, unchecked(ContractTricksMade.NotSet), pairDirection,
@@ -117,7 +117,7 @@ namespace BM3Infrastructure.Extensions
             var leadSuit = (ProtocolDenomination)((thirdByte & LeadSuitMask) >> 4);
             var leadCard = (ProtocolCard)(thirdByte & LeadCardMask);
 
-            var (pairDirection, playerDirection) = ExtractDeclaringside(declarer);
+            var (pairDirection, playerDirection) = ExtractDeclaringSide(declarer);
             
             // When no lead card is set, the suit bits are ignored, so a stray suit value cannot
             // produce a suit without a card.
@@ -130,7 +130,7 @@ namespace BM3Infrastructure.Extensions
         /// </summary>
         /// <param name="direction"></param>
         /// <returns></returns>
-        private static (PairDirection, PlayerDirection) ExtractDeclaringside(ProtocolDirection direction)
+        private static (PairDirection, PlayerDirection) ExtractDeclaringSide(ProtocolDirection direction)
         {
             var playerDirection = ConvertToDirection(direction);
 
@@ -892,7 +892,7 @@ namespace BM3Infrastructure.Extensions
             }
             
             // Group results by denomination in a single pass
-            var ncontractResultsByDenomination = nsContractResults
+            var nsContractResultsByDenomination = nsContractResults
                 .Where(rslt => rslt.Item1.Level >= B3I_ContractLevel.One && rslt.Item1.Denomination != B3I_Denomination.NotSetOrDefault)
                 .GroupBy(rslt => rslt.Item1.Denomination)
                 .Select(groupedResult => groupedResult)
@@ -911,12 +911,12 @@ namespace BM3Infrastructure.Extensions
 
             foreach (var denomination in new[] { B3I_Denomination.Clubs, B3I_Denomination.Diamonds, B3I_Denomination.Hearts, B3I_Denomination.Spades, B3I_Denomination.NoTrump })
             {
-                var nsTressholdLevel =
+                var nsThresholdLevel =
                     denomination == B3I_Denomination.NoTrump ? settings.TotalNsEwNoTrumpContractThreshold : settings.TotalNsEwTrumpContractThreshold;
                 
-                var nsDevationTressholdLevel =
+                var nsDeviationThresholdLevel =
                     denomination == B3I_Denomination.NoTrump ? settings.DoubleDummyDeviationNoTrumpThreshold:settings.DoubleDummyDeviationTrumpThreshold;
-                var nsResults = ncontractResultsByDenomination.SafeGet(denomination);
+                var nsResults = nsContractResultsByDenomination.SafeGet(denomination);
                 var ewResults = ewDefenseResultsByDenomination.SafeGet(denomination);
 
                 if (settings.UseDeviationFromDoubleDummyAnalysis)
@@ -976,15 +976,15 @@ namespace BM3Infrastructure.Extensions
                     // threshold + 2 gives a pre-check. Example: a trump threshold of 15 needs a
                     // combined maximum of at least 17. When UseDeviationFromDoubleDummyAnalysis is
                     // on, the pre-check is bypassed.
-                    if (nsResults.Max(c=>c.Item1.Tricks)+ewResults.Max(c=>c.Item1.Tricks) >= nsTressholdLevel+2 || !settings.UseTotalNortSouthAndEastWestTricks || settings.UseDeviationFromDoubleDummyAnalysis)
+                    if (nsResults.Max(c=>c.Item1.Tricks)+ewResults.Max(c=>c.Item1.Tricks) >= nsThresholdLevel+2 || !settings.UseTotalNortSouthAndEastWestTricks || settings.UseDeviationFromDoubleDummyAnalysis)
                     {
-                        var nsTotalResult = ncontractResultsByDenomination.SafeGet(denomination, ewContractResults).Count();
+                        var nsTotalResult = nsContractResultsByDenomination.SafeGet(denomination, ewContractResults).Count();
                         var ewTotalResult = ewDefenseResultsByDenomination.SafeGet(denomination, ewContractResults).Count();
 
                         // The indexers need no fallback here because both denominations are known
                         // to be present in the dictionaries. The inner test is strict, so with a
                         // threshold of 15 it fires on a combined maximum of 16 or more.
-                        if (ncontractResultsByDenomination[denomination].Max(c=>c.Item1.Tricks) + ewDefenseResultsByDenomination[denomination].Max(c=>c.Item1.Tricks) > nsTressholdLevel)
+                        if (nsContractResultsByDenomination[denomination].Max(c=>c.Item1.Tricks) + ewDefenseResultsByDenomination[denomination].Max(c=>c.Item1.Tricks) > nsThresholdLevel)
                         {
                             // The side with fewer results in this denomination is marked
                             // suspicious. On a tie, both sides are marked.
@@ -998,7 +998,7 @@ namespace BM3Infrastructure.Extensions
                             else if (nsTotalResult < ewTotalResult)
                             {
                                 AddUnexpectedResults(
-                                    ncontractResultsByDenomination.SafeGet(denomination, ewContractResults)
+                                    nsContractResultsByDenomination.SafeGet(denomination, ewContractResults)
                                         .Select(x => x.Item1),
                                     unexpectedResults);
                             }
@@ -1009,7 +1009,7 @@ namespace BM3Infrastructure.Extensions
                                         .Select(x => x.Item1),
                                     unexpectedResults);
                                 AddUnexpectedResults(
-                                    ncontractResultsByDenomination.SafeGet(denomination, ewContractResults)
+                                    nsContractResultsByDenomination.SafeGet(denomination, ewContractResults)
                                         .Select(x => x.Item1),
                                     unexpectedResults);
                             }

@@ -170,15 +170,15 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
                 // the participant number. Participant numbers of 1000 or more spill into the next
                 // section's range.
                 int result = 0;
-                int tens = 1000;
+                int weight = 1000;
                 foreach (char ch in SectionLetterId.Reverse())
                 {
                     // Each section character is weighted by a power of 26 times 1000, so the
                     // section dominates and the participant number only orders within a section.
                     // For section "A" and participant 7, 65 * 1000 + 7 = 65007. Two or more
                     // letters can overflow int with no error.
-                    result += ch * tens;
-                    tens *= 26;
+                    result += ch * weight;
+                    weight *= 26;
                 }
                 result += ParticipantNumber;
                 return result;

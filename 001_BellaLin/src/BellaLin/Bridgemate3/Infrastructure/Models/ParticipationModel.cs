@@ -423,9 +423,9 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
         /// <returns>Informace o osobě a skóre</returns>
         public override string ToString()
         {
-            string wtd = $"{SectionLetterId}{TableNumberId}-{Position}";
+            string seat = $"{SectionLetterId}{TableNumberId}-{Position}";
             // The fields are padded so ToString output lines up in columns in logs.
-            return $"{wtd,9}-R{RoundId,2} ({PlayerNumberId,10})";
+            return $"{seat,9}-R{RoundId,2} ({PlayerNumberId,10})";
         }
     }
 }

@@ -193,14 +193,14 @@ public class SectionModelMapping
         // When no section maps to this source, kvp is the default pair: the destination is null
         // and the side falls through to EastWest.
         var kvp = _combiSourceMapping.SingleOrDefault(v => v.Value == sourceSectionLetters);
-        var destionationSectionLetters = kvp.Key.Item1;
-        var direction = kvp.Key.Item2 switch
+        var destinationSectionLetters = kvp.Key.Item1;
+        var scoringSide = kvp.Key.Item2 switch
         {
             B3I_Direction.North or B3I_Direction.South => B3I_ScoringSide.NorthSouth,
             _ => B3I_ScoringSide.EastWest
         };
 
-        return (destionationSectionLetters, direction);
+        return (destinationSectionLetters, scoringSide);
     }
 
     public string GetCombiSourceSectionLetter(string combiSectionLetter, B3I_ScoringSide sourceDirection)

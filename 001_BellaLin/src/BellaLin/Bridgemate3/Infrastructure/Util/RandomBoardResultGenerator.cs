@@ -18,11 +18,11 @@ namespace BellaLin.Bridgemate3.Infrastructure.Util
             List<int> boardNumbers = round.GetBoardIds();
 
             // Assumes exactly one pair assignment per round entry; Single throws otherwise.
-            MovementModel pair = round.Movements.Single();
+            MovementModel seating = round.Movements.Single();
         
             foreach (int boardNumber in boardNumbers)
             {
-                List<BoardResultModel> randomResult = GetRandomResult(twoSided, section, tableNumber, roundNumber, boardNumber, pair.PairNorthSouth, pair.PairEastWest);
+                List<BoardResultModel> randomResult = GetRandomResult(twoSided, section, tableNumber, roundNumber, boardNumber, seating.PairNorthSouth, seating.PairEastWest);
                 results.AddRange(randomResult);
             }
             return results;
@@ -44,7 +44,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Util
             // North or South is always chosen.
             B3I_Direction declarerDirection = new int[] { ns, ew }.GetRandomElement() == ns ? new B3I_Direction[] { B3I_Direction.North, B3I_Direction.South }.GetRandomElement() : new B3I_Direction[] { B3I_Direction.East, B3I_Direction.West }.GetRandomElement();
             B3I_Suit leadCardSuit = new B3I_Suit[] { B3I_Suit.Clubs, B3I_Suit.Diamonds, B3I_Suit.Hearts, B3I_Suit.Spades }.GetRandomElement();
-            B3I_CardRank leadCardrank = new B3I_CardRank[] { B3I_CardRank.Two, B3I_CardRank.Three, B3I_CardRank.Four, B3I_CardRank.Five, B3I_CardRank.Six, B3I_CardRank.Seven, B3I_CardRank.Eight, B3I_CardRank.Nine, B3I_CardRank.Ten, B3I_CardRank.Jack, B3I_CardRank.Queen, B3I_CardRank.King, B3I_CardRank.Ace }.GetRandomElement();
+            B3I_CardRank leadCardRank = new B3I_CardRank[] { B3I_CardRank.Two, B3I_CardRank.Three, B3I_CardRank.Four, B3I_CardRank.Five, B3I_CardRank.Six, B3I_CardRank.Seven, B3I_CardRank.Eight, B3I_CardRank.Nine, B3I_CardRank.Ten, B3I_CardRank.Jack, B3I_CardRank.Queen, B3I_CardRank.King, B3I_CardRank.Ace }.GetRandomElement();
 
             // The current tick count is used as the first constructor value, so results created in
             // the same tick share it.
@@ -57,7 +57,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Util
                 PairPlayer = ns,
                 Opponent = ew,
                 DeclarerDirection = declarerDirection,
-                LeadCardRank = leadCardrank,
+                LeadCardRank = leadCardRank,
                 LeadCardSuit = leadCardSuit
             };
             // For two-sided scoring a mirrored copy from the opponent's view is returned alongside

@@ -85,21 +85,21 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models.EventQueue
         {
             get
             {
-                var sb = "";
+                var remarks = "";
 
                 if (IsSwitched)
                 {
-                    sb += "Wrong direction ";
+                    remarks += "Wrong direction ";
                 }
                 if (Contract.IsNotPlayed)
                 {
-                    sb += "Not played ";
+                    remarks += "Not played ";
                 }
                 if (Contract.IsArtificial)
                 {
-                    sb += Contract.ArtifialScoretypeDescription(Contract.ArtificialResultLevel) + "-" + Contract.ArtifialScoretypeDescription(Contract.OpponentArtificialResultLevel) + " ";
+                    remarks += Contract.ArtifialScoretypeDescription(Contract.ArtificialResultLevel) + "-" + Contract.ArtifialScoretypeDescription(Contract.OpponentArtificialResultLevel) + " ";
                 }
-                return sb;
+                return remarks;
             }
             set { }
         }
