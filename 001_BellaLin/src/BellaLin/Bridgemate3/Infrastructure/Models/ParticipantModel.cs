@@ -87,7 +87,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
             {
                 return SouthOrWestPlayer;
             }
-            // PlayerInPairDirection.NotSetOrDefault, and any other value, gives null rather than
+            // PlayerInPairDirection.NotSet, and any other value, gives null rather than
             // either player.
             return null;
         }

@@ -59,7 +59,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
         /// <summary>
         /// Create a unique generated identifier for the supplied participation
         /// </summary>
-        /// <param name="participation">The section id</param>
+        /// <param name="participation">The participation whose seat identifies the number</param>
         /// <returns>A generated player number string that begins with <see cref="GeneratedNumberPrefix"/></returns>
         public static string GeneratedNumber(ParticipationModel participation)
         {
