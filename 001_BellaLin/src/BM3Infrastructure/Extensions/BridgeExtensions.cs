@@ -895,13 +895,11 @@ namespace BM3Infrastructure.Extensions
             var nsContractResultsByDenomination = nsContractResults
                 .Where(rslt => rslt.Item1.Level >= B3I_ContractLevel.One && rslt.Item1.Denomination != B3I_Denomination.NotSetOrDefault)
                 .GroupBy(rslt => rslt.Item1.Denomination)
-                .Select(groupedResult => groupedResult)
                 .ToDictionary(group => group.Key, group => group.AsEnumerable());
 
             var ewDefenseResultsByDenomination = ewDefenseResults
                 .Where(rslt => rslt.Item1.Level >= B3I_ContractLevel.One && rslt.Item1.Denomination != B3I_Denomination.NotSetOrDefault)
                 .GroupBy(rslt => rslt.Item1.Denomination)
-                .Select(groupedResult => groupedResult)
                 .ToDictionary(group => group.Key, group => group.AsEnumerable());
 
             sw.Stop();

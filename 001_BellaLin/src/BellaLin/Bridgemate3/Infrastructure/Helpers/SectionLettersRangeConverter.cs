@@ -134,8 +134,7 @@ public static class SectionLettersRangeConverter
         if (!isMatch) return string.Empty;
         // Each run of one to three capital letters becomes its section number, so "A-H,M-P"
         // becomes "1-8,13-16".
-        var converted = Regex.Replace(input, sectionLettersReplacePattern, match => SectionModelMapping.ConvertToSectionNumber(match.Value).ToString());
-        return converted;
+        return Regex.Replace(input, sectionLettersReplacePattern, match => SectionModelMapping.ConvertToSectionNumber(match.Value).ToString());
     }
 
     /// <summary>

@@ -44,7 +44,7 @@ public class BoardModel : Model
     /// </summary>
     public Dictionary<int, List<TwinnedBoardResult>> GetBoardResultsByBoard()
     {
-        return this.BoardResults.GroupBy(boardResult => boardResult.BoardNumber).Select(groupedBoards => groupedBoards).ToDictionary(grp => grp.Key, grp => new List<TwinnedBoardResult>(grp));
+        return this.BoardResults.GroupBy(boardResult => boardResult.BoardNumber).ToDictionary(grp => grp.Key, grp => new List<TwinnedBoardResult>(grp));
     }
 
     /// <summary>

@@ -50,9 +50,8 @@ public class BoardResultListModel : ModelList<BoardResultModel>
         {
             if (!two.HasArtificialResult)
             {
-                var r = one;
                 throw new InvalidOperationException($"Both scoringsides must have an artificial result " +
-                    $"({r.SectionLetterId}{r.TableNumberId}-{r.ScoringSide}, board {r.BoardId})");
+                    $"({one.SectionLetterId}{one.TableNumberId}-{one.ScoringSide}, board {one.BoardId})");
             }
             one.OpponentArtificialResult = two.ArtificialResult;
             two.OpponentArtificialResult = one.ArtificialResult;

@@ -77,8 +77,7 @@ public class BridgeTableModel : Model, IEquatable<BridgeTableModel>
         // The new device copies this table's current section and number; changing them later does
         // not update devices already added.
         var bm = new BridgemateModel(BridgemateModel.ConnectionMode.NotSet, KeepBridgematesAlive) { SectionLetterId = SectionLetterId, TableNumberId = TableNumberId, Direction = direction};
-        var bms = new BridgemateSettingsModel(SectionLetterId, TableNumberId, direction, settings);
-        bm.Settings = bms;
+        bm.Settings = new BridgemateSettingsModel(SectionLetterId, TableNumberId, direction, settings);
         Bridgemates.Add(bm);
     }
 

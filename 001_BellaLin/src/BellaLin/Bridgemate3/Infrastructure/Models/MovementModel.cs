@@ -21,8 +21,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
         /// <returns></returns>
         public static MovementModel Empty()
         {
-            var m = new MovementModel();
-            return m;
+            return new MovementModel();
 
         }
 

@@ -70,7 +70,6 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models
                     .Where(p => !p.PlayerNumberId.IsNullOrEmpty())
                     .GroupBy(p => p.PlayerNumberId)
                     .ToList()
-                    .ToList()
                     .Select(gr => gr.MinBy(grp => grp.RoundId)!)
                     .ToList();
                 List<ParticipationModel> newList = new ();

@@ -117,8 +117,7 @@ public class RoundModel : Model
             throw new ArgumentOutOfRangeException(nameof(boardNumbers), "The boardnumbers must be larger than zero.");
         }
 
-        var board = new BoardModel(this.SectionLetterId, this.TableNumberId, this.RoundId, boardNumbers);
-        this.BoardModel = board;
+        this.BoardModel = new BoardModel(this.SectionLetterId, this.TableNumberId, this.RoundId, boardNumbers);
     }
 
     public MovementModel GetMovement(B3I_Moment moment = B3I_Moment.DuringPlay)

@@ -32,8 +32,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Models.BridgemateEmulation
             bytes.Add(BoardNumber);
             // The hand record bytes are appended unchanged right after the board number, with no
             // length prefix.
-            var handRecordBytes = Handrecord.ToBytes();
-            bytes.AddRange(handRecordBytes);
+            bytes.AddRange(Handrecord.ToBytes());
             
 
             return bytes.ToArray();
