@@ -111,7 +111,7 @@ namespace BellaLin.Framework.Net5.Extensions
 			dictionary.AddOrUpdate(
 				key,
 				(internalKey) => 1 + addingOffset,
-				(internalKeykey, value) => value + 1);
+				(internalKey, value) => value + 1);
 		}
 
 		public static void AddOrIncrement<TKey>(
@@ -132,7 +132,7 @@ namespace BellaLin.Framework.Net5.Extensions
 			// unchecked.
 			dictionary.AddOrUpdate(
 				key, (internalKey) => value,
-				(internalKeykey, internalValue) => internalValue + value);
+				(internalKey, internalValue) => internalValue + value);
 		}
 
 		/// <summary>

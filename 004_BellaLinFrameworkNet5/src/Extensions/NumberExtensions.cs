@@ -15,13 +15,13 @@ namespace BellaLin.Framework.Net5.Extensions
         /// </summary>
         public static decimal TruncateFloat(this decimal value, int decimalPlaces = TruncateDecimalPlaces)
         {
-            var decimals = Math.Truncate(value);
-            var fractals = value - decimals;
+            var integerPart = Math.Truncate(value);
+            var fraction = value - integerPart;
             decimal exponent = Convert.ToDecimal((Math.Pow(10, decimalPlaces)));
             // Dropping the fraction beyond the places truncates toward zero; for example 1.239 at
             // 2 places gives 1.23, and -1.239 gives -1.23.
-            decimal multiple = Math.Truncate(fractals * exponent) / exponent;
-            return decimals + multiple;
+            decimal multiple = Math.Truncate(fraction * exponent) / exponent;
+            return integerPart + multiple;
         }
         public static decimal? TruncateFloat(this decimal? value, int decimalPlaces = TruncateDecimalPlaces)
         {
@@ -232,22 +232,22 @@ namespace BellaLin.Framework.Net5.Extensions
         public static double RoundTowards(this double value, double toWards, int digitsBehindComma)
         {
             double MaxDivider = Math.Pow(10, digitsBehindComma);
-            bool towardsHigher = toWards < value;
+            bool towardsLower = toWards < value;
             value *= MaxDivider;
 
             // The cutoff makes values a hair past the midpoint from representation error still
             // resolve toward the target.
-            value = towardsHigher ? Math.Ceiling(value - 0.5 - FloatingPointCutOffValue) : Math.Floor(value + 0.5 + FloatingPointCutOffValue);
+            value = towardsLower ? Math.Ceiling(value - 0.5 - FloatingPointCutOffValue) : Math.Floor(value + 0.5 + FloatingPointCutOffValue);
 
             return value / MaxDivider;
         }
         public static decimal RoundTowards(this decimal value, decimal toWards, int digitsBehindComma)
         {
             decimal MaxDivider = (decimal)Math.Pow(10, digitsBehindComma);
-            bool towardsHigher = toWards < value;
+            bool towardsLower = toWards < value;
             value *= MaxDivider;
 
-            value = towardsHigher ? Math.Ceiling(value - 0.5M) : Math.Floor(value + 0.5M);
+            value = towardsLower ? Math.Ceiling(value - 0.5M) : Math.Floor(value + 0.5M);
 
             return decimal.Divide(value, MaxDivider);
         }
@@ -303,28 +303,28 @@ namespace BellaLin.Framework.Net5.Extensions
         }
         public static int RoundToMultipleOfTenNearestToZero(this decimal number)
         {
-            var number2 = decimal.Divide(number, new decimal(10));
+            var numberInTens = decimal.Divide(number, new decimal(10));
             if (number > decimal.Zero)
             {
-                if ((number2 - Conversion.Int(number2)) > (new decimal(0.5d)))
+                if ((numberInTens - Conversion.Int(numberInTens)) > (new decimal(0.5d)))
                 {
-                    return (int)Math.Ceiling(number2) * 10;
+                    return (int)Math.Ceiling(numberInTens) * 10;
                 }
                 else
                 {
-                    return (int)(Conversion.Int(number2)) * 10;
+                    return (int)(Conversion.Int(numberInTens)) * 10;
                 }
 
             }
             else
             {
-                if ((number2 - Conversion.Fix(number2)) < (new decimal(-0.5d)))
+                if ((numberInTens - Conversion.Fix(numberInTens)) < (new decimal(-0.5d)))
                 {
-                    return ((int)(Conversion.Int(number2)) * 10);
+                    return ((int)(Conversion.Int(numberInTens)) * 10);
                 }
                 else
                 {
-                    return (int)(Conversion.Fix(number2)) * 10;
+                    return (int)(Conversion.Fix(numberInTens)) * 10;
                 }
             }
         }
@@ -537,15 +537,15 @@ namespace BellaLin.Framework.Net5.Extensions
         }
         public static string AllignNumberRightToLength(this decimal number, int length, int decimals = 0)
         {
-            var testValue = Convert.ToString(number);
+            var text = Convert.ToString(number);
             if (decimals > 0)
             {
                 // Pads the text on the left side of its length to integer digits plus the decimal
                 // point plus decimals, before right-aligning to the full length.
-                testValue = testValue.AlignLeftToLength(Convert.ToString(number.TruncateFloat(0)).Length + decimals + 1);
+                text = text.AlignLeftToLength(Convert.ToString(number.TruncateFloat(0)).Length + decimals + 1);
             }
-            testValue = testValue.AlignRightToLength(length);
-            return testValue;
+            text = text.AlignRightToLength(length);
+            return text;
         }
         public static decimal SafeDivideBy(this decimal number, decimal divideBy, decimal returnIfZero = 0)
         {

@@ -64,14 +64,14 @@ namespace BellaLin.Framework.Net5.Settings
             var sectionPath = CreateFullSectionPath(profileName);
             // OpenSubKey opens the key read-only and returns null when it does not exist. A
             // missing key and a missing value both give defaultValue.
-            var currentUserPath = Registry.CurrentUser.OpenSubKey(sectionPath);
+            var sectionKey = Registry.CurrentUser.OpenSubKey(sectionPath);
 
-            if (currentUserPath is null)
+            if (sectionKey is null)
             {
                 return defaultValue;
             }
 
-            return currentUserPath.GetValue(key, defaultValue);
+            return sectionKey.GetValue(key, defaultValue);
         }
 
 
@@ -81,14 +81,14 @@ namespace BellaLin.Framework.Net5.Settings
         protected object GetHKLMSetting(string key, object defaultValue = null, string profileName = null)
         {
             var sectionPath = CreateFullSectionPath(profileName);
-            var currentUserPath = Registry.LocalMachine.OpenSubKey(sectionPath);
+            var sectionKey = Registry.LocalMachine.OpenSubKey(sectionPath);
 
-            if (currentUserPath is null)
+            if (sectionKey is null)
             {
                 return defaultValue;
             }
 
-            return currentUserPath.GetValue(key, defaultValue);
+            return sectionKey.GetValue(key, defaultValue);
         }
 
         /// <summary>
@@ -110,9 +110,9 @@ namespace BellaLin.Framework.Net5.Settings
             var sectionPath = CreateFullSectionPath(profileName);
             // CreateSubKey creates every missing key along the path, or opens the existing one for
             // writing.
-            var currentUserPath = Registry.CurrentUser.CreateSubKey(sectionPath, RegistryKeyPermissionCheck.ReadWriteSubTree);
+            var sectionKey = Registry.CurrentUser.CreateSubKey(sectionPath, RegistryKeyPermissionCheck.ReadWriteSubTree);
 
-            currentUserPath.SetValue(key, value);
+            sectionKey.SetValue(key, value);
         }
 
         protected virtual string CreateSectionPath()
