@@ -70,14 +70,14 @@ namespace BellaLin.Framework.Net5.Extensions
         {
             // Both operands are forced through int, so enums whose underlying type is wider than
             // int can throw when converting.
-            var _int = (int)Convert.ChangeType(fullEnum, typeof(int)) & ~(int)Convert.ChangeType(flag, typeof(int));
-            return (TEnum)Enum.ToObject(typeof(TEnum), _int);
+            var bits = (int)Convert.ChangeType(fullEnum, typeof(int)) & ~(int)Convert.ChangeType(flag, typeof(int));
+            return (TEnum)Enum.ToObject(typeof(TEnum), bits);
         }
 
         public static TEnum SetFlag<TEnum>(this TEnum fullEnum, TEnum flag) where TEnum : Enum
         {
-            var _int = (int)Convert.ChangeType(fullEnum, typeof(int)) | (int)Convert.ChangeType(flag, typeof(int));
-            return (TEnum)Enum.ToObject(typeof(TEnum), _int);
+            var bits = (int)Convert.ChangeType(fullEnum, typeof(int)) | (int)Convert.ChangeType(flag, typeof(int));
+            return (TEnum)Enum.ToObject(typeof(TEnum), bits);
         }
 
         public static bool HasSetBits(this int value, int bits)
@@ -174,13 +174,12 @@ namespace BellaLin.Framework.Net5.Extensions
         /// </summary>
         public static int ExtractBits(this int enumValue, int mask)
         {
-            var test = enumValue & mask;
+            var maskedValue = enumValue & mask;
             // The mask must be one run of ones, otherwise CountSetBits throws.
-            var numberOfScores = mask.CountSetBits(true);
-            var fist = mask.GetHighestSetBit();
-            // With a mask that selects no set bits, test is zero and so is the result.
-            var result = (test >> (fist - numberOfScores + 1));
-            return result;
+            var numberOfBits = mask.CountSetBits(true);
+            var highestBit = mask.GetHighestSetBit();
+            // With a mask that selects no set bits, maskedValue is zero and so is the result.
+            return maskedValue >> (highestBit - numberOfBits + 1);
         }
 
         /// <summary>
@@ -203,11 +202,9 @@ namespace BellaLin.Framework.Net5.Extensions
             var shiftDistance = position - length + 1;
             mask <<= shiftDistance;
             var newBits = bits << shiftDistance;
-            var firstPart = enumValue;
             var notMask = ~mask;
-            var resetedfirstPart = firstPart & notMask;
-            var result = resetedfirstPart | newBits;
-            return result;
+            var clearedValue = enumValue & notMask;
+            return clearedValue | newBits;
         }
 
         /// <summary>

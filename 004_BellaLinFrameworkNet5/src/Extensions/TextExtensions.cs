@@ -44,9 +44,8 @@ namespace BellaLin.Framework.Net5.Extensions
                 ")$";
             // Both patterns are anchored with ^ and $, so an address with a port or surrounding
             // text does not match.
-            var regex = excludeLocalHost ? excludingLocalHostPattern : allLocalIpAddressesPattern;
-            var isLocal = Regex.IsMatch(ipAddress, regex);
-            return isLocal;
+            var pattern = excludeLocalHost ? excludingLocalHostPattern : allLocalIpAddressesPattern;
+            return Regex.IsMatch(ipAddress, pattern);
         }
         public static string Concatenate(this IEnumerable<string> elements, string connector = "")
         {

@@ -18,11 +18,9 @@ namespace BellaLin.Framework.Net5.Logging
 
         public static ILoggingService GetClassLogger(Type ofType)
         {
-            var name = ofType.Name;
-
             // The logger is named by Type.Name without namespace, so types sharing a simple name
             // share one logger.
-            return _logFactory.GetLogger<NLogLoggingService>(name);
+            return _logFactory.GetLogger<NLogLoggingService>(ofType.Name);
         }
 
         public static ILoggingService GetLogger(string name)

@@ -88,11 +88,10 @@ namespace BellaLin.Framework.Net5.Pagers
                 _port.Open();
             }
 
-            bool init = true;
             ComPortNumber = pcomPort;
 
             // Every path that does not throw returns true.
-            return init;
+            return true;
         }
 
         /// <summary>
@@ -134,8 +133,7 @@ namespace BellaLin.Framework.Net5.Pagers
         public SerialPort DetectTransmitter()
         {
             // Returns a closed port with the SerialPort defaults and no further settings.
-            var port = new SerialPort();
-            return port;
+            return new SerialPort();
         }
 
         string NormalizeSpaces(string s)
