@@ -366,12 +366,12 @@ namespace BellaLin.Bridge.Net5.Domain
             var result = false;
             if ( North == pairNumber )
             {
-                North = 0;
+                North = NoPair;
                 result = true;
             }
             else if ( East == pairNumber )
             {
-                East = 0;
+                East = NoPair;
                 result = true;
             }
 
@@ -416,7 +416,7 @@ namespace BellaLin.Bridge.Net5.Domain
                 var single = Convert.ToChar(64 + i).ToString();
                 var doubleIndex = _alphabetCount + i;
                 var doubleChar = single + single;
-                var tripleIndex = 26 + 26 + i;
+                var tripleIndex = _alphabetCount + _alphabetCount + i;
                 var tripleChar = doubleChar + single;
 
                 BoardGroups.Add(i, single);

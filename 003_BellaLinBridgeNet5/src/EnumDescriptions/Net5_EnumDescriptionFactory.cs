@@ -103,7 +103,7 @@ namespace BellaLin.Bridge.Net5.EnumDescriptions
             {
                 result = string.Empty;
             }
-            else if (direction.PlayerDirection == 0)
+            else if (direction.PlayerDirection == PlayerDirection.NotSet)
             {
                 // A direction whose PlayerDirection is 0 counts as a pair direction, so the pair
                 // text is used and any player value is ignored.

@@ -25,11 +25,11 @@ namespace BellaLin.Bridge.Net5.Extensions
         static HandRecordExtensions()
         {
             HonourCountingPoints = new Dictionary<CardFlags, int>();
-            HonourCountingPoints.Add(CardFlags.Ace, 4);
-            HonourCountingPoints.Add(CardFlags.King, 3);
-            HonourCountingPoints.Add(CardFlags.Queen, 2);
-            HonourCountingPoints.Add(CardFlags.Jack, 1);
-            HonourCountingPoints.Add(CardFlags.Ten, 0);
+            HonourCountingPoints.Add(CardFlags.Ace, BridgeHandrecord.AceHCP);
+            HonourCountingPoints.Add(CardFlags.King, BridgeHandrecord.KingHCP);
+            HonourCountingPoints.Add(CardFlags.Queen, BridgeHandrecord.QueenHCP);
+            HonourCountingPoints.Add(CardFlags.Jack, BridgeHandrecord.JackHCP);
+            HonourCountingPoints.Add(CardFlags.Ten, BridgeHandrecord.TenHCP);
         }
 
 

@@ -269,31 +269,31 @@ namespace BellaLin.Bridge.Net5.ScoreCalculation
                 // non-vulnerable gives 10+90=100 contracted points, which reaches the game
                 // threshold. The result is 100 + 300 = 400.
                 int overTricks = (int)_contract.TricksMade - TricksBase;
-                int contracts = (int)_contract.Level;
+                int contractLevel = (int)_contract.Level;
 
                 switch (_contract.Denomination)
                 {
                     case Denomination.Clubs:
                         {
-                            return GetTrickRenumerationWithBonus(contracts * ClubTrick, overTricks * ClubTrick);
+                            return GetTrickRenumerationWithBonus(contractLevel * ClubTrick, overTricks * ClubTrick);
                         }
                     case Denomination.Diamonds:
                         {
-                            return GetTrickRenumerationWithBonus(contracts * DiamondTrick, overTricks * DiamondTrick);
+                            return GetTrickRenumerationWithBonus(contractLevel * DiamondTrick, overTricks * DiamondTrick);
                         }
                     case Denomination.Hearts:
                         {
-                            return GetTrickRenumerationWithBonus(contracts * HeartTrick, overTricks * HeartTrick);
+                            return GetTrickRenumerationWithBonus(contractLevel * HeartTrick, overTricks * HeartTrick);
                         }
                     case Denomination.Spades:
                         {
-                            return GetTrickRenumerationWithBonus(contracts * SpadeTrick, overTricks * SpadeTrick);
+                            return GetTrickRenumerationWithBonus(contractLevel * SpadeTrick, overTricks * SpadeTrick);
                         }
                     case Denomination.NoTrump:
                         {
                             // The no-trump extra of 10 is added once to the contracted points and
                             // once to the total, not per trick.
-                            return GetTrickRenumerationWithBonus(NoTrumpAddition + (contracts * NoTrumpTrick), NoTrumpAddition + (overTricks * NoTrumpTrick));
+                            return GetTrickRenumerationWithBonus(NoTrumpAddition + (contractLevel * NoTrumpTrick), NoTrumpAddition + (overTricks * NoTrumpTrick));
                         }
                     default:
                         {
@@ -314,7 +314,7 @@ namespace BellaLin.Bridge.Net5.ScoreCalculation
             }
         }
 
-        int GetTrickRenumerationWithBonus(int contractedTricksPoints, int TotaltrickPoints)
+        int GetTrickRenumerationWithBonus(int contractedTricksPoints, int totalTrickPoints)
         {
             int baseRenumeration;
             int bonus;
@@ -323,7 +323,7 @@ namespace BellaLin.Bridge.Net5.ScoreCalculation
             // 100 earns the game base for the vulnerability; anything less earns 50.
             baseRenumeration = contractedTricksPoints >= GameThreshold ? _isVulnerable ? GameBaseVulnerable : GameBaseNonVulnerable : PartScoreBase;
 
-            bonus = TotaltrickPoints + baseRenumeration;
+            bonus = totalTrickPoints + baseRenumeration;
 
             if (_contract.IsSmallSlam())
             {
@@ -486,27 +486,27 @@ namespace BellaLin.Bridge.Net5.ScoreCalculation
                             // 100. For example, 1C redoubled making exactly, non-vulnerable: 80
                             // contracted points stay a part score, so the result is 80 + 100 + 50
                             // = 230.
-                            return GetTrickRenumerationWithBonus(trickRenumeration, trickRenumeration + 2 * DoubledBonus + CalculateDoubledOvertricks(2 * overTricks));
+                            return GetTrickRenumerationWithBonus(trickRenumeration, trickRenumeration + RedoubledFactor * DoubledBonus + CalculateDoubledOvertricks(RedoubledFactor * overTricks));
                         }
                     case Denomination.Diamonds:
                         {
                             trickRenumeration = RedoubledFactor * DoubledFactor * contractLevel * DiamondTrick;
-                            return GetTrickRenumerationWithBonus(trickRenumeration, trickRenumeration + 2 * DoubledBonus + CalculateDoubledOvertricks(2 * overTricks));
+                            return GetTrickRenumerationWithBonus(trickRenumeration, trickRenumeration + RedoubledFactor * DoubledBonus + CalculateDoubledOvertricks(RedoubledFactor * overTricks));
                         }
                     case Denomination.Hearts:
                         {
                             trickRenumeration = RedoubledFactor * DoubledFactor * contractLevel * HeartTrick;
-                            return GetTrickRenumerationWithBonus(trickRenumeration, trickRenumeration + 2 * DoubledBonus + CalculateDoubledOvertricks(2 * overTricks));
+                            return GetTrickRenumerationWithBonus(trickRenumeration, trickRenumeration + RedoubledFactor * DoubledBonus + CalculateDoubledOvertricks(RedoubledFactor * overTricks));
                         }
                     case Denomination.Spades:
                         {
                             trickRenumeration = RedoubledFactor * DoubledFactor * contractLevel * SpadeTrick;
-                            return GetTrickRenumerationWithBonus(trickRenumeration, trickRenumeration + 2 * DoubledBonus + CalculateDoubledOvertricks(2 * overTricks));
+                            return GetTrickRenumerationWithBonus(trickRenumeration, trickRenumeration + RedoubledFactor * DoubledBonus + CalculateDoubledOvertricks(RedoubledFactor * overTricks));
                         }
                     case Denomination.NoTrump:
                         {
                             trickRenumeration = RedoubledFactor * DoubledFactor * contractLevel * NoTrumpTrick + NoTrumpAddition * RedoubledFactor * DoubledFactor;
-                            return GetTrickRenumerationWithBonus(trickRenumeration, trickRenumeration + 2 * DoubledBonus + CalculateDoubledOvertricks(2 * overTricks));
+                            return GetTrickRenumerationWithBonus(trickRenumeration, trickRenumeration + RedoubledFactor * DoubledBonus + CalculateDoubledOvertricks(RedoubledFactor * overTricks));
                         }
                     default:
                         {
