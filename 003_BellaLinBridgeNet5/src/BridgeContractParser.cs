@@ -37,7 +37,7 @@ namespace BellaLin.Bridge.Net5
                     return result;
 
                 case "N":
-                    // This is a substring test against "NG|NP", so "N", "NG", "NP" and even "G|N"
+                    // This is a substring test against "NG|NP", so "N", "NG", "NP" and even "NG|"
                     // all count as not played, while any other N-text gives null.
                     if (NoPlayScorePattern.Contains(contract))
                     {
