@@ -87,8 +87,7 @@ namespace BellaLin.Bridge.Net5
 				// value from being read as negative.
 				randomBytes[12] = 0;
 
-				var random = new BigInteger(randomBytes);
-				n = random;
+				n = new BigInteger(randomBytes);
 			}
 			
 			return n;

@@ -638,12 +638,12 @@ namespace BellaLin.Bridge.Net5.Domain
                 // An artificial score is shown as the own percentage and the opponent's
                 // percentage, for example "(60%-40%)". A missing opponent level leaves that side
                 // blank.
-                var sb = "(";
-                sb += ArtifialScoretypeDescription(ArtificialResultLevel);
-                sb += "-";
-                sb += ArtifialScoretypeDescription(OpponentArtificialResultLevel);
-                sb += ")";
-                return sb;
+                var text = "(";
+                text += ArtifialScoretypeDescription(ArtificialResultLevel);
+                text += "-";
+                text += ArtifialScoretypeDescription(OpponentArtificialResultLevel);
+                text += ")";
+                return text;
             }
             if (Level == ContractLevel.NoOpponent)
             {

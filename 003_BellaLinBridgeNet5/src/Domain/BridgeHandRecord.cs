@@ -545,7 +545,7 @@ namespace BellaLin.Bridge.Net5.Domain
                                                })
             {
                 foreach (
-                    Suit st in new[]
+                    Suit suit in new[]
                                    {
                                        Suit.Spades,
                                        Suit.Hearts,
@@ -554,12 +554,12 @@ namespace BellaLin.Bridge.Net5.Domain
                                    })
                 {
                     // Null holdings are skipped, so they yield no cards.
-                    var suit = this.GetSuit(player, st);
-                    if (suit.HasValue)
+                    var holding = this.GetSuit(player, suit);
+                    if (holding.HasValue)
                     {
-                        foreach (CardFlags value in suit.Value.ToIndividualCards())
+                        foreach (CardFlags value in holding.Value.ToIndividualCards())
                         {
-                            yield return new BridgeCards(st, value, player);
+                            yield return new BridgeCards(suit, value, player);
                         }
                     }
                 }

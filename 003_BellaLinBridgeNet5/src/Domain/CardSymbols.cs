@@ -72,7 +72,7 @@ namespace BellaLin.Bridge.Net5.Domain
             var cardFlags = Enum.GetValues(typeof(CardFlags)).Cast<CardFlags>().ToList();
 
             var dictionary = new Dictionary<CardFlags, string>();
-            var propertyMappings = new Dictionary<string, CardFlags>(StringComparer.OrdinalIgnoreCase);
+            var symbolMappings = new Dictionary<string, CardFlags>(StringComparer.OrdinalIgnoreCase);
 
             // Enum values come sorted by underlying value. Index 0 is skipped and value i takes
             // the i-th entry from the end, so with fourteen enum values, value 1 gets "2" and
@@ -87,7 +87,7 @@ namespace BellaLin.Bridge.Net5.Domain
                 {
                     // Every alternate reads back to the same card, ignoring case. A repeated
                     // symbol makes Add throw.
-                    propertyMappings.Add(symbol, cardFlags[i]);
+                    symbolMappings.Add(symbol, cardFlags[i]);
                 }
             }
 
@@ -95,7 +95,7 @@ namespace BellaLin.Bridge.Net5.Domain
             // order.
             _symbols = symbolArray.SelectMany(symbol => symbol.Split(';')).ToArray();
             _symbolDictionary = dictionary;
-            _symbolToEnumDictionary = new ReadOnlyDictionary<string, CardFlags>(propertyMappings);
+            _symbolToEnumDictionary = new ReadOnlyDictionary<string, CardFlags>(symbolMappings);
         }
 
         /// <summary>

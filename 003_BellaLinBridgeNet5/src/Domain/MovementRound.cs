@@ -39,12 +39,12 @@ namespace BellaLin.Bridge.Net5.Domain
 
             // Duplicate section and table pairs are rejected here with a clearer message than
             // ToDictionary would give.
-            if (!seatingList.Select(round => new CompositeKey(round.Section, round.Table)).AllValuesAreDifferent())
+            if (!seatingList.Select(seating => new CompositeKey(seating.Section, seating.Table)).AllValuesAreDifferent())
             {
                 throw new ArgumentException("Seatings collection contains more than one seating per table.");
             }
 
-            _tables = seatingList.ToDictionary(round => new CompositeKey(round.Section, round.Table), round => round);
+            _tables = seatingList.ToDictionary(seating => new CompositeKey(seating.Section, seating.Table), seating => seating);
             _seatings = seatingList;
         }
 
@@ -58,10 +58,9 @@ namespace BellaLin.Bridge.Net5.Domain
                 // Arguments come table first, but the key is section first to match the
                 // constructor.
                 var key = new CompositeKey(sectionNumber, tableNumber);
-                var roundNumber = RoundNumber;
                 // A missing table gives a new empty seating built from table and round only, never
                 // null.
-                return _tables.ContainsKey(key) ? _tables[key] : Seating.EmptySeating(tableNumber, roundNumber);
+                return _tables.ContainsKey(key) ? _tables[key] : Seating.EmptySeating(tableNumber, RoundNumber);
             }
         }
 

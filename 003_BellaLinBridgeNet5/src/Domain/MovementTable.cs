@@ -21,12 +21,12 @@ namespace BellaLin.Bridge.Net5.Domain
             // sections for one round counts as a duplicate.
             var seatingList = seatings.Where(seating => seating.Table == tableNumber).ToList();
 
-            if (!seatingList.Select(round => round.Round).AllValuesAreDifferent())
+            if (!seatingList.Select(seating => seating.Round).AllValuesAreDifferent())
             {
                 throw new ArgumentException("Seatings collection contains more than one seating per round.");
             }
 
-            _rounds = seatingList.ToDictionary(round => round.Round, round => round);
+            _rounds = seatingList.ToDictionary(seating => seating.Round, seating => seating);
         }
 
         public Seating this[int roundNumber]

@@ -728,7 +728,7 @@ namespace DomainTypes
                     select new { south = seatingGroup.Key, Seatings = seatingGroup };
 
                 // And now those sitting west
-                var eSeatings =
+                var wSeatings =
                     from seating in this.BridgeSeatings().Where(seating => seating.HasWestParticipant == true)
                     group seating by seating.West into seatingGroup
                     select new { west = seatingGroup.Key, Seatings = seatingGroup };
@@ -755,7 +755,7 @@ namespace DomainTypes
                     }
                 }
 
-                foreach (var pair in eSeatings)
+                foreach (var pair in wSeatings)
                 {
                     var seatingsDict = pair.Seatings.ToDictionary(seating => seating.Round);
 

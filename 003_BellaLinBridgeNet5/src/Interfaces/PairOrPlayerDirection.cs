@@ -13,8 +13,7 @@ namespace BellaLin.Bridge.Net5.Interfaces
         /// </summary>
         public static PairOrPlayerDirection CreateFromPairDirection(PairDirection direction)
         {
-            PlayerDirection playerDiretion = PlayerDirection.NotSet;
-            return new PairOrPlayerDirection(direction, playerDiretion);
+            return new PairOrPlayerDirection(direction, PlayerDirection.NotSet);
         }
 
         /// <summary>

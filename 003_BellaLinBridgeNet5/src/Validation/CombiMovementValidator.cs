@@ -27,10 +27,9 @@ namespace BellaLin.Bridge.Net5.Validation
             try
             {
 
-	            var movement = Instance;
 	            // With no seatings there is nothing to check, so only a warning is added and no
 	            // exception is raised.
-	            if (movement.GetSeatingsList().Count == 0)
+	            if (Instance.GetSeatingsList().Count == 0)
 	            {
 		            AddWarning(new MovementValidationResult("No seatings were loaded for this movement, so no check can be performed.",
 			            MovementValidationError.ExtraBoardInGroup));

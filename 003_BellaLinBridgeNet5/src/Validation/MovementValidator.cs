@@ -259,23 +259,23 @@ namespace BellaLin.Bridge.Net5.Validation
                 else
                 {
                     // Count anywhere in Boardgroup
-                    var countRnd = seatingList
+                    var countInBoardgroup = seatingList
                         .Where(seating => seating.BoardGroup == boardgroupIndex && 
                                           seating.AnyContestantEquals(contestantIndex, PairDirection.NotSet))
                         .Select(seating => seating.North)
                         .Count();
-                    if (countRnd > 1)
+                    if (countInBoardgroup > 1)
                     {
                         AddError(new MovementValidationResult(
                             string.Format(
                                 Resources.MovementValidator_Error_BoargroupMoreThanOnce, contestantIndex,
-                                Seating.BoardGroups[boardgroupIndex], countRnd),
-                            MovementValidationError.ContestantParticipatesMoreThanOnceInBoardgroup, countRnd,
+                                Seating.BoardGroups[boardgroupIndex], countInBoardgroup),
+                            MovementValidationError.ContestantParticipatesMoreThanOnceInBoardgroup, countInBoardgroup,
                             contestantIndex, boardgroupNumber: boardgroupIndex));
                         noProblemFound = false;
                     }
 
-                    if (countRnd == 0)
+                    if (countInBoardgroup == 0)
                     {
                         AddWarning(new MovementValidationResult(
                             string.Format(
@@ -523,7 +523,7 @@ namespace BellaLin.Bridge.Net5.Validation
             var boardgroupValues = movement.GetSeatingsList().Where(s => s.BoardGroup > 0);
             // The HashSet collapses repeated boardgroups before the gap test. Seatings with
             // boardgroup 0 or below were filtered out beforehand.
-            if (!boardgroupValues.Select(boardgroup => boardgroup.BoardGroup).ToHashSet().IsConsecutiveFrom1())
+            if (!boardgroupValues.Select(seating => seating.BoardGroup).ToHashSet().IsConsecutiveFrom1())
                 AddError(new MovementValidationResult(Resources.MovementValidator_Error_BoardgroupsMissing,
                     MovementValidationError.BoardgroupNumbersMissing));
         }
@@ -533,7 +533,7 @@ namespace BellaLin.Bridge.Net5.Validation
             // As with boardgroups, only positive rounds are tested for gaps. Rounds above
             // NumberOfRounds are left to the range and header checks.
             var rounds = movement.GetSeatingsList().Where(s => s.Round > 0);
-            if (!rounds.Select(round => round.Round).ToHashSet().IsConsecutiveFrom1())
+            if (!rounds.Select(seating => seating.Round).ToHashSet().IsConsecutiveFrom1())
                 AddError(new MovementValidationResult(Resources.MovementValidator_Error_RoundsMissing,
                     MovementValidationError.RoundNumbersMissing));
         }
@@ -543,7 +543,7 @@ namespace BellaLin.Bridge.Net5.Validation
             // Table numbers at or above CombiTableThreshold also enter this gap test, so a combi
             // table can break the consecutive-from-1 requirement.
             var tables = movement.GetSeatingsList().Where(s => s.Table > 0);
-            if (!tables.Select(table => table.Table).ToHashSet().IsConsecutiveFrom1())
+            if (!tables.Select(seating => seating.Table).ToHashSet().IsConsecutiveFrom1())
                 AddError(new MovementValidationResult(Resources.MovementValidator_Error_TablesMissing,
                     MovementValidationError.TableNumbersMissing));
         }
