@@ -438,7 +438,7 @@ Public Structure FutureTricks
     ' ReSharper disable NotAccessedField.Global
 
     ''' <summary>
-    ''' Number of cands to follow.
+    ''' Number of nodes searched.
     ''' </summary>
     <MarshalAs(UnmanagedType.I4)> Public Nodes As Integer
 

@@ -41,7 +41,7 @@ Public Class ComBridgemate
         End Set
     End Property
 
-    ''' <summary>Role of bridgemate (MasterU, SlaveS).</summary>
+    ''' <summary>Direction (seat) of the bridgemate at its table.</summary>
     Public Property Direction As Enums.ComDirection
         Get
             Return _direction
@@ -61,7 +61,7 @@ Public Class ComBridgemate
         End Set
     End Property
 
-    ''' <summary>OneRemote or FullWireless.</summary>
+    ''' <summary>Online or Offline.</summary>
     Public Property ConnectionMode As Enums.ComConnectionMode
         Get
             Return _connectionMode

@@ -67,8 +67,8 @@ Partial Public Class ComHostCommander
   Private _LastError As String
 
   ''' <summary>
-  ''' Only SystemUpdate clears this value before it runs. Read it straight after the call it belongs
-  ''' to.
+  ''' Commands that run through ExecuteAsync or GetAsync clear this value first. Read it straight
+  ''' after the call it belongs to.
   ''' </summary>
   Property LastError As String
     Get
@@ -331,8 +331,8 @@ Partial Public Class ComHostCommander
     Dim LogEntry As String = String.Format("{0}(updateAction:={1}, updateMethod:={2}, parameter:='{3}')", MethodName,
                                            updateAction, updateMethod, parameter)
 
-    ' Only this method calls ClearErrors before running. Other methods set LastError and
-    ' LastErrorCode only in the failure cases they handle themselves.
+    ' GetAsync below clears LastError and LastErrorCode again, as it and ExecuteAsync do for every
+    ' command that runs through them.
     ClearErrors()
 
     DebugLogger.Debug(LogEntry)
@@ -416,7 +416,7 @@ Partial Public Class ComHostCommander
 
     If (Not success) Then
       ' Any failure is reported as EntryDoesNotExist, whatever the cause. The server's own message
-      ' is kept in LastError. On success both properties stay as an earlier call left them.
+      ' is kept in LastError. On success both properties stay as GetAsync cleared them.
       LastErrorCode = Enums.ComCommunicationResult.EntryDoesNotExist
       LastError = result.Item2
     End If
@@ -436,8 +436,8 @@ Partial Public Class ComHostCommander
     Dim variables As New List(Of String)()
     variables.AddRange(variableNames)
     Dim result = ExecuteAsync(Function() _bm3.RemoveVariables(variables)).Result
-    ' Only a failure updates LastErrorCode and LastError. A successful removal leaves any earlier
-    ' error in place.
+    ' ExecuteAsync has cleared both, so a successful removal leaves no error; a failure keeps its
+    ' code and gets this fixed text.
     If (result <> Enums.ComCommunicationResult.Executed) Then
       LastErrorCode = result
       LastError = "Removing variables failed."

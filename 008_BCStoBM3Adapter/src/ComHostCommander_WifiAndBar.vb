@@ -30,7 +30,7 @@ Partial Public Class ComHostCommander
     '''                                ( 65536 * ipOctet2 ) +
     '''                                ( 16777216 * ipOctet1 ) )
     '''
-    ''' For example, an IPv4 Address of "172.24.112.89" is translated to 2889577561 as follows:
+    ''' For example, an IPv4 Address of "172.24.112.89" is translated to 2887282777 as follows:
     '''
     ''' netIPv4Number = ( ( 1 * 89 ) +
     '''                                ( 256 * 112 ) +
@@ -310,10 +310,9 @@ Partial Public Class ComHostCommander
 
     ''' <summary>
     ''' Deletes the given mode of orders. The choices are:
-    ''' * SubmittedWhenBridgemateInBarModes: Orders submitted when Bridgemate is set to accept BarOrders.
-    ''' * DeliveringOnly:                    Orders that are currently being delivered.
-    ''' * ServedOnly:                        Orders that have been delivered.
-    ''' * All:                               All Orders.
+    ''' * All:           All Orders.
+    ''' * ProcessedOnly: Orders that have been processed.
+    ''' * ByOrderIdList: Needs order ids, which this method does not pass; use DeleteBarOrdersByIdList.
     ''' </summary>
     ''' <param name="mode">Mode of BarOrders to delete.</param>
     ''' <returns></returns>
