@@ -157,8 +157,7 @@ Public Class DDSCOMWrapper
     ''' threadIndex defaults to 0, so concurrent callers must pass distinct indexes themselves.
     ''' </summary>
     Public Function CalculateContinuations(deal As Deal, target As Integer, solutions As Integer, mode As Integer, ByRef futureTricks As FutureTricks, Optional threadIndex As Integer = 0) As ReturnCode
-        Dim result As ReturnCode = CType(SolveBoard(deal, target, solutions, mode, futureTricks, threadIndex), ReturnCode)
-        Return result
+        Return CType(SolveBoard(deal, target, solutions, mode, futureTricks, threadIndex), ReturnCode)
     End Function
 
     ''' <summary>
@@ -166,8 +165,7 @@ Public Class DDSCOMWrapper
     ''' built by DealPbn.Create.
     ''' </summary>
     Public Function CalculateContinuations(deal As DealPbn, target As Integer, solutions As Integer, mode As Integer, ByRef futureTricks As FutureTricks, Optional threadIndex As Integer = 0) As ReturnCode
-        Dim result As ReturnCode = CType(SolveBoardPBN(deal, target, solutions, mode, futureTricks, threadIndex), ReturnCode)
-        Return result
+        Return CType(SolveBoardPBN(deal, target, solutions, mode, futureTricks, threadIndex), ReturnCode)
     End Function
 
     ''' <summary>
@@ -350,7 +348,7 @@ Public Structure Deal
         result.CurrentTrickRank = New DDSCOMWrapper.CardValue(2) {}
         result.CurrentTrickSuit = New DDSCOMWrapper.Suit(2) {}
 
-        For i As Integer = 0 To CInt(currentTrickCards.Length - 1)
+        For i As Integer = 0 To currentTrickCards.Length - 1
 
             result.CurrentTrickSuit(i) = currentTrickCards(i).Suit
             result.CurrentTrickRank(i) = currentTrickCards(i).Rank
@@ -418,7 +416,7 @@ Public Structure DealPbn
         result.CurrentTrickRank = CType(New Integer(2) {}, DDSCOMWrapper.CardValue())
         result.CurrentTrickSuit = CType(New Integer(2) {}, DDSCOMWrapper.Suit())
 
-        For i As Integer = 0 To CInt(currentTrickCards.Length - 1)
+        For i As Integer = 0 To currentTrickCards.Length - 1
 
             result.CurrentTrickSuit(i) = currentTrickCards(i).Suit
             result.CurrentTrickRank(i) = currentTrickCards(i).Rank
