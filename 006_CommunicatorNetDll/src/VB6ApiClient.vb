@@ -199,11 +199,11 @@ Public Class VB6ApiClient
         ' NLog must already be configured, as this reads LogManager.Configuration directly.
         Dim rules As IList(Of LoggingRule) = LogManager.Configuration.LoggingRules
 
-        Dim ennr = New Regex(regex)
+        Dim targetNamePattern = New Regex(regex)
         ' Every logging rule must have at least one target, as only the first target's name is
         ' matched. Only the given level is enabled, never disabled, and levels above or below it
         ' are left as they are.
-        For Each rule As LoggingRule In rules.Where(Function(x) ennr.IsMatch(x.Targets(0).Name))
+        For Each rule As LoggingRule In rules.Where(Function(x) targetNamePattern.IsMatch(x.Targets(0).Name))
             If Not rule.IsLoggingEnabledForLevel(logLevel) Then rule.EnableLoggingForLevel(logLevel)
         Next
         LogManager.ReconfigExistingLoggers()
@@ -393,11 +393,11 @@ Public Class VB6ApiClient
 
     Private Function GetGZipCompressedString(input As String) As Byte()
         Dim ms As New System.IO.MemoryStream()
-        Dim compressedContent As Byte() = System.Text.Encoding.UTF8.GetBytes(input)
+        Dim inputBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(input)
 
         Using GZip As System.IO.Compression.GZipStream =
                     New System.IO.Compression.GZipStream(ms, System.IO.Compression.CompressionMode.Compress)
-            GZip.Write(compressedContent, 0, compressedContent.Length)
+            GZip.Write(inputBytes, 0, inputBytes.Length)
         End Using
 
         ' ToArray is read only after the GZipStream is disposed, because disposing writes the
@@ -409,11 +409,11 @@ Public Class VB6ApiClient
     End Function
 
     Private Function CompressAsString(data As String) As String
-        Dim compressedContent As Byte() = System.Text.Encoding.UTF8.GetBytes(data)
+        Dim dataBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(data)
 
         Using ms As New System.IO.MemoryStream()
             Using GZip As System.IO.Compression.GZipStream = New System.IO.Compression.GZipStream(ms, System.IO.Compression.CompressionMode.Compress)
-                GZip.Write(compressedContent, 0, compressedContent.Length)
+                GZip.Write(dataBytes, 0, dataBytes.Length)
             End Using
             Return System.Text.Encoding.UTF8.GetString(ms.ToArray())
         End Using
