@@ -30,20 +30,20 @@ namespace BackgroundUpdater.Services
         {
             // Builds "{base}/{appIdentifier}.json"; trimming both slash kinds stops a trailing
             // separator producing a doubled one.
-            var manifestFileName = serverBaseUrl.TrimEnd('/', '\\') + "/" + appIdentifier + ".json";
+            var manifestLocation = serverBaseUrl.TrimEnd('/', '\\') + "/" + appIdentifier + ".json";
 
             if (PathHelper.IsFileBasedPath(serverBaseUrl))
             {
                 // Share paths get the platform's separator throughout, so on Windows
                 // "\\srv\app/x.json" becomes "\\srv\app\x.json".
-                var filePath = manifestFileName.Replace('/', Path.DirectorySeparatorChar);
+                var filePath = manifestLocation.Replace('/', Path.DirectorySeparatorChar);
                 return FetchFromFile(filePath);
             }
 
-            _logger.LogInfo($"Fetching update manifest from {manifestFileName}");
+            _logger.LogInfo($"Fetching update manifest from {manifestLocation}");
             // The HttpClient is not null-checked in the constructor, so only share-based
             // configurations can run without one.
-            var response = await _httpClient.GetAsync(manifestFileName, cancellationToken).ConfigureAwait(false);
+            var response = await _httpClient.GetAsync(manifestLocation, cancellationToken).ConfigureAwait(false);
             response.EnsureSuccessStatusCode();
 
             var json = await response.Content.ReadAsStringAsync().ConfigureAwait(false);
