@@ -113,8 +113,7 @@ Public Class ComCommunicator2
                 result.RoundNumber = eventItem.RoundNumber
                 result.BoardNumber = eventItem.BoardNumber
                 ' IsSwitched travels inside the contract, not as a separate event field.
-                Dim contract = ConvertContract(eventItem.Contract, eventItem.IsSwitched)
-                result.Contract = contract
+                result.Contract = ConvertContract(eventItem.Contract, eventItem.IsSwitched)
                 ' Individual events fill North, East, South and West and leave the pair fields
                 ' unset. Pair events read PairNS and PairEW through .Value, so both must be
                 ' present or the conversion throws.
@@ -345,9 +344,9 @@ Public Class ComCommunicator2
     'Do not make COM Visible - baseline may not expose any Direction deriving from Byte - and Enum's are Integer.
 
     <ComVisible(False)>
-    Friend Shared Function ConvertPlayerDirection(declarer As PlayerDirection) As ComDirection
+    Friend Shared Function ConvertPlayerDirection(direction As PlayerDirection) As ComDirection
         ' Pass-through; the numeric value of PlayerDirection becomes the ComDirection unchanged.
-        Return declarer
+        Return direction
     End Function
     'Do not make COM Visible - baseline may not expose any Direction deriving from Byte - and Enum's are Integer.
 
@@ -455,16 +454,15 @@ Public Class ComCommunicator2
             Return New List(Of ComCardRank)().ToArray()
         End If
 
-        Dim indivual As List(Of CardFlags) = cards.Value.ToIndividualCards()
+        Dim individualCards As List(Of CardFlags) = cards.Value.ToIndividualCards()
         ' Sorted by flag value, so ranks come out in ascending flag order. ConvertToCardRank below
         ' does not sort.
-        Dim orderedList As List(Of CardFlags) = indivual.OrderBy(Function(crd) crd).ToList()
-        Dim convered = New List(Of ComCardRank)()
+        Dim orderedList As List(Of CardFlags) = individualCards.OrderBy(Function(crd) crd).ToList()
+        Dim converted = New List(Of ComCardRank)()
         For Each c In orderedList
-            Dim f = ConvertSingleFlagToRank(c)
-            convered.Add(f)
+            converted.Add(ConvertSingleFlagToRank(c))
         Next
-        Return convered.ToArray()
+        Return converted.ToArray()
     End Function
 
     <ComVisible(False)>
@@ -825,13 +823,13 @@ Public Class ComCommunicator2
         Try
             DebugLogger.Debug($"Enter {NameOf(GetWifiNetworks)}")
             ClearErrors()
-            Dim wifiStatus = GetServerInfoAsync().Result
+            Dim info = GetServerInfoAsync().Result
 
             ' ServerVersion was built as Version(3, version), so Minor is the raw number the
             ' server reported. For example, a reported 12 becomes 3.12, and 12 is what is passed
             ' on here.
-            Dim response = New ComServerInfoResponse2(wifiStatus.ServerVersion.Minor, wifiStatus.CommandVersion,
-                                                      wifiStatus.HardwareVersion, wifiStatus.FirmwareProperties, String.Empty)
+            Dim response = New ComServerInfoResponse2(info.ServerVersion.Minor, info.CommandVersion,
+                                                      info.HardwareVersion, info.FirmwareProperties, String.Empty)
 
             Return response
 
@@ -860,11 +858,10 @@ Public Class ComCommunicator2
         Catch ex2 As AggregateException
             ErrorLogger.Error(ex2)
             DebugLogger.Error(ex2)
-            Dim sehx As SEHException = ex2.InnerExceptions _
+            Dim sehException As SEHException = ex2.InnerExceptions _
                 .OfType(Of SEHException) _
-                .Cast(Of SEHException) _
                 .FirstOrDefault
-            Dim code = sehx?.ErrorCode
+            Dim code = sehException?.ErrorCode
             LastError = ex2.Flatten().CreateFullErrorMessage
             If code.HasValue Then
                 LastError &= $"{vbCrLf}Hresult:{code}"
@@ -1014,7 +1011,7 @@ Public Class ComCommunicator2
             Return ComCommunicationResult.NotImplemented
         Catch ex As Exception
             LastError = ex.Message
-            LastError = CStr(7)
+            LastError = CStr(ComCommunicationResult.Error)
             Return ComCommunicationResult.Error
 
         End Try
@@ -1229,22 +1226,20 @@ Public Class ComCommunicator2
 
             For Each movement In movements
 
-                Dim intbstarts = boards.GetBoards(movement.SectionLetterId, movement.TableNumberId, movement.RoundId).
+                Dim boardNumbers = boards.GetBoards(movement.SectionLetterId, movement.TableNumberId, movement.RoundId).
                                  GetBoardNumbers
 
                 ' DefaultIfEmpty(0) keeps Min and Max from throwing when a round has no boards.
-                Dim bstart = intbstarts.DefaultIfEmpty(0).Min
-                Dim bstop = intbstarts.DefaultIfEmpty(0).Max
+                Dim bstart = boardNumbers.DefaultIfEmpty(0).Min
+                Dim bstop = boardNumbers.DefaultIfEmpty(0).Max
 
-                Dim mx = New ComMovement2(movement, intbstarts)
-                lijst.Add(mx)
+                lijst.Add(New ComMovement2(movement, boardNumbers))
             Next
             Return lijst.ToArray
         Catch ex As Exception
             LastError = ex.Message
             LastErrorCode = ComCommunicationResult.Error
-            Dim l = New List(Of ComMovement2)
-            Return l.ToArray
+            Return New List(Of ComMovement2)().ToArray
         End Try
     End Function
     Public Function SetAllEmptyResultsToNotPlayed(Optional sectionLeters As String = "", Optional tableNumber As Integer = 0) As ComCommunicationResult
@@ -1388,8 +1383,7 @@ Public Class ComCommunicator2
         ClearErrors()
         Try
             Dim scoringGroupId = GetScoringGroupIdForSection(sectionLetters)
-            Dim result = SetScoremethodForGroup(scoringGroupId, scoringMethod)
-            Return result
+            Return SetScoremethodForGroup(scoringGroupId, scoringMethod)
         Catch ex As Exception
             LastError = ex.Message
             LastErrorCode = ComCommunicationResult.Error
@@ -1418,8 +1412,7 @@ Public Class ComCommunicator2
 
         Try
             ClearErrors()
-            Dim hr = GetHandrecords(scoringgroupId, boardNumber).SingleOrDefault()
-            Return hr
+            Return GetHandrecords(scoringgroupId, boardNumber).SingleOrDefault()
         Catch ex As Exception
             LastError = ex.Message
             LastErrorCode = ComCommunicationResult.Error
@@ -1433,8 +1426,7 @@ Public Class ComCommunicator2
         Optional boardNumber As Integer = 0
         ) As ComHandrecord2()
 
-        Dim lijst = New List(Of ComHandrecord2)()
-        Return lijst.ToArray()
+        Return New List(Of ComHandrecord2)().ToArray()
     End Function
 
     Public Function SetHandrecord(scoringgroupId As Integer, boardNumber As Integer, handrecord As ComHandrecord2) _
@@ -1461,15 +1453,13 @@ Public Class ComCommunicator2
 #Region "Public        Section related methods"
 
     Public Function GetSections() As ComSection2()
-        Dim result = New List(Of ComSection2)()
-        Return result.ToArray()
+        Return New List(Of ComSection2)().ToArray()
     End Function
 
     Public Function GetSection(sectionLetters As String) As ComSection2
         Try
             ClearErrors()
-            Dim section = GetSections().SingleOrDefault(Function(s) s.SectionLetters = sectionLetters)
-            Return section
+            Return GetSections().SingleOrDefault(Function(s) s.SectionLetters = sectionLetters)
         Catch ex As Exception
             LastError = ex.Message
             LastErrorCode = ComCommunicationResult.Error
@@ -1510,7 +1500,7 @@ Public Class ComCommunicator2
         LastErrorCode = ComCommunicationResult.NotImplemented
         LastError = "Not implemented"
 
-        Return CStr(8)
+        Return CStr(ComCommunicationResult.NotImplemented)
 
     End Function
 
@@ -1519,7 +1509,7 @@ Public Class ComCommunicator2
         ClearErrors()
         LastErrorCode = ComCommunicationResult.NotImplemented
         LastError = "Not implemented"
-        Return CStr(8)
+        Return CStr(ComCommunicationResult.NotImplemented)
     End Function
 
     Public Function ConnectToWifiNetwork(accesspointName As String, Optional password As String = "") As ComCommunicationResult
@@ -1701,8 +1691,7 @@ Public Class ComCommunicator2
             ' the connect result, so a failed clock update makes Connect report failure even
             ' though the connection itself succeeded.
             If result.resultCode = CommunicationResult.Executed Then
-                Dim x = Await _bm3Client.SetDateTime(Nothing, "")
-                result = x
+                result = Await _bm3Client.SetDateTime(Nothing, "")
             End If
 
             Return result

@@ -33,8 +33,7 @@ Public Class ComCommunicatorFactory2
         Dim bm3 As New BM3(New Bm3TCPService(8999))
         ' Each call creates its own TCP service on port 8999 and its own BM3, so nothing is shared
         ' between calls.
-        Dim com As New ComCommunicator2(bm3)
-        Return com
+        Return New ComCommunicator2(bm3)
     End Function
 
     ''' <summary>
@@ -46,8 +45,7 @@ Public Class ComCommunicatorFactory2
             ' Runs on every call before Instance is read. A failure here also ends in Nothing.
             Bm3USBDotNetService.Dispose()
             Dim bm3 As New BM3(Bm3USBDotNetService.Instance)
-            Dim com As New ComCommunicator2(bm3)
-            Return com
+            Return New ComCommunicator2(bm3)
         Catch e As Exception
             ' COM clients get Nothing with no exception detail, so callers must test the result
             ' for Nothing before use.

@@ -73,10 +73,10 @@ Partial Public Class ComHostCommander
             ' Section, table and round come from the first row only, while BoardIDs gather numbers
             ' from every row. If the filter matches several tables or rounds, the header describes
             ' just the first one.
-            Dim logic = response.First()
-            returnBoard.SectionLetterID = logic.SectionLetterId
-            returnBoard.TableNumberID = logic.TableNumberId
-            returnBoard.RoundID = logic.RoundId
+            Dim firstBoard = response.First()
+            returnBoard.SectionLetterID = firstBoard.SectionLetterId
+            returnBoard.TableNumberID = firstBoard.TableNumberId
+            returnBoard.RoundID = firstBoard.RoundId
             returnBoard.BoardIDs = response.GetBoardNumbers()
         End If
         Return returnBoard

@@ -128,11 +128,11 @@ Partial Public Class ComHostCommander
 
         ' The indexed Where overload splits by position: even indexes are keys and odd indexes are
         ' values. Reordering the input array therefore changes the pairing.
-        Dim mainTasks = Settings.Where(Function(setting, index) index.IsEven)
-        Dim subTasks = Settings.Where(Function(setting, index) index.IsOdd)
+        Dim keys = Settings.Where(Function(setting, index) index.IsEven)
+        Dim values = Settings.Where(Function(setting, index) index.IsOdd)
         ' Zip stops at the shorter sequence. The even-count check keeps both halves the same
         ' length, so no trailing key is silently dropped.
-        Dim keyValuePairs = mainTasks.Zip(subTasks, Function(key, value) New KeyValuePair(Of String, String)(key, value))
+        Dim keyValuePairs = keys.Zip(values, Function(key, value) New KeyValuePair(Of String, String)(key, value))
         Return keyValuePairs.ToDictionary(Of String, String)(Function(kvp) kvp.Key, Function(kvp) kvp.Value)
     End Function
 
@@ -198,8 +198,7 @@ Partial Public Class ComHostCommander
         Dim lst = New List(Of ComTimerState)
         For Each model In listModel
             ' Each timer model is wrapped one to one, and the original order is kept.
-            Dim timer = New ComTimerState(model)
-            lst.Add(timer)
+            lst.Add(New ComTimerState(model))
         Next
         Return lst.ToArray
     End Function
@@ -207,7 +206,7 @@ Partial Public Class ComHostCommander
     Public Function GetTDCalls(Optional SectionLetterID As String = "", Optional TableNumberID As Integer = 0) As ComTDCall()
         DebugLogger.Debug($"{NameOf(GetTDCalls)}({NameOf(SectionLetterID)}:='{SectionLetterID}', {NameOf(TableNumberID)}:={TableNumberID})")
         Dim tdCallsList = GetAsync(Function() _bm3.GetTDCalls(SectionLetterID, TableNumberID.ToNullable())).Result
-        Dim wrappedTdCalls = tdCallsList.Select(Function(cll As TDCallModel) New ComTDCall(cll))
+        Dim wrappedTdCalls = tdCallsList.Select(Function(tdCall As TDCallModel) New ComTDCall(tdCall))
         Return wrappedTdCalls.ToArray
     End Function
 

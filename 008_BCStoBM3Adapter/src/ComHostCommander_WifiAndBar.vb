@@ -332,9 +332,9 @@ Partial Public Class ComHostCommander
 
         ' The array is copied into a list. An empty array is not rejected here; the client
         ' refuses it for this mode.
-        Dim o = (From id In orderIds
+        Dim orderIdList = (From id In orderIds
                  Select id).ToList
-        Return ExecuteAsync(Function() _bm3.DeleteBarOrdersAsync(Enums.ComDeleteBarOrdersMode.ByOrderIdList, o)).Result
+        Return ExecuteAsync(Function() _bm3.DeleteBarOrdersAsync(Enums.ComDeleteBarOrdersMode.ByOrderIdList, orderIdList)).Result
     End Function
 
 

@@ -46,7 +46,7 @@ Public Class ComMovement2
     Private _teamEW As Integer
     Private _teamOpponentSection As String
     Private _teamOpponentTableID As Integer
-    Private _teamOpponetRound As Integer
+    Private _teamOpponentRound As Integer
 
     ''' <summary>
     ''' COM creation needs a public parameterless constructor. Fields then keep their defaults: 0,
@@ -207,10 +207,10 @@ Public Class ComMovement2
 
     Public Property TeamOpponentRound As Integer
         Get
-            Return _teamOpponetRound
+            Return _teamOpponentRound
         End Get
         Set(value As Integer)
-            _teamOpponetRound = value
+            _teamOpponentRound = value
         End Set
     End Property
 

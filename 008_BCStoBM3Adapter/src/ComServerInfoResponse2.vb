@@ -13,7 +13,7 @@ Public Class ComServerInfoResponse2
     Public Const EventsId As String = "23721092-3581-4F40-B1EB-43C1E4F0EE6F"
     Private _netVersion As String
     Private _serverVersion As Integer
-    Private _hardwwareVersion As String
+    Private _hardwareVersion As String
     Private _protocolVersion As Integer
     Private _build As String
     Private _serialNumber As String
@@ -38,7 +38,7 @@ Public Class ComServerInfoResponse2
         _build = CStr(GetFirmwareProperty("Build"))
         _serialNumber = CStr(GetFirmwareProperty("Serial"))
         ' A null hardware version is exposed as an empty string.
-        _hardwwareVersion = If(hardwareVersion Is Nothing, "", hardwareVersion.ToString)
+        _hardwareVersion = If(hardwareVersion Is Nothing, "", hardwareVersion.ToString)
     End Sub
 
     Public ReadOnly Property NetVersion As String
@@ -56,7 +56,7 @@ Public Class ComServerInfoResponse2
 
     Public ReadOnly Property HardwareVersion As String
         Get
-            Return _hardwwareVersion
+            Return _hardwareVersion
         End Get
     End Property
 
