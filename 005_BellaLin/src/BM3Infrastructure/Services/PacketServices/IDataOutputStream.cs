@@ -1,8 +1,8 @@
 namespace BM3Infrastructure.Services.PacketServices
 {
     /// <summary>
-    /// Overloads pick the encoding by static type. An int literal or an uncast enum calls
-    /// Write(int), not Write(byte). Cast to get the intended width, as WifiPowerRequest does with
+    /// Overloads pick the encoding by static type. An int literal calls Write(int), not
+    /// Write(byte), and an enum matches no overload until cast. Cast to get the intended width, as WifiPowerRequest does with
     /// (byte)Mode. Write8 writes a string with an 8-bit form, read back by
     /// IDataInputStream.ReadString8, so the two sides must be paired.
     /// </summary>

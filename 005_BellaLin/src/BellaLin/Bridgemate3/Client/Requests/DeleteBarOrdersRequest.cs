@@ -19,13 +19,13 @@ namespace BellaLin.Bridgemate3.Client.Requests
 
         /// <summary>
         /// see enum : DeleteBarOrdersMode
-        /// when given as CloseDay or ClosedBarTab, no orderIds are needed!
+        /// when given as All or ProcessedOnly, no orderIds are needed!
         /// </summary>
         public DeleteBarOrdersMode Mode { get; set; }
 
         /// <summary>
         /// leave this null if ParameterFlags are 0, meaning 'delete all'
-        /// or Mode is given as 'CloseDay' or 'CloseBarTab'
+        /// or Mode is given as 'All' or 'ProcessedOnly'
         /// </summary>
         public List<int> OrderIds { get; set; }
 

@@ -6,7 +6,7 @@ using BM3Infrastructure.Services.PacketServices;
 namespace BellaLin.Bridgemate3.Client.Requests
 {
     /// <summary>
-    /// Fetches one Bridgemate by section, table and direction. This is the only request here that
+    /// Fetches one Bridgemate by section, table and direction. Unlike most requests, it also
     /// implements Read.
     /// </summary>
     public class GetBridgemateRequest:DataPayload

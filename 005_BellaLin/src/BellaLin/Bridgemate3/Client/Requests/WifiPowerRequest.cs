@@ -15,8 +15,8 @@ namespace BellaLin.Bridgemate3.Client.Requests
             using var memoryStream = new MemoryStream();
             using (var outputStream = new DataOutputStream(memoryStream))
             {
-                // The cast sends a single byte; an uncast enum would select the Write(int)
-                // overload.
+                // The cast picks Write(byte), so a single byte is sent; an uncast enum matches no
+                // Write overload.
                 outputStream.Write((byte)Mode);
             }
 

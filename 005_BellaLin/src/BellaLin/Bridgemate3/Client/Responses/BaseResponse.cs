@@ -3,7 +3,7 @@ using BM3Infrastructure.Services.PacketServices;
 namespace BellaLin.Bridgemate3.Client.Responses;
 
 /// <summary>
-/// Despite the file name, this type is BaseResponse. Every member throws NotImplementedException.
+/// Every member throws NotImplementedException.
 /// </summary>
 public class BaseResponse : DataPayload
 {
