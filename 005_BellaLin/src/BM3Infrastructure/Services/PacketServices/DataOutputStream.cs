@@ -23,8 +23,7 @@ namespace BM3Infrastructure.Services.PacketServices
         [DebuggerStepThrough]
         public void Write(bool value)
         {
-            byte inside = Convert.ToByte(value);
-            Write(inside);
+            Write(Convert.ToByte(value));
         }
 
         private const int MaxString8Length = 255;

@@ -32,7 +32,7 @@ public class GetTimerStateRequest : DataPayload
 		using MemoryStream memoryStream = new MemoryStream();
 		using (DataOutputStream dataOutputStream = new DataOutputStream(memoryStream))
 		{
-			dataOutputStream.Write((byte)(int)includedParameters);
+			dataOutputStream.Write((byte)includedParameters);
 			if (!SectionLetterId.IsNullOrEmpty())
 			{
 				dataOutputStream.Write8(SectionLetterId);

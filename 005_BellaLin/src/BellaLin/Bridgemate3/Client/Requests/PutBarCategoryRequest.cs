@@ -37,9 +37,7 @@ public class PutBarCategoryRequest : DataPayload
 			{
 				dataOutputStream.Write(category.CategoryId);
 				dataOutputStream.Write(BigEndian.ToBigEndian(category.SortOrder));
-				memoryStream.ToArray();
 				dataOutputStream.Write8(category.CategoryName);
-				memoryStream.ToArray();
 			}
 		}
 		return memoryStream.ToArray();

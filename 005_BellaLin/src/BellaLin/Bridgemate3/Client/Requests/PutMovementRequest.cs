@@ -54,9 +54,8 @@ public class PutMovementRequest : DataPayload
                                             int teamNS                   = 0, int teamEW       = 0,
                                             string? teamOpponentSection  = null, int teamOpponentTable = 0, int teamOpponentRound = 0)
     {
-        string logMessage = $"{HELPER_NAME}.{nameof(PutMovementRequest)}.{nameof(Create)}({nameof(sectionLetterId)}: {sectionLetterId}," 
-                          + $" {nameof(tableNumberId)}: {tableNumberId,2}, {nameof(roundId)}: {roundId,2}, {nameof(moment)}: {moment}, {nameof(pairNorthSouth)}: {pairNorthSouth,3}, {nameof(pairEastWest)}: {pairEastWest,3})";
-        DebugLogger.Debug(logMessage);
+        DebugLogger.Debug($"{HELPER_NAME}.{nameof(PutMovementRequest)}.{nameof(Create)}({nameof(sectionLetterId)}: {sectionLetterId}," 
+                          + $" {nameof(tableNumberId)}: {tableNumberId,2}, {nameof(roundId)}: {roundId,2}, {nameof(moment)}: {moment}, {nameof(pairNorthSouth)}: {pairNorthSouth,3}, {nameof(pairEastWest)}: {pairEastWest,3})");
 
         // The moment flag is always set, and exactly one of pairs or individuals is chosen. A
         // non-null north marks the row as individual and suppresses the pair numbers, even if they

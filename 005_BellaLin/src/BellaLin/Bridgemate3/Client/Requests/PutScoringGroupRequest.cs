@@ -37,13 +37,13 @@ public class PutScoringGroupRequest : DataPayload
     {
         using (var payloadBuffer = new MemoryStream())
         {
-            using (var outputSteam = new DataOutputStream(payloadBuffer))
+            using (var outputStream = new DataOutputStream(payloadBuffer))
                 //  Mandatory parameters
             {
-                outputSteam.Write(BigEndian.ToBigEndian(ScoringGroupId));   // ScoringGroupId (32- bit signed integer (4 bytes big endian format with a range from -2147483648 to 2147483647).
+                outputStream.Write(BigEndian.ToBigEndian(ScoringGroupId));   // ScoringGroupId (32- bit signed integer (4 bytes big endian format with a range from -2147483648 to 2147483647).
                 // The enum value is cast to a byte, so any ScoringTypes value above 255 would lose
                 // its high bits.
-                outputSteam.Write((byte)ScoringGroupMethod);                // Method (byte)
+                outputStream.Write((byte)ScoringGroupMethod);                // Method (byte)
             }
 
             return payloadBuffer.ToArray();

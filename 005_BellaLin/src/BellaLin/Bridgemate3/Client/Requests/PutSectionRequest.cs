@@ -67,23 +67,23 @@ public class PutSectionRequest : DataPayload
 	{
 		using (var payloadBuffer = new MemoryStream())
 		{
-			using (var outputSteam = new DataOutputStream(payloadBuffer))
+			using (var outputStream = new DataOutputStream(payloadBuffer))
 			{
 				//  Mandatory parameters
-				outputSteam.Write8(Section.SessionGuid);
-				outputSteam.Write8(Section.SectionLetterId);
-				outputSteam.Write8(Section.SectionName);
-				outputSteam.Write(BigEndian.ToBigEndian(Section.ScoringGroupId));
-				outputSteam.Write(BigEndian.ToBigEndian(Section.MovingGroupId));
+				outputStream.Write8(Section.SessionGuid);
+				outputStream.Write8(Section.SectionLetterId);
+				outputStream.Write8(Section.SectionName);
+				outputStream.Write(BigEndian.ToBigEndian(Section.ScoringGroupId));
+				outputStream.Write(BigEndian.ToBigEndian(Section.MovingGroupId));
 				// Winners is cut to a 16-bit value before the byte-order swap, so the wire field
 				// is 2 bytes and not 4.
-				outputSteam.Write(BigEndian.ToBigEndian((short)Section.Winners));		// WinnersType, 2 bytes
-				outputSteam.Write((byte)Section.GameType);								// GameType, 1 byte
+				outputStream.Write(BigEndian.ToBigEndian((short)Section.Winners));		// WinnersType, 2 bytes
+				outputStream.Write((byte)Section.GameType);								// GameType, 1 byte
 				// The bool overload writes the flag as a single byte.
-				outputSteam.Write(Section.IsCombiSection);			                    // IsCombiSection, 1 byte
+				outputStream.Write(Section.IsCombiSection);			                    // IsCombiSection, 1 byte
 				// The letter of the combined section is sent even when IsCombiSection is false.
-				outputSteam.Write8(Section.UsesCombiSection);
-				outputSteam.Write((byte)Section.CombinedSectionDirection);				// CombinedSectionDirection, 1 byte
+				outputStream.Write8(Section.UsesCombiSection);
+				outputStream.Write((byte)Section.CombinedSectionDirection);				// CombinedSectionDirection, 1 byte
 			}
 
 			return payloadBuffer.ToArray();

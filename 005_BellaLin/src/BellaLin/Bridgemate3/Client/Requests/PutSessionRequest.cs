@@ -41,16 +41,16 @@ public class PutSessionRequest : DataPayload
 	{
 		using (var payloadBuffer = new MemoryStream())
 		{
-			using (var outputSteam = new DataOutputStream(payloadBuffer))
+			using (var outputStream = new DataOutputStream(payloadBuffer))
 			{
 				//  Mandatory parameters
-				outputSteam.Write8(Session.SessionGuid);
-				outputSteam.Write8(Session.Name);
+				outputStream.Write8(Session.SessionGuid);
+				outputStream.Write8(Session.Name);
                 // A DateTime of Unspecified kind is treated as local time by DateTimeOffset, so
                 // the local offset is applied before the Unix conversion.
                 var secondsSinceEpoch = new DateTimeOffset(Session.EventDate).ToUnixTimeSeconds();	//	EventDate_T, 64-bit signed integer (8 bytes big endian format with a range from -9223372036854775808 to 9223372036854775807) representing the date and time to use as event date
 				// The seconds go out as 8 big-endian bytes.
-				outputSteam.Write(BigEndian.ToBigEndian(secondsSinceEpoch));
+				outputStream.Write(BigEndian.ToBigEndian(secondsSinceEpoch));
 			}
 
 			return payloadBuffer.ToArray();

@@ -96,21 +96,21 @@ public class PutTeamMemberRequest : DataPayload
 	{
 		using (var payloadBuffer = new MemoryStream())
 		{
-			using (var outputSteam = new DataOutputStream(payloadBuffer))
+			using (var outputStream = new DataOutputStream(payloadBuffer))
 			{
 				//  Mandatory parameters
-				outputSteam.Write(ParameterFlags);            // IncludedParameters, 1 byte(flags)
-				outputSteam.Write(BigEndian.ToBigEndian(TeamId));   // TeamId, 32- bit signed integer (4 bytes big endian format with a range from -2147483648 to 2147483647).
+				outputStream.Write(ParameterFlags);            // IncludedParameters, 1 byte(flags)
+				outputStream.Write(BigEndian.ToBigEndian(TeamId));   // TeamId, 32- bit signed integer (4 bytes big endian format with a range from -2147483648 to 2147483647).
 				// All four strings are written even when their flag is clear, so the layout never
 				// changes.
-				outputSteam.Write8(PlayerId);
-				outputSteam.Write8(FirstName);
-				outputSteam.Write8(LastName);
-				outputSteam.Write8(CountryCode);
+				outputStream.Write8(PlayerId);
+				outputStream.Write8(FirstName);
+				outputStream.Write8(LastName);
+				outputStream.Write8(CountryCode);
 
 				//  Optional parameters
 
-				outputSteam.Write(Convert.ToByte(Captain));            // CaptainIncluded, 1 byte , 1 = true
+				outputStream.Write(Convert.ToByte(Captain));            // CaptainIncluded, 1 byte , 1 = true
 			}
 
 			return payloadBuffer.ToArray();

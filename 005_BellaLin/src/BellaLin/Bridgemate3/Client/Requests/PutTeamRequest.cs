@@ -60,13 +60,13 @@ public class PutTeamRequest : DataPayload
 	{
 		using (var payloadBuffer = new MemoryStream())
 		{
-			using (var outputSteam = new DataOutputStream(payloadBuffer))
+			using (var outputStream = new DataOutputStream(payloadBuffer))
 			{
 				//  Mandatory parameters
-				outputSteam.Write(ParameterFlags);                      // IncludedParameters, 1 byte(flags)
-				outputSteam.Write(BigEndian.ToBigEndian(TeamId));       // TeamId, 32- bit signed integer (4 bytes big endian format with a range from -2147483648 to 2147483647).
-				outputSteam.Write8(TeamName);
-				outputSteam.Write8(CountryCode);
+				outputStream.Write(ParameterFlags);                      // IncludedParameters, 1 byte(flags)
+				outputStream.Write(BigEndian.ToBigEndian(TeamId));       // TeamId, 32- bit signed integer (4 bytes big endian format with a range from -2147483648 to 2147483647).
+				outputStream.Write8(TeamName);
+				outputStream.Write8(CountryCode);
 			}
 
 			return payloadBuffer.ToArray();

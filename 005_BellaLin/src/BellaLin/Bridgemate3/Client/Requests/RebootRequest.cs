@@ -21,15 +21,15 @@ public class RebootRequest : DataPayload
 	{
 		using (var payloadBuffer = new MemoryStream())
 		{
-			using (var outputSteam = new DataOutputStream(payloadBuffer))
+			using (var outputStream = new DataOutputStream(payloadBuffer))
 			{
-				outputSteam.Write(RebootOptions);
+				outputStream.Write(RebootOptions);
 
 				// The key is appended only when it is set, so the payload is 1 byte or 5 bytes
 				// long.
 				if (PermanentMtpKey.HasValue)
 				{
-                    outputSteam.Write(BigEndian.ToBigEndian(PermanentMtpKey.Value));	//	32-bit unsigned integer (always 4 bytes)
+                    outputStream.Write(BigEndian.ToBigEndian(PermanentMtpKey.Value));	//	32-bit unsigned integer (always 4 bytes)
 				}
 			}
 

@@ -70,16 +70,16 @@ public class SetDateTimeRequest : DataPayload
 	{
 		using (var payloadBuffer = new MemoryStream())
 		{
-			using (var outputSteam = new DataOutputStream(payloadBuffer))
+			using (var outputStream = new DataOutputStream(payloadBuffer))
 			{                
 				//  Mandatory parameters
-				outputSteam.Write(BigEndian.ToBigEndian(this.Year));
-				outputSteam.Write(this.Month);
-				outputSteam.Write(this.Day);
-                outputSteam.Write(this.Hour);
-                outputSteam.Write(this.Minute);
-                outputSteam.Write(this.Second);
-                outputSteam.Write8(TimeZone);
+				outputStream.Write(BigEndian.ToBigEndian(this.Year));
+				outputStream.Write(this.Month);
+				outputStream.Write(this.Day);
+                outputStream.Write(this.Hour);
+                outputStream.Write(this.Minute);
+                outputStream.Write(this.Second);
+                outputStream.Write8(TimeZone);
 			}
 
 			return payloadBuffer.ToArray();

@@ -69,37 +69,37 @@ public class SetNetworkConfigRequest : DataPayload
 
 		using (var payloadBuffer = new MemoryStream())
 		{
-			using (var outputSteam = new DataOutputStream(payloadBuffer))
+			using (var outputStream = new DataOutputStream(payloadBuffer))
 			{
                 //  Optional (but hugely recommended) parameters
-                outputSteam.Write((byte)ParameterTags.APNAME);
-				outputSteam.Write8(AccesspointName);
-                outputSteam.Write((byte)ParameterTags.AUTHTYPE);
-                outputSteam.Write((byte)Authentication);
+                outputStream.Write((byte)ParameterTags.APNAME);
+				outputStream.Write8(AccesspointName);
+                outputStream.Write((byte)ParameterTags.AUTHTYPE);
+                outputStream.Write((byte)Authentication);
 
                 //  Parameters that become mandatory if any IP stuff (other than using DHCP) needs to be changed as well
 
-                outputSteam.Write((byte)ParameterTags.PSK);
-                outputSteam.Write8(PreSharedKey);
+                outputStream.Write((byte)ParameterTags.PSK);
+                outputStream.Write8(PreSharedKey);
 
                 // The IP values are added only when set. Each one is 4 big-endian bytes after its
                 // tag.
                 if (NetIP.HasValue)
 				{
-                    outputSteam.Write((byte)ParameterTags.NETIP);
-                    outputSteam.Write(BigEndian.ToBigEndian(NetIP.Value));  //  32-bit unsigned integer (always 4 bytes  )
+                    outputStream.Write((byte)ParameterTags.NETIP);
+                    outputStream.Write(BigEndian.ToBigEndian(NetIP.Value));  //  32-bit unsigned integer (always 4 bytes  )
                 }
 
 				if (NetMask.HasValue)
 				{
-                    outputSteam.Write((byte)ParameterTags.NETMASK);
-                    outputSteam.Write(BigEndian.ToBigEndian(NetMask.Value));
+                    outputStream.Write((byte)ParameterTags.NETMASK);
+                    outputStream.Write(BigEndian.ToBigEndian(NetMask.Value));
                 }
 
                 if (NetDefaultGateway.HasValue)
 				{
-                    outputSteam.Write((byte)ParameterTags.NETDEFGW);
-                    outputSteam.Write(BigEndian.ToBigEndian(NetDefaultGateway.Value));
+                    outputStream.Write((byte)ParameterTags.NETDEFGW);
+                    outputStream.Write(BigEndian.ToBigEndian(NetDefaultGateway.Value));
                 }
 			}
 

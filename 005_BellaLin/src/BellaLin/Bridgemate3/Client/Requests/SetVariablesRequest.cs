@@ -22,16 +22,16 @@ public class SetVariablesRequest : DataPayload
 	{
 		using (var payloadBuffer = new MemoryStream())
 		{
-			using (var outputSteam = new DataOutputStream(payloadBuffer))
+			using (var outputStream = new DataOutputStream(payloadBuffer))
 			{
                 // The count is taken from NumberOfVariables, not from the dictionary. The caller
                 // has to keep the two equal.
-                outputSteam.Write(BigEndian.ToBigEndian(NumberOfVariables));
+                outputStream.Write(BigEndian.ToBigEndian(NumberOfVariables));
 
 				foreach (var keyValuePair in KeyValueList)
 				{
-					outputSteam.Write8(keyValuePair.Key);
-					outputSteam.Write8(keyValuePair.Value);
+					outputStream.Write8(keyValuePair.Key);
+					outputStream.Write8(keyValuePair.Value);
 				}
 			}
 

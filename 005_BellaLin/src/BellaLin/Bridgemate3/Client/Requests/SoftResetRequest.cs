@@ -35,9 +35,9 @@ public class SoftResetRequest : DataPayload
 	{
 		using (var payloadBuffer = new MemoryStream())
 		{
-			using (var outputSteam = new DataOutputStream(payloadBuffer))
+			using (var outputStream = new DataOutputStream(payloadBuffer))
 			{
-				outputSteam.Write((byte)ResetOption);
+				outputStream.Write((byte)ResetOption);
 			}
 
 			return payloadBuffer.ToArray();

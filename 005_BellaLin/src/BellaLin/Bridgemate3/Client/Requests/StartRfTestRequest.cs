@@ -39,10 +39,10 @@ public class StartRfTestRequest : DataPayload
     {
         using (var payloadBuffer = new MemoryStream())
         {
-            using (var outputSteam = new DataOutputStream(payloadBuffer))
+            using (var outputStream = new DataOutputStream(payloadBuffer))
             {
-                if (Channel.HasValue) { outputSteam.Write(Channel.Value); }
-                if (TestCode.HasValue) { outputSteam.Write((byte)TestCode.Value); }
+                if (Channel.HasValue) { outputStream.Write(Channel.Value); }
+                if (TestCode.HasValue) { outputStream.Write((byte)TestCode.Value); }
             }
 
             return payloadBuffer.ToArray();

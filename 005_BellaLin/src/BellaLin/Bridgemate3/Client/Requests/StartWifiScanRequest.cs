@@ -14,12 +14,12 @@ public class StartWifiScanRequest : DataPayload
     {
         using (var payloadBuffer = new MemoryStream())
         {
-            using (var outputSteam = new DataOutputStream(payloadBuffer))
+            using (var outputStream = new DataOutputStream(payloadBuffer))
             {
                 //  Optional parameters
                 if (TimeoutInSeconds.HasValue)
                 {
-                    outputSteam.Write(TimeoutInSeconds.Value);
+                    outputStream.Write(TimeoutInSeconds.Value);
 
                 }
             }

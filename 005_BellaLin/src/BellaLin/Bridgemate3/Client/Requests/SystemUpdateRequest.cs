@@ -40,15 +40,15 @@ public class SystemUpdateRequest : DataPayload
 	{
 		using (var payloadBuffer = new MemoryStream())
 		{
-			using (var outputSteam = new DataOutputStream(payloadBuffer))
+			using (var outputStream = new DataOutputStream(payloadBuffer))
 			{
 				// Download is sent as NoAction, so the action bits carry 0 for it.
 				byte theAction = (byte)(UpdateAction == SystemUpdateAction.Download ? SystemUpdateAction.NoAction : UpdateAction);
 				// The method goes in bits 6 and up. MTP (2) with CheckAndApply (2) gives 0x82.
-				var actionByte = (byte)((byte)theAction | ((byte)this.UpdateMethod << UpdateMethodBitIndex));
+				var actionByte = (byte)(theAction | ((byte)this.UpdateMethod << UpdateMethodBitIndex));
 				// The parameter string comes before the action byte.
-				outputSteam.Write8(Parameter);
-				outputSteam.Write(actionByte);
+				outputStream.Write8(Parameter);
+				outputStream.Write(actionByte);
             }
 
             return payloadBuffer.ToArray();

@@ -121,18 +121,18 @@ public class WifiCertificationRequest : DataPayload
 	{
 		using (var payloadBuffer = new MemoryStream())
 		{
-			using (var outputSteam = new DataOutputStream(payloadBuffer))
+			using (var outputStream = new DataOutputStream(payloadBuffer))
 			{
 				// TestCode must be set, otherwise .Value throws InvalidOperationException.
-				outputSteam.Write((byte)TestCode.Value);
-				outputSteam.Write(ChannelNumber);
-				outputSteam.Write((byte)TestBandwidth);
-				outputSteam.Write((byte)GiValue);
-				outputSteam.Write(TestPower);
-				outputSteam.Write((byte)TestMode);
+				outputStream.Write((byte)TestCode.Value);
+				outputStream.Write(ChannelNumber);
+				outputStream.Write((byte)TestBandwidth);
+				outputStream.Write((byte)GiValue);
+				outputStream.Write(TestPower);
+				outputStream.Write((byte)TestMode);
 				// The packet count is the only multi-byte field, sent as 4 big-endian bytes at the
 				// end.
-				outputSteam.Write(BM3Infrastructure.Helpers.BigEndian.ToBigEndian(NumberOfPackets));
+				outputStream.Write(BM3Infrastructure.Helpers.BigEndian.ToBigEndian(NumberOfPackets));
             }
 
             return payloadBuffer.ToArray();
@@ -145,8 +145,7 @@ public class WifiCertificationRequest : DataPayload
 		// An empty reply leaves TestCode unchanged.
 		if (length > 0)
 		{
-			var rxtxCode = (WifiTestCommandTestCode)inputStream.ReadByte();
-			this.TestCode = rxtxCode;
+			this.TestCode = (WifiTestCommandTestCode)inputStream.ReadByte();
 		}
 	}
 }

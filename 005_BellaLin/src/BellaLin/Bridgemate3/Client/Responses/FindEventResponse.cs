@@ -36,8 +36,8 @@ public class FindEventResponse : DataPayload
     DecodePayloadLength(inputStream);
     ev.SessionGuid = inputStream.ReadString8();
     ev.Name = inputStream.ReadString8();
-    var millieSecondsBytes = inputStream.ReadBytes(8);
-    ev.EventDate = System.DateTimeOffset.FromUnixTimeSeconds(BM3Infrastructure.Helpers.BigEndian.GetInt64(millieSecondsBytes))
+    var secondsSinceEpochBytes = inputStream.ReadBytes(8);
+    ev.EventDate = System.DateTimeOffset.FromUnixTimeSeconds(BM3Infrastructure.Helpers.BigEndian.GetInt64(secondsSinceEpochBytes))
       .LocalDateTime;
   }
 }

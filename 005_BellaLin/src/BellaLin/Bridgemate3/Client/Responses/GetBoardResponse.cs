@@ -38,17 +38,16 @@ public class GetBoardResponse : DataPayload
       string sectionId = inputStream.ReadString8();
       int tableNumberId = inputStream.ReadBigEndianInt32();
       int roundNumberId = inputStream.ReadBigEndianInt32();
-      short nRcrds = inputStream.ReadBigEndianInt16();
+      short numberOfBoards = inputStream.ReadBigEndianInt16();
       List<int> boards = new List<int>();
       // The per-record board count is big-endian, unlike the outer count. Each board number is a
       // 4-byte value.
-      for (int boardIndex = 1; boardIndex <= nRcrds; boardIndex++)
+      for (int boardIndex = 1; boardIndex <= numberOfBoards; boardIndex++)
       {
         int boardId = inputStream.ReadBigEndianInt32();
         boards.Add(boardId);
       }
-      BoardModel bmd = new BoardModel(sectionId, tableNumberId, roundNumberId, boards);
-      BoardList.Add(bmd);
+            BoardList.Add(new BoardModel(sectionId, tableNumberId, roundNumberId, boards));
     }
   }
 }

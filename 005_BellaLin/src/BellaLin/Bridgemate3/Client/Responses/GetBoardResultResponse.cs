@@ -46,8 +46,7 @@ public class GetBoardResultResponse : DataPayload
       result.PairSwitch = Convert.ToBoolean(inputStream.ReadByte());
       result.DeclarerDirection = (B3I_Direction)inputStream.ReadByte();
       result.Denomination = (B3I_Denomination)inputStream.ReadByte();
-      byte level = inputStream.ReadByte();
-      result.Level = (B3I_ContractLevel)level;
+      result.Level = (B3I_ContractLevel)inputStream.ReadByte();
       result.Stake = (B3I_Stake)inputStream.ReadByte();
       result.Tricks = inputStream.ReadByte();
       result.LeadCardSuit = (B3I_Suit)inputStream.ReadByte();

@@ -56,12 +56,12 @@ public class GetBridgemateSettingsResponse : DataPayload
             };
             for (int j = bms.NumberOfSettings; j > 0; j--)
             {
-                var fst = inputStream.ReadString8();
-                var snd = inputStream.ReadString8();
+                var settingName = inputStream.ReadString8();
+                var settingValue = inputStream.ReadString8();
 
                 // Dictionary.Add throws if the same setting name appears twice for one unit, which
                 // aborts the whole read.
-                bms.Settings.Add(fst, snd);
+                bms.Settings.Add(settingName, settingValue);
             }
             BridgemateSettingsList.Add(bms);
         }

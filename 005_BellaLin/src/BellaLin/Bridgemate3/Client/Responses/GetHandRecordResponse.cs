@@ -44,7 +44,7 @@ namespace BellaLin.Bridgemate3.Client.Responses
             for (int i = NumberOfHandRecords; i > 0; i--)
             {
                 // Source is set locally and is never read from the stream.
-                HandRecordModel han = new()
+                HandRecordModel handRecord = new()
                 {
                     Source = BM3Infrastructure.Enums.B3I_Source.Client,
                     ScoringGroupId = inputStream.ReadBigEndianInt32(),
@@ -86,7 +86,7 @@ namespace BellaLin.Bridgemate3.Client.Responses
                     dd_WestClubs = inputStream.ReadByte(),
                     dd_WestNoTrump = inputStream.ReadByte(),
                 };
-                HandRecordsList.Add(han);
+                HandRecordsList.Add(handRecord);
             }
         }
     }

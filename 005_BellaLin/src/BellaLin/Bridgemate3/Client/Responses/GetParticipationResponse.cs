@@ -39,11 +39,11 @@ namespace BellaLin.Bridgemate3.Client.Responses
             NumberOfRecords = BigEndian.GetInt16(inputStream.ReadBytes(2));
             for (int i = NumberOfRecords; i > 0; i--)
             {
-                // These five fields are read into locals first because the name string that
-                // follows on the wire goes into the constructor.
-                string playerID = inputStream.ReadString8();
-                int sectionTable1 = inputStream.ReadBigEndianInt32();
-                int sectionTable2 = inputStream.ReadBigEndianInt32();
+                // These five fields are read into locals first because the player id that
+                // follows on the wire is the constructor's first argument.
+                string sectionLetterId = inputStream.ReadString8();
+                int tableNumberId = inputStream.ReadBigEndianInt32();
+                int roundId = inputStream.ReadBigEndianInt32();
                 B3I_Moment moment = (B3I_Moment)inputStream.ReadByte();
                 B3I_Direction direction = (B3I_Direction)inputStream.ReadByte();
                 // The first constructor argument is read from the stream here, after the direction
@@ -51,7 +51,7 @@ namespace BellaLin.Bridgemate3.Client.Responses
                 // in the initializer.
                 ParticipationModel participationResponseItem = new(
                     inputStream.ReadString8(),
-                        playerID, sectionTable1, sectionTable2, direction, B3I_Source.Client, moment,
+                        sectionLetterId, tableNumberId, roundId, direction, B3I_Source.Client, moment,
                         "", "", ""
                     )
                 {

@@ -41,7 +41,7 @@ namespace BellaLin.Bridgemate3.Client.Responses
             NumberOfTeamMembers = BigEndian.GetInt16(inputStream.ReadBytes(2));
             for (int i = NumberOfTeamMembers; i > 0; i--)
             {
-                TeamMemberModel team_memberResponseItem = new()
+                TeamMemberModel teamMemberResponseItem = new()
                 {
                     TeamId = inputStream.ReadBigEndianInt32(),
                     PlayerId = inputStream.ReadString8(),
@@ -50,7 +50,7 @@ namespace BellaLin.Bridgemate3.Client.Responses
                     CountryCode = inputStream.ReadString8(),
                     Captain = Convert.ToBoolean(inputStream.ReadByte())
                 };
-                TeamMemberList.Add(team_memberResponseItem);
+                TeamMemberList.Add(teamMemberResponseItem);
             }
         }
     }

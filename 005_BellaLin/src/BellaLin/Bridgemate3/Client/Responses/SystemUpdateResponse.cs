@@ -96,10 +96,10 @@ namespace BellaLin.Bridgemate3.Client.Responses
                     AlertAction = alertSplit.LastOrDefault() ?? "";
                 }
 
-                var noMessages = inputStream.ReadByte();
+                var numberOfMessages = inputStream.ReadByte();
                 Messages = new List<(string Language, string Title, string Message)>();
                 // A count byte of 0 leaves Messages empty.
-                for (var i = 1; i <= noMessages; i++)
+                for (var i = 1; i <= numberOfMessages; i++)
                 {
                     var language = inputStream.ReadString8();
                     var title = inputStream.ReadString8();
