@@ -71,7 +71,7 @@ namespace BellaLin.Bridgemate3.Client
         {
             DebugLogger.Debug($"{nameof(BM3)}.{nameof(WifiPower)}({mode})");
 
-            var request = _builder.CreateEmptyPayload<WifiPowerRequest>((byte)CommandType.WifiPower);
+            var request = _builder.CreateEmptyPayload<WifiPowerRequest>(CommandType.WifiPower);
             request.Data.Mode = mode;
             var resp = await SendAndReceive(request).ConfigureAwait(false);
             return HandleScalarCommandResponse(resp, "WifiPower", null, nameof(WifiPower));
@@ -83,7 +83,7 @@ namespace BellaLin.Bridgemate3.Client
 
             try
             {
-                var request = _builder.CreateEmptyPayload<GetCurrentWifiNetworkInfoRequest>((byte)CommandType.GetCurrentWifiNetworkID);
+                var request = _builder.CreateEmptyPayload<GetCurrentWifiNetworkInfoRequest>(CommandType.GetCurrentWifiNetworkID);
                 var resp = await SendAndReceive(request).ConfigureAwait(false);
                 if (resp.Length < 1)
                 {
@@ -93,14 +93,14 @@ namespace BellaLin.Bridgemate3.Client
 
                 // Byte 1 of the reply holds the response command type. Nack is checked before the
                 // expected type.
-                if (resp[1] == (byte)CommandType.Nack)
+                if (resp[1] == CommandType.Nack)
                 {
                     var packet = Rebuild<NackResponse>(resp);
                     CompositeErrorLogger.Error("Error response returned for WifiGetConfiguredNetworksRequest: " + packet.Data.ErrorMessage);
                     return (CommunicationResult.Error, packet.Data.ErrorMessage, new CurrentWifiNetworkInfo());
                 }
 
-                if (resp[1] == (byte)CommandType.GetCurrentWifiNetworkID)
+                if (resp[1] == CommandType.GetCurrentWifiNetworkID)
                 {
                     var packet = Rebuild<GetCurrentWifiNetworkInfoResponse>(resp);
                     // An empty string is returned as the message on success.
@@ -124,7 +124,7 @@ namespace BellaLin.Bridgemate3.Client
         {
             DebugLogger.Debug($"BM3.GetConfiguredNetworksAsync()");
 
-            var request = _builder.CreateEmptyPayload<WifiGetConfiguredNetworksRequest>((byte)CommandType.GetConfiguredNetworks);
+            var request = _builder.CreateEmptyPayload<WifiGetConfiguredNetworksRequest>(CommandType.GetConfiguredNetworks);
             var resp = await SendAndReceive(request).ConfigureAwait(false);
             // Every failure below returns an empty list, the same as when no networks are
             // configured. Callers cannot tell the two apart.
@@ -134,14 +134,14 @@ namespace BellaLin.Bridgemate3.Client
                 return new List<string>();
             }
 
-            if (resp[1] == (byte)CommandType.Nack)
+            if (resp[1] == CommandType.Nack)
             {
                 var packet = Rebuild<NackResponse>(resp);
                 CompositeErrorLogger.Error("Error response returned for WifiGetConfiguredNetworksRequest: " + packet.Data.ErrorMessage);
                 return new List<string>();
             }
 
-            if (resp[1] == (byte)CommandType.GetConfiguredNetworks)
+            if (resp[1] == CommandType.GetConfiguredNetworks)
             {
                 var packet = Rebuild<WifiGetConfiguredNetworksResponse>(resp);
                 // The list is returned straight from the parsed packet.
@@ -164,7 +164,7 @@ namespace BellaLin.Bridgemate3.Client
                 return (CommunicationResult.Invalid, $"accesspointName parameter may not be empty");
             }
 
-            var request = _builder.CreateEmptyPayload<WifiConnectRequest>((byte)CommandType.WifiConnect);
+            var request = _builder.CreateEmptyPayload<WifiConnectRequest>(CommandType.WifiConnect);
             request.Data.AccessPointName = accesspointName;
             var resp = await SendAndReceive(request).ConfigureAwait(false);
             return HandleScalarCommandResponse(resp, "WifiConnect", null, nameof(WifiConnectAsync));
@@ -174,7 +174,7 @@ namespace BellaLin.Bridgemate3.Client
         {
             DebugLogger.Debug($"BM3.WifiDisconnectAsync()");
 
-            var request = _builder.CreateEmptyPayload<WifiDisconnectRequest>((byte)CommandType.WifiConnect);
+            var request = _builder.CreateEmptyPayload<WifiDisconnectRequest>(CommandType.WifiConnect);
             var resp = await SendAndReceive(request).ConfigureAwait(false);
             return HandleScalarCommandResponse(resp, "WifiConnect", null, nameof(WifiDisconnectAsync));
         }
@@ -188,7 +188,7 @@ namespace BellaLin.Bridgemate3.Client
                 return (CommunicationResult.Invalid, $"accesspointName parameter may not be empty");
             }
 
-            var request = _builder.CreateEmptyPayload<WifiForgetRequest>((byte)CommandType.ForgetWifiNetwork);
+            var request = _builder.CreateEmptyPayload<WifiForgetRequest>(CommandType.ForgetWifiNetwork);
             request.Data.AccessPointName = accesspointName;
             var resp = await SendAndReceive(request).ConfigureAwait(false);
             return HandleScalarCommandResponse(resp, "ForgetWifiNetwork", null, nameof(WifiForgetAsync));
@@ -208,7 +208,7 @@ namespace BellaLin.Bridgemate3.Client
             DebugLogger.Debug($"{nameof(BM3)}.{nameof(SetNetworkConfigAsync)}" +
                               $"('{accesspointName}', '***', {authenticationType}, {netIp}, {netMask}, {netDefaultGateway})");
 
-            var request = _builder.CreateEmptyPayload<SetNetworkConfigRequest>((byte)CommandType.SetWifiNetworkConfig);
+            var request = _builder.CreateEmptyPayload<SetNetworkConfigRequest>(CommandType.SetWifiNetworkConfig);
             // Null name and password are sent as empty strings rather than as null fields.
             request.Data.AccesspointName = accesspointName ?? "";
             request.Data.Authentication = authenticationType;
@@ -259,7 +259,7 @@ namespace BellaLin.Bridgemate3.Client
         {
             DebugLogger.Debug($"{nameof(BM3)}.{nameof(StartWifiScanAsync)}({timeOutInSeconds})");
 
-            var request = _builder.CreateEmptyPayload<StartWifiScanRequest>((byte)CommandType.StartWifiScan);
+            var request = _builder.CreateEmptyPayload<StartWifiScanRequest>(CommandType.StartWifiScan);
             // A null timeout is passed to the payload as is.
             request.Data.TimeoutInSeconds = timeOutInSeconds;
             var resp = await SendAndReceive(request).ConfigureAwait(false);
@@ -269,7 +269,7 @@ namespace BellaLin.Bridgemate3.Client
         public async Task<(CommunicationResult Result, string Message)> StopWifiScanAsync()
         {
             DebugLogger.Debug($"BM3.StopWifiScanAsync()");
-            var request = _builder.CreateEmptyPayload<StopWifiScanRequest>((byte)CommandType.StopWifiScan);
+            var request = _builder.CreateEmptyPayload<StopWifiScanRequest>(CommandType.StopWifiScan);
             var resp = await SendAndReceive(request).ConfigureAwait(false);
             return HandleScalarCommandResponse(resp, "StopWifiScan", null, nameof(StopWifiScanAsync));
         }
@@ -279,7 +279,7 @@ namespace BellaLin.Bridgemate3.Client
         {
             DebugLogger.Debug($"BM3.GetWifiScanResultsAsync()");
 
-            var request = _builder.CreateEmptyPayload<GetWifiScanResultsRequest>((byte)CommandType.GetWifiScanResults);
+            var request = _builder.CreateEmptyPayload<GetWifiScanResultsRequest>(CommandType.GetWifiScanResults);
             var resp = await SendAndReceive(request).ConfigureAwait(false);
             // Replies shorter than two bytes throw, unlike the other failures in this method,
             // which return a result code.
@@ -288,7 +288,7 @@ namespace BellaLin.Bridgemate3.Client
                 throw new Exception("Invalid response on GetWifiScanResultsAsync: " + BitConverter.ToString(resp));
             }
 
-            if (resp[1] == (byte)CommandType.Nack)
+            if (resp[1] == CommandType.Nack)
             {
                 var packet = Rebuild<NackResponse>(resp);
                 // The Nack message is parsed but not passed on. The caller only sees Invalid and
@@ -296,7 +296,7 @@ namespace BellaLin.Bridgemate3.Client
                 return (CommunicationResult.Invalid, new List<(string SSID, int Strength, bool IsOpen)>());
             }
 
-            if (resp[1] == (byte)CommandType.GetWifiScanResults)
+            if (resp[1] == CommandType.GetWifiScanResults)
             {
                 // Item2 is Strength, so the strongest access points come first.
                 var orderedList = Rebuild<GetWifiScanResponse>(resp).Data.ApData
@@ -348,7 +348,7 @@ namespace BellaLin.Bridgemate3.Client
         {
             DebugLogger.Debug($"{nameof(BM3)}.{nameof(SoftResetAsync)}({resetType})");
 
-            var request = _builder.CreateEmptyPayload<SoftResetRequest>((byte)CommandType.SoftReset);
+            var request = _builder.CreateEmptyPayload<SoftResetRequest>(CommandType.SoftReset);
             request.Data.ResetOption = resetType;
             var resp = await SendAndReceive(request).ConfigureAwait(false);
             (CommunicationResult Result, string Message) result = HandleScalarCommandResponse(resp, "SoftResetRequest", null, nameof(SoftResetAsync));
@@ -386,10 +386,10 @@ namespace BellaLin.Bridgemate3.Client
 
             // Reboot and shutdown share the SuspendToRam command. Only the option byte tells the
             // server which one to do.
-            var request = _builder.CreateEmptyPayload<RebootRequest>((byte)CommandType.SuspendToRam);
+            var request = _builder.CreateEmptyPayload<RebootRequest>(CommandType.SuspendToRam);
             // The MTP flag is set whenever either argument is true, so the condition equals
             // enableMtp || mtpPermantentChange. With enableMtp false and mtpPermantentChange true,
-            // the request still carries EnableMTP, and the off key at line 365 makes the change
+            // the request still carries EnableMTP, and the off key (MTP_PermanentlyOff) makes the change
             // permanent. For (false, false) the request carries Reboot alone.
             var options = (enableMtp || !enableMtp && mtpPermantentChange)
                 ? SystemMaintenanceOption.Reboot | SystemMaintenanceOption.EnableMTP
@@ -413,7 +413,7 @@ namespace BellaLin.Bridgemate3.Client
         {
             DebugLogger.Debug($"BM3.ShutDownServerAsync()");
 
-            var request = _builder.CreateEmptyPayload<RebootRequest>((byte)CommandType.SuspendToRam);
+            var request = _builder.CreateEmptyPayload<RebootRequest>(CommandType.SuspendToRam);
             // ShutDown is sent without the Reboot flag, so the server gets no restart request.
             request.Data.RebootOptions =  (byte)SystemMaintenanceOption.ShutDown;
             var resp = await SendAndReceive(request).ConfigureAwait(false);
@@ -446,14 +446,14 @@ namespace BellaLin.Bridgemate3.Client
 
             try
             {
-                var request = _builder.CreateEmptyPayload<BellaLin.Bridgemate3.Client.Requests.SystemUpdateRequest>((byte)CommandType.UpdateRequest);
+                var request = _builder.CreateEmptyPayload<BellaLin.Bridgemate3.Client.Requests.SystemUpdateRequest>(CommandType.UpdateRequest);
                 request.Data.UpdateMethod = updateMethod;
                 request.Data.UpdateAction = updateAction;
                 request.Data.Parameter = parameter;
                 var resp = await SendAndReceive(request).ConfigureAwait(false);
                 // Both a full update reply and a plain scalar reply are accepted. The action
                 // decides how the bytes are read.
-                if (resp[1] == (byte)CommandType.UpdateRequest || resp[1] == (byte)CommandType.ScalarResponse)
+                if (resp[1] == CommandType.UpdateRequest || resp[1] == CommandType.ScalarResponse)
                 {
                     // These actions only report a status. Executed means the server accepted the
                     // command, and the server's message is kept as the detail.
@@ -494,7 +494,7 @@ namespace BellaLin.Bridgemate3.Client
 
                 }
 
-                if (resp[1] == (byte)CommandType.Nack)
+                if (resp[1] == CommandType.Nack)
                 {
                     // The scalar handler is reused to pull the message out of the Nack.
                     (CommunicationResult Result, string Message) scalar = HandleScalarCommandResponse(resp, "UpdateRequest", null, nameof(SystemUpdateAsync));

@@ -46,24 +46,24 @@ namespace BellaLin.Bridgemate3.Client
             if (itemId.HasValue)
             {
                 // Zero is rejected; item ids start at 1.
-                if (itemId.Value < 1 || itemId.Value > 255)
+                if (itemId.Value < Bm3Constants.BarItemMinId || itemId.Value > Bm3Constants.BarItemMaxId)
                 {
                     return (CommunicationResult.InvalidParameters,
-                        $"ItemId must be between {1} and {255}.");
+                        $"ItemId must be between {Bm3Constants.BarItemMinId} and {Bm3Constants.BarItemMaxId}.");
                 }
             }
 
             if (categoryId.HasValue)
             {
                 // Only categories 1 through 4 are accepted.
-                if (categoryId.Value < 1 || categoryId.Value > 4)
+                if (categoryId.Value < Bm3Constants.BarCategoryMinId || categoryId.Value > Bm3Constants.BarCategoryMaxId)
                 {
                     return (CommunicationResult.InvalidParameters,
-                        $"CategoryId must be between {1} and {4}.");
+                        $"CategoryId must be between {Bm3Constants.BarCategoryMinId} and {Bm3Constants.BarCategoryMaxId}.");
                 }
             }
 
-            var packet = _builder.CreateEmptyPayload<DeleteBarItemRequest>((byte)NetworkCommand.DeleteBarItem);
+            var packet = _builder.CreateEmptyPayload<DeleteBarItemRequest>(NetworkCommand.DeleteBarItem);
             // The flag tells the receiver which optional field to read; the id takes precedence,
             // then the category.
             packet.Data.ParameterFlags = itemId.HasValue ? (byte)DeleteBarItemParameterFlags.Id
@@ -107,7 +107,7 @@ namespace BellaLin.Bridgemate3.Client
             }
 
             // 3. Build packet now that validation is complete
-            var packet = _builder.CreateEmptyPayload<DeleteBarOrdersRequest>((byte)NetworkCommand.DeleteBarOrders);
+            var packet = _builder.CreateEmptyPayload<DeleteBarOrdersRequest>(NetworkCommand.DeleteBarOrders);
             packet.Data.Mode = mode;
             packet.Data.ParameterFlags = mode == DeleteBarOrdersMode.ByOrderIdList
                 ? (byte)DeleteBarOrdersParameterFlags.OrderIds
@@ -175,7 +175,7 @@ namespace BellaLin.Bridgemate3.Client
 
 			int chunkSize,
 			bool includeNumberOfItems,
-            bool onErrorRrepeatWithChunkSizeOfOne,
+            bool onErrorRepeatWithChunkSizeOfOne,
 			Func<string?, bool>? isExpectedFailure = null,
 			string caller = "")
 			where TModel : Model
@@ -236,7 +236,7 @@ namespace BellaLin.Bridgemate3.Client
                 // A failed chunk is resent one record at a time so the good records still get
                 // through. The recursive call passes false for the retry flag, which keeps the
                 // recursion to one level.
-                if (overallResult != CommunicationResult.Success && onErrorRrepeatWithChunkSizeOfOne)
+                if (overallResult != CommunicationResult.Success && onErrorRepeatWithChunkSizeOfOne)
                 {
 					if(isExpectedFailure?.Invoke(errorMessage) != true)
 						ErrorLogger.Warn($"Put multiple failed: '{errorMessage}'"+ 
@@ -249,7 +249,7 @@ namespace BellaLin.Bridgemate3.Client
                         createPutRequest,
                         chunkSize: 1,
                         includeNumberOfItems: includeNumberOfItems,
-                        onErrorRrepeatWithChunkSizeOfOne: false,
+                        onErrorRepeatWithChunkSizeOfOne: false,
                         isExpectedFailure,
                         $"{nameof(PutMultiple)}");
                 }

@@ -24,7 +24,7 @@ namespace BellaLin.Bridgemate3.Client
 
 		public async Task<(CommunicationResult communicationResult, string errorMessage)> PutPlayerAsync(string playerId, string firstName, string lastName, string countryCode)
 		{
-			var toSend = _builder.CreateEmptyPayload<PutPlayerRequest>((byte)CommandCode.PutPlayerRequest);
+			var toSend = _builder.CreateEmptyPayload<PutPlayerRequest>(CommandCode.PutPlayerRequest);
 			var data = PutPlayerRequest.CreatePutPlayerRequest(playerId, firstName, lastName, countryCode);
 			toSend.Data=data;
 			var response = await SendAndReceive<PutPlayerRequest>(toSend, nameof(PutPlayerAsync)).ConfigureAwait(false);
@@ -40,8 +40,7 @@ namespace BellaLin.Bridgemate3.Client
 			// PutMultiple splits the list into requests of at most chunkSize records each. The
 			// default chunk size is the same limit that GetPlayersAsync uses as its page size.
 			NameLogger.Debug($"Put {players.Count} players in chuncks of size {chunkSize}.");
-			var reply= await PutMultiple<PlayerModel, PutPlayerRequest>(players, (byte)CommandCode.PutPlayerRequest, nameof(PutPlayerRequest), PutPlayerRequest.CreatePutPlayerRequest, chunkSize, false, true, null, nameof(PutMultiplePlayersAsync)).ConfigureAwait(false);
-			return reply;
+			return await PutMultiple<PlayerModel, PutPlayerRequest>(players, CommandCode.PutPlayerRequest, nameof(PutPlayerRequest), PutPlayerRequest.CreatePutPlayerRequest, chunkSize, false, true, null, nameof(PutMultiplePlayersAsync)).ConfigureAwait(false);
 		}
 
 		/// <summary>
@@ -80,7 +79,7 @@ namespace BellaLin.Bridgemate3.Client
 				// if singlePageNumber is specified, only get that page, otherwise start at the beginning
 				for (var pageNumber = singlePageNumber??0; pageNumber <= maxPageNumber; pageNumber++)
 				{
-					var toSend = _builder.CreateEmptyPayload<GetPlayerRequest>((byte)CommandCode.GetPlayerRequest);
+					var toSend = _builder.CreateEmptyPayload<GetPlayerRequest>(CommandCode.GetPlayerRequest);
 					toSend.Data.ParameterFlags = (byte)includedParameters;
 					toSend.Data.PlayerId       = playerId;
 					// Offset counts records, not pages. For example, page 3 with a page size of
@@ -96,7 +95,7 @@ namespace BellaLin.Bridgemate3.Client
 					if (response is null) throw new ArgumentNullException("Response is null");
 					// A Nack is only logged here. Its code is not GetPlayerResponse, so the check
 					// below ends the loop, and the pages gathered before it are returned.
-					if (response[1] == (byte)CommandCode.NackResponse)
+					if (response[1] == CommandCode.NackResponse)
 					{
 						var nack = Rebuild<NackResponse>(response, nameof(GetPlayersAsync));
 						CompositeErrorLogger.Error($"{nameof(BM3)}.{nameof(GetPlayersAsync)}: {nack.Data.ErrorMessage}");
@@ -104,7 +103,7 @@ namespace BellaLin.Bridgemate3.Client
 
 					// Byte 1 of the reply holds the command code. Any reply other than
 					// GetPlayerResponse stops paging instead of throwing.
-					if (response[1] != (byte)CommandCode.GetPlayerResponse) break;
+					if (response[1] != CommandCode.GetPlayerResponse) break;
 					var inbound       = Rebuild<GetPlayerResponse>(response, nameof(GetPlayersAsync));
 					var retrievedPlayersList = new PlayerListModel();
 					var numberOfPlayersInList = inbound.Data.NumberOfPlayers;
@@ -128,7 +127,7 @@ namespace BellaLin.Bridgemate3.Client
 		{
 			DebugLogger.Debug($"{nameof(BM3)}.{nameof(DeletePlayersAsync)}({nameof(playerId)}: {playerId})");
 			NameLogger.Debug($"{nameof(BM3)}.{nameof(DeletePlayersAsync)}({nameof(playerId)}: {playerId})");
-			var toSend = _builder.CreateEmptyPayload<DeletePlayerRequest>((byte)CommandCode.DeletePlayerRequest);
+			var toSend = _builder.CreateEmptyPayload<DeletePlayerRequest>(CommandCode.DeletePlayerRequest);
 			// A blank or whitespace id sends no filter flag, so the server deletes every stored
 			// player. Only a non-blank id limits the delete to one player.
 			toSend.Data.ParameterFlags = (byte)(string.IsNullOrWhiteSpace(playerId) ? IncludedParameters.None : IncludedParameters.PlayerNumberId);
@@ -142,10 +141,10 @@ namespace BellaLin.Bridgemate3.Client
 		/// </summary>
 		public async Task<int> GetTotalNumberOfPlayersAsync()
 		{
-			var toSend = _builder.CreateEmptyPayload<GetTotalNumberOfPlayersRequest>((byte)CommandCode.GetTotalNumberOfPlayersRequest);
+			var toSend = _builder.CreateEmptyPayload<GetTotalNumberOfPlayersRequest>(CommandCode.GetTotalNumberOfPlayersRequest);
 			var response = await SendAndReceive<GetTotalNumberOfPlayersRequest>(toSend, nameof(GetTotalNumberOfPlayersAsync)).ConfigureAwait(false);
 			// Any other reply code, including a Nack, is reported as 0 players, not as an error.
-			if (response[1] == (byte)CommandCode.GetTotalNumberOfPlayersResponse)
+			if (response[1] == CommandCode.GetTotalNumberOfPlayersResponse)
 			{
 				var inbound = Rebuild<GetTotalNumberOfPlayersResponse>(response, nameof(GetTotalNumberOfPlayersAsync));
 				return inbound.Data.TotalNumberOfPlayers;
@@ -160,7 +159,7 @@ namespace BellaLin.Bridgemate3.Client
 
 		public async Task<(CommunicationResult communicationResult, string errorMessage)> PutTeamAsync(int teamId, string teamName, string countryCode)
 		{
-			var toSend = _builder.CreateEmptyPayload<PutTeamRequest>((byte)CommandCode.PutTeamRequest);
+			var toSend = _builder.CreateEmptyPayload<PutTeamRequest>(CommandCode.PutTeamRequest);
 			toSend.Data = PutTeamRequest.Create(teamId, teamName, countryCode);
 			var response = await SendAndReceive<PutTeamRequest>(toSend, nameof(PutTeamAsync)).ConfigureAwait(false);
 			return HandleScalarCommandResponse(response, nameof(PutTeamRequest), null, nameof(PutTeamAsync));
@@ -168,12 +167,12 @@ namespace BellaLin.Bridgemate3.Client
 
 		public async Task<(CommunicationResult communicationResult, string errorMessage)> PutMultipleTeamsAsync(TeamListModel teams, int chunkSize = MaxRecordsForPutMultiple)
 		{
-			return await PutMultiple<TeamModel, PutTeamRequest>(teams, (byte)CommandCode.PutTeamRequest, nameof(PutTeamRequest), PutTeamRequest.Create, chunkSize, false, false, null, nameof(PutMultipleTeamsAsync));
+			return await PutMultiple<TeamModel, PutTeamRequest>(teams, CommandCode.PutTeamRequest, nameof(PutTeamRequest), PutTeamRequest.Create, chunkSize, false, false, null, nameof(PutMultipleTeamsAsync));
 		}
 
 		public async Task<TeamListModel> GetTeamAsync(int? teamId)
 		{
-			var toSend = _builder.CreateEmptyPayload<GetTeamRequest>((byte)CommandCode.GetTeamRequest);
+			var toSend = _builder.CreateEmptyPayload<GetTeamRequest>(CommandCode.GetTeamRequest);
 			// Without the TeamId flag, no team filter is sent. TeamId is still filled with 0
 			// because the field needs a value, and that 0 is not a real team.
 			toSend.Data.ParameterFlags = (byte)(teamId is null ? IncludedParameters.None : IncludedParameters.TeamId);
@@ -182,7 +181,7 @@ namespace BellaLin.Bridgemate3.Client
 			var response = await SendAndReceive<GetTeamRequest>(toSend, nameof(GetTeamAsync)).ConfigureAwait(false);
 			// Any reply other than GetTeamResponse returns an empty list, so a failed request
 			// looks the same as no teams.
-			if(response[1]==(byte)CommandCode.GetTeamResponse)
+			if(response[1]==CommandCode.GetTeamResponse)
 			{
 				var inbound = Rebuild<GetTeamResponse>(response, nameof(GetTeamAsync));
 				var        teamsList         = new TeamListModel();
@@ -196,7 +195,7 @@ namespace BellaLin.Bridgemate3.Client
 
 		public async Task<(CommunicationResult communicationResult, string errorMessage)> DeleteTeamAsync(int? teamId)
 		{
-			var toSend = _builder.CreateEmptyPayload<DeleteTeamRequest>((byte)CommandCode.DeleteTeamRequest);
+			var toSend = _builder.CreateEmptyPayload<DeleteTeamRequest>(CommandCode.DeleteTeamRequest);
 			// A null teamId sends no filter flag, so the delete is not limited to one team. The 0
 			// in TeamId is only a filler value.
 			toSend.Data.ParameterFlags = (byte)(teamId is null ? IncludedParameters.None : IncludedParameters.TeamId);
@@ -211,7 +210,7 @@ namespace BellaLin.Bridgemate3.Client
 
 		public async Task<(CommunicationResult communicationResult, string errorMessage)> PutTeamMember(int teamId, string playerId, string firstName, string lastName, string countryCode, bool? captain)
 		{
-			var toSend = _builder.CreateEmptyPayload<PutTeamMemberRequest>((byte)CommandCode.PutTeamMemberRequest);
+			var toSend = _builder.CreateEmptyPayload<PutTeamMemberRequest>(CommandCode.PutTeamMemberRequest);
 			toSend.Data = PutTeamMemberRequest.Create(teamId, playerId, firstName, lastName, countryCode, captain);
 			var response = await SendAndReceive<PutTeamMemberRequest>(toSend, nameof(PutTeamMember)).ConfigureAwait(false);
 			return HandleScalarCommandResponse(response, nameof(PutTeamMemberRequest), null, nameof(PutTeamMember));
@@ -219,12 +218,12 @@ namespace BellaLin.Bridgemate3.Client
 
 		public async Task<(CommunicationResult communicationResult, string errorMessage)> PutMultipleTeamMembersAsync(TeamMemberListModel teamMembers, int chunkSize = MaxRecordsForPutMultiple)
 		{
-			return await PutMultiple<TeamMemberModel, PutTeamMemberRequest>(teamMembers, (byte)CommandCode.PutTeamMemberRequest, nameof(PutTeamMemberRequest), PutTeamMemberRequest.Create, chunkSize, false, false, null, nameof(PutMultipleTeamMembersAsync));
+			return await PutMultiple<TeamMemberModel, PutTeamMemberRequest>(teamMembers, CommandCode.PutTeamMemberRequest, nameof(PutTeamMemberRequest), PutTeamMemberRequest.Create, chunkSize, false, false, null, nameof(PutMultipleTeamMembersAsync));
 		}
 
 		public async Task<TeamMemberListModel> GetTeamMemberAsync(int? teamId)
 		{
-			var toSend = _builder.CreateEmptyPayload<GetTeamMemberRequest>((byte)CommandCode.GetTeamMemberRequest);
+			var toSend = _builder.CreateEmptyPayload<GetTeamMemberRequest>(CommandCode.GetTeamMemberRequest);
 			// A null teamId requests members without a team filter. The 0 sent in TeamId is only a
 			// filler value.
 			toSend.Data.ParameterFlags = (byte)(teamId is null ? IncludedParameters.None : IncludedParameters.TeamId);
@@ -232,13 +231,13 @@ namespace BellaLin.Bridgemate3.Client
 			var response = await SendAndReceive<GetTeamMemberRequest>(toSend, nameof(GetTeamMemberAsync)).ConfigureAwait(false);
 			// Any reply other than GetTeamMemberResponse returns an empty list, so it cannot be
 			// told apart from a team with no members.
-			if(response[1]==(byte)CommandCode.GetTeamMemberResponse)
+			if(response[1]==CommandCode.GetTeamMemberResponse)
 			{
 				var inbound               = Rebuild<GetTeamMemberResponse>(response, nameof(GetTeamMemberAsync));
-				var teamsList                = new TeamMemberListModel();
-				var numberOfTeamsInList = inbound.Data.NumberOfTeamMembers;
-				foreach(var team in inbound.Data.TeamMemberList) teamsList.Add(team);
-				return teamsList;
+				var teamMembersList                = new TeamMemberListModel();
+				var numberOfTeamMembersInList = inbound.Data.NumberOfTeamMembers;
+				foreach(var teamMember in inbound.Data.TeamMemberList) teamMembersList.Add(teamMember);
+				return teamMembersList;
 			}
 
 			return new TeamMemberListModel();
@@ -246,7 +245,7 @@ namespace BellaLin.Bridgemate3.Client
 
 		public async Task<(CommunicationResult communicationResult, string errorMessage)> DeleteTeamMembersAsync(int? teamId)
 		{
-			var toSend = _builder.CreateEmptyPayload<DeleteTeamMembersRequest>((byte)CommandCode.DeleteTeamMemberRequest);
+			var toSend = _builder.CreateEmptyPayload<DeleteTeamMembersRequest>(CommandCode.DeleteTeamMemberRequest);
 			// A null teamId sends no team flag, so the delete is not limited to one team's
 			// members.
 			toSend.Data.ParameterFlags = (byte)(teamId is null ? IncludedParameters.None : IncludedParameters.TeamId);
@@ -264,14 +263,14 @@ namespace BellaLin.Bridgemate3.Client
 		/// </summary>
 		public async Task<(CommunicationResult communicationResult, string errorMessage)> PutMultipleBoardsAsync(BoardListModel boards, int chunkSize = MaxRecordsForPutMultiple)
 		{
-			return await PutMultiple<BoardModel, PutBoardRequest>(boards, (byte)CommandCode.PutBoardRequest, nameof(PutBoardRequest), PutBoardRequest.Create, chunkSize, false, false, null, nameof(PutMultipleBoardsAsync));
+			return await PutMultiple<BoardModel, PutBoardRequest>(boards, CommandCode.PutBoardRequest, nameof(PutBoardRequest), PutBoardRequest.Create, chunkSize, false, false, null, nameof(PutMultipleBoardsAsync));
 		}
 
 		/// <returns>success or rejection of the command</returns>
 		/// Adds or updates a board to the Bridgemate
 		public async Task<(CommunicationResult communicationResult, string errorMessage)> PutBoardAsync(string sectionLetterId, int tableNumberId, int roundId, List<int> boardNumbers)
 		{
-			var toSend     = _builder.CreateEmptyPayload<PutBoardRequest>((byte)CommandCode.PutBoardRequest);
+			var toSend     = _builder.CreateEmptyPayload<PutBoardRequest>(CommandCode.PutBoardRequest);
 			toSend.Data    = PutBoardRequest.Create(sectionLetterId, tableNumberId, roundId, boardNumbers);
 			var response   = await SendAndReceive<PutBoardRequest>(toSend, nameof(PutBoardAsync)).ConfigureAwait(false);
 			return HandleScalarCommandResponse(response, nameof(PutBoardRequest), null, nameof(PutBoardAsync));
@@ -286,7 +285,7 @@ namespace BellaLin.Bridgemate3.Client
 		/// </summary>
 		public async Task<BoardListModel> GetBoardsAsync(string sectionLetterId, int? tableNumberId, int? roundId)
 		{
-			var toSend     = _builder.CreateEmptyPayload<GetBoardRequest>((byte)CommandCode.GetBoardRequest);
+			var toSend     = _builder.CreateEmptyPayload<GetBoardRequest>(CommandCode.GetBoardRequest);
 			// An empty section letter is passed on as null, so it does not count as a filter. The
 			// raw string is still copied into the request below.
 			var includedParameters = DetermineIncludedParameters(string.IsNullOrEmpty(sectionLetterId)?null:sectionLetterId, tableNumberId, roundId);
@@ -299,7 +298,7 @@ namespace BellaLin.Bridgemate3.Client
 			var response   = await SendAndReceive<GetBoardRequest>(toSend, nameof(GetBoardsAsync)).ConfigureAwait(false);
 			// Any reply other than GetBoardResponse returns an empty list, so a failed request
 			// looks the same as no boards.
-			if(response[1]==(byte)CommandCode.GetBoardResponse)
+			if(response[1]==CommandCode.GetBoardResponse)
 			{
 				var inbound          = Rebuild<GetBoardResponse>(response, nameof(GetBoardsAsync));
 				var boardsList       = new BoardListModel();
@@ -316,7 +315,7 @@ namespace BellaLin.Bridgemate3.Client
 		/// </summary>
 		public async Task<(CommunicationResult communicationResult, string errorMessage)> DeleteBoard(string sectionLetterId, int? tableNumberId, int? roundId, bool? subsequentBoardsFlag, int? boardId)
 		{
-			var toSend                = _builder.CreateEmptyPayload<DeleteBoardRequest>((byte)CommandCode.DeleteBoardRequest);
+			var toSend                = _builder.CreateEmptyPayload<DeleteBoardRequest>(CommandCode.DeleteBoardRequest);
 			// An empty section letter is treated as null, so no section flag is set for it. The
 			// flags come only from section, table and round; SubsequentFlag and BoardId are set
 			// separately.
@@ -338,13 +337,13 @@ namespace BellaLin.Bridgemate3.Client
 
 		public async Task<(CommunicationResult communicationResult, string errorMessage)> PutMultipleMovementsAsync(MovementListModel movements, int chunkSize = MaxRecordsForPutMultiple)
 		{
-			return await PutMultiple<MovementModel, PutMovementRequest>(movements, (byte)CommandCode.PutMovementsRequest, "PutMovementsRequest", PutMovementRequest.Create, chunkSize, false, false, null, nameof(PutMultipleMovementsAsync));
+			return await PutMultiple<MovementModel, PutMovementRequest>(movements, CommandCode.PutMovementsRequest, "PutMovementsRequest", PutMovementRequest.Create, chunkSize, false, false, null, nameof(PutMultipleMovementsAsync));
 		}
 
 		public async Task<(CommunicationResult communicationResult, string errorMessage)> PutMovementAsync(string sectionLetterId, int tableNumberId, int roundId, B3I_Moment moment,
 			int pairNorthSouth, int pairEastWest, int? north, int? south, int? east, int? west, int teamNS, int teamEW, string teamOpponentSection, int teamOpponentTable, int teamOpponentRound)
 		{
-			var toSend                              = _builder.CreateEmptyPayload<PutMovementRequest>((byte)CommandCode.PutMovementRequest);
+			var toSend                              = _builder.CreateEmptyPayload<PutMovementRequest>(CommandCode.PutMovementRequest);
 			toSend.Data                             = PutMovementRequest.Create(sectionLetterId, tableNumberId, roundId, moment, pairNorthSouth, pairEastWest, north, east, south, west, teamNS, teamEW, teamOpponentSection, teamOpponentTable, teamOpponentRound);
 			var response                            = await SendAndReceive<PutMovementRequest>(toSend, nameof(PutMovementAsync)).ConfigureAwait(false);
 			return HandleScalarCommandResponse(response, "PutMovementsRequest", null, nameof(PutMovementAsync));
@@ -359,7 +358,7 @@ namespace BellaLin.Bridgemate3.Client
 			// An empty section letter becomes null here, so only the filters actually given are
 			// flagged.
 			var includedParameters = DetermineIncludedParameters(string.IsNullOrEmpty(sectionLetterId)?null:sectionLetterId, tableNumberId, roundId);
-			var toSend            = _builder.CreateEmptyPayload<GetMovementRequest>((byte)CommandCode.GetMovementRequest);
+			var toSend            = _builder.CreateEmptyPayload<GetMovementRequest>(CommandCode.GetMovementRequest);
 			toSend.Data.ParameterFlags = (byte)includedParameters;
 			toSend.Data.SectionLetterId    = sectionLetterId;
 			toSend.Data.TableNumberId      = tableNumberId??0;
@@ -368,7 +367,7 @@ namespace BellaLin.Bridgemate3.Client
 			var movements         = new MovementListModel();
 			// Any reply other than GetMovementResponse, including a Nack, yields an empty list
 			// with no error logged.
-			if(response[1]==(byte)CommandCode.GetMovementResponse)
+			if(response[1]==CommandCode.GetMovementResponse)
 			{
 				var inbound         = Rebuild<GetMovementResponse>(response, nameof(GetMovementsAsync));
 				var numberOfMovements = inbound.Data.NumberOfMovements;

@@ -24,7 +24,7 @@ namespace BellaLin.Bridgemate3.Client
             // is unscoped.
             var parameterFlags = string.IsNullOrEmpty(sectionLetterId) ? IncludedParameters.None :
                                  tableNumberId == null                  ? IncludedParameters.SectionLetterId : IncludedParameters.SectionLetterId | IncludedParameters.TableNumberId;
-            var request = _builder.CreateEmptyPayload<DeleteRoundRequest>(43);
+            var request = _builder.CreateEmptyPayload<DeleteRoundRequest>(PacketCommands.DeleteRoundRequest);
             request.Data.ParameterFlags    = (byte)parameterFlags;
             request.Data.SectionLetterId   = sectionLetterId;
             request.Data.TableNumberId     = tableNumberId;
@@ -44,7 +44,7 @@ namespace BellaLin.Bridgemate3.Client
             // flags select.
             var parameterFlags = string.IsNullOrEmpty(sectionLetterId) ? IncludedParameters.None :
                                  tableNumberId == null                  ? IncludedParameters.SectionLetterId : IncludedParameters.SectionLetterId | IncludedParameters.TableNumberId;
-            var request = _builder.CreateEmptyPayload<DeleteMovementRequest>(70);
+            var request = _builder.CreateEmptyPayload<DeleteMovementRequest>(PacketCommands.DeleteMovementRequest);
             request.Data.ParameterFlags   = (byte)parameterFlags;
             request.Data.SectionLetterId  = sectionLetterId;
             request.Data.TableNumberId    = tableNumberId;
@@ -57,11 +57,11 @@ namespace BellaLin.Bridgemate3.Client
 
         // ── PutMultipleBoardResultsAsync ──────────────────────────────────────
 
-        public async Task<(CommunicationResult, string)> PutMultipleBoardResultsAsync(BoardResultListModel boardResults, int chunkSize = 1024)
+        public async Task<(CommunicationResult, string)> PutMultipleBoardResultsAsync(BoardResultListModel boardResults, int chunkSize = MaxRecordsForPutMultiple)
         {
             return await PutMultiple<BoardResultModel, PutBoardResultRequest>(
                         boardResults,
-                        idNumber: (byte)72,
+                        packetCommand: PacketCommands.PutBoardResultRequest,
                         commandName: nameof(PutBoardResultRequest),
                         createRequest: PutBoardResultRequest.Create,
                         chunkSize: chunkSize,
@@ -75,7 +75,7 @@ namespace BellaLin.Bridgemate3.Client
             DebugLogger.Debug($"{nameof(BM3)}.{nameof(PutBoardResultAsync)}({nameof(brm)}: {brm})");
             try
             {
-                var request   = _builder.CreateEmptyPayload<PutBoardResultRequest>(72);
+                var request   = _builder.CreateEmptyPayload<PutBoardResultRequest>(PacketCommands.PutBoardResultRequest);
                 request.Data  = PutBoardResultRequest.Create(brm);
                 var response  = await SendAndReceive(request, nameof(PutBoardResultAsync)).ConfigureAwait(false);
 
@@ -103,7 +103,7 @@ namespace BellaLin.Bridgemate3.Client
                             string.IsNullOrEmpty(sectionLetterId) ? null : (object)sectionLetterId,
                             tableNumberId, roundId, boardId);
 
-            var request = _builder.CreateEmptyPayload<GetBoardResultRequest>(73);
+            var request = _builder.CreateEmptyPayload<GetBoardResultRequest>(PacketCommands.GetBoardResultRequest);
             request.Data.ParameterFlags  = (byte)flags;
             request.Data.SectionLetterId = sectionLetterId;
             // Null filters are sent as 0; the parameter flags, not the value, tell the terminal
@@ -117,7 +117,7 @@ namespace BellaLin.Bridgemate3.Client
             // Byte 1 of the reply echoes the command id; any other value, such as an error reply,
             // falls through to an empty list, so callers cannot tell "no results" from a failed
             // read.
-            if (response[1] == 73)
+            if (response[1] == PacketCommands.GetBoardResultResponse)
             {
                 var typed = Rebuild<GetBoardResultResponse>(response, nameof(GetBoardResultsAsync));
                 var list  = new BoardResultListModel();
@@ -158,7 +158,7 @@ namespace BellaLin.Bridgemate3.Client
                             string.IsNullOrEmpty(sectionLetterId) ? null : (object)sectionLetterId,
                             tableNumberId, roundId, boardId);
 
-            var request = _builder.CreateEmptyPayload<DeleteBoardResultRequest>(74);
+            var request = _builder.CreateEmptyPayload<DeleteBoardResultRequest>(PacketCommands.DeleteBoardResultRequest);
             request.Data.ParameterFlags           = (byte)flags;
             // Null is replaced by an empty string here, unlike the get requests, so the serializer
             // always receives a non-null section letter; the flag still marks it absent.
@@ -186,7 +186,7 @@ namespace BellaLin.Bridgemate3.Client
                             string.IsNullOrEmpty(sectionLetterId) ? null : (object)sectionLetterId,
                             tableNumberId, roundId, boardId);
 
-            var request = _builder.CreateEmptyPayload<GetBoardScoreRequest>(75);
+            var request = _builder.CreateEmptyPayload<GetBoardScoreRequest>(PacketCommands.GetBoardScoreRequest);
             request.Data.ParameterFlags  = (byte)flags;
             request.Data.SectionLetterId = sectionLetterId;
             request.Data.TableNumberId   = tableNumberId ?? 0;
@@ -196,7 +196,7 @@ namespace BellaLin.Bridgemate3.Client
 
             // Only a reply echoing id 75 is parsed; anything else returns an empty list with no
             // error surfaced.
-            if (response[1] == 75)
+            if (response[1] == PacketCommands.GetBoardScoreResponse)
             {
                 var typed = Rebuild<GetBoardScoreResponse>(response, nameof(GetBoardScoresAsync));
                 var list  = new BoardScoreListModel();
@@ -212,13 +212,13 @@ namespace BellaLin.Bridgemate3.Client
 
         // ── PutMultipleParticipationsAsync ────────────────────────────────────
 
-        public async Task<(CommunicationResult, string)> PutMultipleParticipationsAsync(ParticipationsListModel participations, int chunkSize = 1024)
+        public async Task<(CommunicationResult, string)> PutMultipleParticipationsAsync(ParticipationsListModel participations, int chunkSize = MaxRecordsForPutMultiple)
         {
             // Participations pass deleteBeforeChunks: true, unlike board results, so existing
             // seatings are cleared before the chunks are uploaded.
             return await PutMultiple<ParticipationModel, PutParticipationRequest>(
                         participations,
-                        idNumber: (byte)76,
+                        packetCommand: PacketCommands.PutParticipationRequest,
                         commandName: nameof(PutParticipationRequest),
                         createRequest: PutParticipationRequest.Create,
                         chunkSize: chunkSize,
@@ -264,9 +264,8 @@ namespace BellaLin.Bridgemate3.Client
                     NameLogger.Warn($"Deletion of participation before put failed: '{deleteResult.error}'");
                 }
             }
-            var request = _builder.CreateEmptyPayload<PutParticipationRequest>(76);
-            var data = PutParticipationRequest.CreatePutParticipationRequest(includePlayerDetails, sectionLetterId, tableNumberId, roundId, position, playerId, moment, playerFirstName, playerLastName, playerCountryCode);
-            request.Data = data;
+            var request = _builder.CreateEmptyPayload<PutParticipationRequest>(PacketCommands.PutParticipationRequest);
+            request.Data = PutParticipationRequest.CreatePutParticipationRequest(includePlayerDetails, sectionLetterId, tableNumberId, roundId, position, playerId, moment, playerFirstName, playerLastName, playerCountryCode);
             var response = await SendAndReceive(request, nameof(PutParticipationAsync)).ConfigureAwait(false);
 
             return HandleScalarCommandResponse(response, nameof(PutParticipationRequest), null, nameof(PutParticipationAsync));
@@ -312,7 +311,7 @@ namespace BellaLin.Bridgemate3.Client
                             string.IsNullOrEmpty(sectionLetterId) ? null : (object)sectionLetterId,
                             tableNumberId, roundId);
 
-            var request = _builder.CreateEmptyPayload<GetParticipationRequest>(77);
+            var request = _builder.CreateEmptyPayload<GetParticipationRequest>(PacketCommands.GetParticipationRequest);
             request.Data.ParameterFlags  = (byte)flags;
             request.Data.SectionLetterId = sectionLetterId ?? string.Empty;
             request.Data.TableNumberId   = tableNumberId   ?? 0;
@@ -320,7 +319,7 @@ namespace BellaLin.Bridgemate3.Client
 
             var response = await SendAndReceive(request, nameof(GetParticipationsAsync)).ConfigureAwait(false);
 
-            if (response[1] == 77)
+            if (response[1] == PacketCommands.GetParticipationResponse)
             {
                 var typed = Rebuild<GetParticipationResponse>(response, nameof(GetParticipationsAsync));
                 var list  = new ParticipationsListModel();
@@ -358,7 +357,7 @@ namespace BellaLin.Bridgemate3.Client
             DebugLogger.Debug(debug);
             NameLogger.Debug(debug);
 
-            var request = _builder.CreateEmptyPayload<DeleteParticipationRequest>(78);
+            var request = _builder.CreateEmptyPayload<DeleteParticipationRequest>(PacketCommands.DeleteParticipationRequest);
 
             var parameterFlags = IncludedParameters.None;
 
@@ -391,7 +390,7 @@ namespace BellaLin.Bridgemate3.Client
         {
             DebugLogger.Debug($"{nameof(BM3)}.{nameof(PutBridgemateLockAsync)}({nameof(sectionLetterId)}: '{sectionLetterId}',{nameof(tableNumberId)}: {tableNumberId}, {nameof(direction)}: {direction})");
 
-            var request = _builder.CreateEmptyPayload<PutBridgemateLockRequest>(80);
+            var request = _builder.CreateEmptyPayload<PutBridgemateLockRequest>(PacketCommands.PutBridgemateLockRequest);
             IncludedParameters flags;
             // Flags nest: a table needs a section and a direction needs a table, so a direction
             // given without a table is ignored. A whitespace-only section counts as absent here,
@@ -430,7 +429,7 @@ namespace BellaLin.Bridgemate3.Client
             DebugLogger.Debug($"{nameof(BM3)}.{nameof(BeginUpdateAsync)}()");
             // Begin, end and cancel bracket a batch of changes; each call sends a single command
             // with no parameters and returns the terminal's scalar result.
-            var request  = _builder.CreateEmptyPayload<BeginUpdateRequest>(208);
+            var request  = _builder.CreateEmptyPayload<BeginUpdateRequest>(PacketCommands.BeginUpdateRequest);
             var response = await SendAndReceive(request, nameof(BeginUpdateAsync)).ConfigureAwait(false);
             return HandleScalarCommandResponse(response, nameof(BeginUpdateRequest), null, nameof(BeginUpdateAsync));
         }
@@ -439,7 +438,7 @@ namespace BellaLin.Bridgemate3.Client
         {
             DebugLogger.Debug($"{nameof(BM3)}.{nameof(EndUpdateAsync)}()");
             // Commits the batch opened by BeginUpdateAsync.
-            var request  = _builder.CreateEmptyPayload<EndUpdateRequest>(209);
+            var request  = _builder.CreateEmptyPayload<EndUpdateRequest>(PacketCommands.EndUpdateRequest);
             var response = await SendAndReceive(request, nameof(EndUpdateAsync)).ConfigureAwait(false);
             return HandleScalarCommandResponse(response, nameof(EndUpdateRequest), null, nameof(EndUpdateAsync));
         }
@@ -448,7 +447,7 @@ namespace BellaLin.Bridgemate3.Client
         {
             DebugLogger.Debug($"{nameof(BM3)}.{nameof(CancelUpdateAsync)}()");
             // Discards the batch opened by BeginUpdateAsync.
-            var request  = _builder.CreateEmptyPayload<CancelUpdateRequest>(210);
+            var request  = _builder.CreateEmptyPayload<CancelUpdateRequest>(PacketCommands.CancelUpdateRequest);
             var response = await SendAndReceive(request, nameof(CancelUpdateAsync)).ConfigureAwait(false);
             return HandleScalarCommandResponse(response, nameof(CancelUpdateRequest), null, nameof(CancelUpdateAsync));
         }
@@ -465,7 +464,7 @@ namespace BellaLin.Bridgemate3.Client
                 CompositeErrorLogger.Warn("LogoffBridgemateAsync: " + error);
                 return (result, error);
             }
-            var request = _builder.CreateEmptyPayload<LogoffBridgemateRequest>(81);
+            var request = _builder.CreateEmptyPayload<LogoffBridgemateRequest>(PacketCommands.LogoffBridgemateRequest);
             request.Data.SectionLetterId = sectionLetterId;
             request.Data.TableNumberId = tableNumberId;
             request.Data.Direction = direction;

@@ -21,7 +21,7 @@ namespace BellaLin.Bridgemate3.Client
         /// </summary>
         private async Task<(CommunicationResult, string)> PutMultiple<TModel, TPutRequest>(
             ModelList<TModel> listModel,
-            byte idNumber,
+            byte packetCommand,
             string commandName,
             Func<TModel, TPutRequest> createRequest,
             int chunkSize,
@@ -39,7 +39,7 @@ namespace BellaLin.Bridgemate3.Client
                 }
             }
 
-            return await PutMultiple(listModel, idNumber, commandName, createRequest, chunkSize, false, false, null, callingMethodName).ConfigureAwait(false);
+            return await PutMultiple(listModel, packetCommand, commandName, createRequest, chunkSize, false, false, null, callingMethodName).ConfigureAwait(false);
         }
     }
 }

@@ -35,7 +35,7 @@ namespace BellaLin.Bridgemate3.Client
                 var req = _builder.Build(packet, new Checksum());
                 request = BitConverter.ToString(req);
 
-                int attempt = 0;
+                int maxEmptyReads = 0;
 
                 try
                 {
@@ -103,12 +103,12 @@ namespace BellaLin.Bridgemate3.Client
                     trailingResponse.AddRange(bytes);
                     // The idle limit grows with the earlier wait: after 3 empty retries, 8
                     // consecutive empty reads of 100 ms each end the collection.
-                    attempt = repetition + 5;
+                    maxEmptyReads = repetition + 5;
                     repetition = 0;
 
                     // Each read that returns data resets the idle count, so collection stops only
                     // after the limit of empty reads in a row.
-                    while (bytes.Any() || repetition < attempt)
+                    while (bytes.Any() || repetition < maxEmptyReads)
                     {
                         await Task.Delay(100);
                         repetition++;
@@ -119,8 +119,7 @@ namespace BellaLin.Bridgemate3.Client
                             trailingResponse.AddRange(bytes);
                             if (LogBytes)
                             {
-                                var s = BitConverter.ToString(bytes);
-                                BM3ByteLogger.Debug($"   trailing: {s}");
+                                                                BM3ByteLogger.Debug($"   trailing: {BitConverter.ToString(bytes)}");
                             }
 
                             next = bytes.LastOrDefault();

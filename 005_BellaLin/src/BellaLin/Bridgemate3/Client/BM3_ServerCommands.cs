@@ -33,17 +33,17 @@ public partial class BM3
 
         try
         {
-            var packet = _builder.CreateEmptyPayload<SystemUpdateRequest>((byte)PacketType.UpdateRequest);
+            var packet = _builder.CreateEmptyPayload<SystemUpdateRequest>(PacketType.UpdateRequest);
             packet.Data.UpdateMethod = updateMethod;
             packet.Data.UpdateAction = SystemUpdateRequest.SystemUpdateAction.Check;
             packet.Data.Parameter = string.Empty;
 
-            var sentBytes = await SendAndReceive(packet).ConfigureAwait(false);
+            var responseBytes = await SendAndReceive(packet).ConfigureAwait(false);
             // Byte 1 of the reply holds the packet type. Ack means the check was accepted, Nack
             // carries an error text, and any other value is reported with its numeric code.
-            if (sentBytes[1] == (byte)PacketType.Ack)
+            if (responseBytes[1] == PacketType.Ack)
             {
-                var result = HandleScalarCommandResponse(sentBytes, "UpdateRequest");
+                var result = HandleScalarCommandResponse(responseBytes, "UpdateRequest");
                 if (result.Item1 != CommunicationResult.Success)
                 {
                     errorResponse.ResultDetail = result.Item2;
@@ -54,19 +54,19 @@ public partial class BM3
                 // switched to Inquiry. Only this second reply is decoded as a
                 // SystemUpdateResponse, so Check must always come first.
                 packet.Data.UpdateAction = SystemUpdateRequest.SystemUpdateAction.Inquiry;
-                sentBytes = await SendAndReceive(packet).ConfigureAwait(false);
-                var response = Rebuild<SystemUpdateResponse>(sentBytes);
+                responseBytes = await SendAndReceive(packet).ConfigureAwait(false);
+                var response = Rebuild<SystemUpdateResponse>(responseBytes);
                 return response.Data;
             }
 
-            if (sentBytes[1] == (byte)PacketType.Nack)
+            if (responseBytes[1] == PacketType.Nack)
             {
-                var result = HandleScalarCommandResponse(sentBytes, "UpdateRequest");
+                var result = HandleScalarCommandResponse(responseBytes, "UpdateRequest");
                 errorResponse.ResultDetail = result.Item2;
                 return errorResponse;
             }
 
-            errorResponse.ResultDetail = $"Unknown response type: {sentBytes[1]}";
+            errorResponse.ResultDetail = $"Unknown response type: {responseBytes[1]}";
             return errorResponse;
         }
         catch (Exception e)
@@ -86,15 +86,15 @@ public partial class BM3
 
         try
         {
-            var packet = _builder.CreateEmptyPayload<SystemUpdateRequest>((byte)PacketType.UpdateRequest);
+            var packet = _builder.CreateEmptyPayload<SystemUpdateRequest>(PacketType.UpdateRequest);
             packet.Data.UpdateMethod = updateMethod;
             // CheckAndApply sends fileName as the parameter. The default empty string is sent
             // unchanged.
             packet.Data.UpdateAction = SystemUpdateRequest.SystemUpdateAction.CheckAndApply;
             packet.Data.Parameter = fileName;
 
-            var sentBytes = await SendAndReceive(packet).ConfigureAwait(false);
-            return HandleScalarCommandResponse(sentBytes, "UpdateRequest");
+            var responseBytes = await SendAndReceive(packet).ConfigureAwait(false);
+            return HandleScalarCommandResponse(responseBytes, "UpdateRequest");
         }
         catch (Exception e)
         {
@@ -107,10 +107,10 @@ public partial class BM3
     {
         DebugLogger.Debug($"{nameof(BM3)}.{nameof(DoLog)}({nameof(logMessage)}: '{logMessage}')");
 
-        var packet1 = _builder.CreateEmptyPayload<DoLogRequest>((byte)PacketType.DoLogRequest);
-        packet1.Data.LogMessage = logMessage;
+        var packet = _builder.CreateEmptyPayload<DoLogRequest>(PacketType.DoLogRequest);
+        packet.Data.LogMessage = logMessage;
 
-        var bytes = await SendAndReceive(packet1).ConfigureAwait(false);
+        var bytes = await SendAndReceive(packet).ConfigureAwait(false);
         // Unlike the update commands, exceptions from sending or decoding are not caught here.
         return HandleScalarCommandResponse(bytes, "DoLogRequest");
     }
@@ -171,18 +171,18 @@ public partial class BM3
     {
         DebugLogger.Debug($"{nameof(BM3)}.{nameof(SetDateTime)}({nameof(date)}: {date}, {nameof(timeZone)}: '{timeZone}')");
 
-        var packet1 = _builder.CreateEmptyPayload<SetDateTimeRequest>((byte)PacketType.SetDateTime);
-        packet1.Data.SetDateTime(date, timeZone);
+        var packet = _builder.CreateEmptyPayload<SetDateTimeRequest>(PacketType.SetDateTime);
+        packet.Data.SetDateTime(date, timeZone);
 
         // The check runs on TimeZone as stored by SetDateTime, not on the raw argument. An invalid
         // zone returns ConversionError and nothing is sent.
-        if (!SetDateTimeRequest.IsValidTimeZone(packet1.Data.TimeZone))
+        if (!SetDateTimeRequest.IsValidTimeZone(packet.Data.TimeZone))
         {
-            return (CommunicationResult.ConversionError, $"'{packet1.Data.TimeZone}' is not a valid timezone. " +
+            return (CommunicationResult.ConversionError, $"'{packet.Data.TimeZone}' is not a valid timezone. " +
                 "Expected a signed HHMM offset from UTC, e.g. '+0100', '-0530' or '+0000'.");
         }
 
-        var bytes = await SendAndReceive(packet1).ConfigureAwait(false);
+        var bytes = await SendAndReceive(packet).ConfigureAwait(false);
         return HandleScalarCommandResponse(bytes, "SetDateTimeRequest");
     }
 
@@ -193,7 +193,7 @@ public partial class BM3
 
         // The request goes out with type 0, and a reply whose byte 1 is also 0 is the success
         // case.
-        var packet = _builder.CreateEmptyPayload<ServerInfoRequest>(0);
+        var packet = _builder.CreateEmptyPayload<ServerInfoRequest>(PacketType.ServerInfoRequest);
         var bytes = await SendAndReceive(packet).ConfigureAwait(false);
 
         // A reply shorter than two bytes has no type byte to inspect. Failure is signalled by
@@ -204,7 +204,7 @@ public partial class BM3
             return (-1, -1, new Version(), [], "Unknown error in GetSectionsAsync ");
         }
 
-        if (bytes[1] == 0)
+        if (bytes[1] == PacketType.ServerInfoResponse)
         {
             DebugLogger.Debug("Correct response received: decoding...");
             var response = Rebuild<ServerInfoResponse>(bytes);
@@ -216,7 +216,7 @@ public partial class BM3
                 response.Data.ServerOptions);
         }
 
-        if (bytes[1] == (byte)PacketType.Nack)
+        if (bytes[1] == PacketType.Nack)
         {
             CompositeErrorLogger.Warn($"Nack response:");
             var response = Rebuild<NackResponse>(bytes);
@@ -298,7 +298,7 @@ public partial class BM3
         {
             #region construct packet
 
-            var packet = _builder.CreateEmptyPayload<DeviceRegistrationRequest>((byte)PacketType.DeviceRegistration);
+            var packet = _builder.CreateEmptyPayload<DeviceRegistrationRequest>(PacketType.DeviceRegistration);
             packet.Data.DeviceRegistrationOption = option;
             packet.Data.ClubId = clubId;
             packet.Data.VerificationCode = verificationCode;
@@ -313,12 +313,12 @@ public partial class BM3
             etId = 2;
             // Byte 0 is checked for InvalidCommand before byte 1 is inspected. The resulting
             // exception is caught below and reported with etId 2.
-            if (bytes[0] == (byte)PacketType.InvalidCommand)
+            if (bytes[0] == PacketType.InvalidCommand)
             {
                 throw new InvalidOperationException("Badly structured ManageDeviceRegistrationRequest command.");
             }
 
-            if (bytes[1] == (byte)PacketType.Nack)
+            if (bytes[1] == PacketType.Nack)
             {
                 etId = 3;
                 var message = Rebuild<NackResponse>(bytes);
@@ -327,7 +327,7 @@ public partial class BM3
                 return (DeviceRegistrationResult.Error, "", "", message!.Data.ErrorMessage);
             }
 
-            if (bytes[1] == (byte)PacketType.Ack)
+            if (bytes[1] == PacketType.Ack)
             {
                 etId = 5;
                 switch (option)
@@ -348,7 +348,7 @@ public partial class BM3
 
             // Only replies typed DeviceRegistration are decoded as registration data. Any other
             // type byte throws here and ends in the catch as Error.
-            if (bytes[1] != (byte)PacketType.DeviceRegistration)
+            if (bytes[1] != PacketType.DeviceRegistration)
             {
                 throw new Exception($"Unexpected response: '{bytes[1]}'");
             }
@@ -382,11 +382,11 @@ public partial class BM3
     {
         DebugLogger.Debug($"{nameof(BM3)}.{nameof(AckAsync)}()");
 
-        var packet = _builder.CreateEmptyPayload<AckRequest>((byte)PacketType.Ack);
-        var sentBytes = await SendAndReceive(packet).ConfigureAwait(false);
-        var ack = Rebuild<AckRequest>(sentBytes);
+        var packet = _builder.CreateEmptyPayload<AckRequest>(PacketType.Ack);
+        var responseBytes = await SendAndReceive(packet).ConfigureAwait(false);
+        var ack = Rebuild<AckRequest>(responseBytes);
 
-        return HandleScalarCommandResponse(sentBytes, "AckRequest");
+        return HandleScalarCommandResponse(responseBytes, "AckRequest");
     }
 
     public async Task<(CommunicationResult, long)> HeartbeatAsync(long timestamp)
@@ -395,13 +395,13 @@ public partial class BM3
         {
             DebugLogger.Trace($"{nameof(BM3)}.{nameof(HeartbeatAsync)}({nameof(timestamp)}: {timestamp})");
 
-            var packet = _builder.CreateEmptyPayload<HeartbeatRequest>((byte)PacketType.HeartbeatRequest);
+            var packet = _builder.CreateEmptyPayload<HeartbeatRequest>(PacketType.HeartbeatRequest);
             packet.Data.Timestamp = timestamp;
-            var sentBytes = await SendAndReceive(packet).ConfigureAwait(false);
+            var responseBytes = await SendAndReceive(packet).ConfigureAwait(false);
 
             // The timestamp echoed by the server is returned. Any failure yields Error with a
             // timestamp of 0.
-            var response = Rebuild<HeartbeatResponse>(sentBytes);
+            var response = Rebuild<HeartbeatResponse>(responseBytes);
             return (CommunicationResult.Success, response.Data.Timestamp);
         }
         catch (Exception exception)
@@ -432,7 +432,7 @@ public partial class BM3
             return (CommunicationResult.ConversionError, null);
         }
 
-        var packet = _builder.CreateEmptyPayload<WifiCertificationRequest>((byte)PacketType.WifiCertificationRequest);
+        var packet = _builder.CreateEmptyPayload<WifiCertificationRequest>(PacketType.WifiCertificationRequest);
         packet.Data.TestCode = testCode;
         packet.Data.ChannelNumber = channelNumber;
         packet.Data.TestBandwidth = bandwidth;
@@ -441,26 +441,26 @@ public partial class BM3
         packet.Data.TestMode = testMode;
         packet.Data.NumberOfPackets = numberOfPackets;
 
-        var sentBytes = await SendAndReceive(packet).ConfigureAwait(false);
+        var responseBytes = await SendAndReceive(packet).ConfigureAwait(false);
         // A reply too short to carry a type byte throws, while the other failure paths below
         // return a result.
-        if (sentBytes.Length < 2)
+        if (responseBytes.Length < 2)
         {
-            throw new Exception("Invalid response on WifiCertificationTest: " + BitConverter.ToString(sentBytes));
+            throw new Exception("Invalid response on WifiCertificationTest: " + BitConverter.ToString(responseBytes));
         }
 
-        if (sentBytes[1] == (byte)PacketType.Nack)
+        if (responseBytes[1] == PacketType.Nack)
         {
-            var response = Rebuild<NackResponse>(sentBytes);
+            var response = Rebuild<NackResponse>(responseBytes);
             CompositeErrorLogger.Error(response.Data.ErrorMessage);
             return (CommunicationResult.CommunicationError, null);
         }
 
         // A successful reply echoes the request packet type, and its TestCode is handed back to
         // the caller.
-        if (sentBytes[1] == (byte)PacketType.WifiCertificationRequest)
+        if (responseBytes[1] == PacketType.WifiCertificationRequest)
         {
-            var response = Rebuild<WifiCertificationRequest>(sentBytes);
+            var response = Rebuild<WifiCertificationRequest>(responseBytes);
             return (CommunicationResult.Success, response.Data.TestCode);
         }
 

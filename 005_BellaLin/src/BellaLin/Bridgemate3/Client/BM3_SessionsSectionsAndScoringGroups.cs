@@ -14,7 +14,7 @@ public partial class BM3
     public async Task<(CommunicationResult Result, byte? Powerstate, byte? Channel, StartRfTestRequest.RfTestCode? TestCode)> StartRfTest(byte? channel = null, StartRfTestRequest.RfTestCode? testCode = null)
     {
         DebugLogger.Debug($"{nameof(BM3)}.{nameof(StartRfTest)}({nameof(channel)}: {channel}, {nameof(testCode)}: {testCode})");
-        var request = _builder.CreateEmptyPayload<StartRfTestRequest>(0xF8);
+        var request = _builder.CreateEmptyPayload<StartRfTestRequest>(CommandType.StartRfTest);
         request.Data.Channel = channel;
         request.Data.TestCode = testCode;
         var returnbytes = await SendAndReceive(request,"StartRfTest").ConfigureAwait(false);
@@ -25,7 +25,7 @@ public partial class BM3
             throw new Exception("Invalid response on StartRfTest: " + BitConverter.ToString(returnbytes));
         }
 
-        if (returnbytes[1] == 0xE1)
+        if (returnbytes[1] == CommandType.Nack)
         {
             // 0xE1 in the second reply byte is the error reply; its message is logged and the
             // caller gets Fault with no test values.
@@ -33,7 +33,7 @@ public partial class BM3
             CompositeErrorLogger.Error(response.Data.ErrorMessage);
             return (CommunicationResult.Fault, null, null, null);
         }
-        else if (returnbytes[1] == 0xF8)
+        else if (returnbytes[1] == CommandType.StartRfTest)
         {
             // A success reply carries the same code as the request (0xF8), so it is parsed with
             // the request type to read back power state, channel and test code.
@@ -67,7 +67,7 @@ public partial class BM3
             throw new InvalidOperationException($"Too many variables ({keyValueList.Count}). Maximum-255");
         }
 
-        var request = _builder.CreateEmptyPayload<SetVariablesRequest>(2);
+        var request = _builder.CreateEmptyPayload<SetVariablesRequest>(CommandType.SetVariablesRequest);
         request.Data.NumberOfVariables = (byte)keyValueList.Count();
         // Null keys and values become empty strings, as in the log text above. If two keys
         // collapse to the same string, ToDictionary throws ArgumentException before anything is
@@ -82,7 +82,7 @@ public partial class BM3
     {
         DebugLogger.Debug($"{nameof(BM3)}.{nameof(GetVariablesAsync)}({string.Join(", ",variableNames)})");
 
-        var request = _builder.CreateEmptyPayload<GetVariablesRequest>(1);
+        var request = _builder.CreateEmptyPayload<GetVariablesRequest>(CommandType.GetVariablesRequest);
         // The count is sent as a short, so lists longer than 32767 names would wrap when cast.
         request.Data.NumberOfVariables = (short)variableNames.Count;
         request.Data.NamesOfVariablesList = variableNames;
@@ -90,16 +90,16 @@ public partial class BM3
 
         var returnbytes = await SendAndReceive(request,"GetVariablesAsync").ConfigureAwait(false);
 
-        // Unlike the other reads, a successful reply here is marked by 0x01 rather than the
-        // request code. There is no length check, so a reply shorter than two bytes throws
+        // As in the other reads, a successful reply echoes the request code, here 0x01
+        // (GetVariablesRequest). There is no length check, so a reply shorter than two bytes throws
         // IndexOutOfRangeException.
-        if (returnbytes[1] == 0x01) // Successful
+        if (returnbytes[1] == CommandType.GetVariablesResponse) // Successful
         {
             var response = Rebuild<GetVariablesResponse>(returnbytes,"GetVariablesAsync");
             var values = response.Data.ValuesList;
             return (true,"", values);
         }
-        else if (returnbytes[1] == 0xE1) // Not Successful
+        else if (returnbytes[1] == CommandType.Nack) // Not Successful
         {
             var response = Rebuild<NackResponse>(returnbytes,"GetVariablesAsync");
             return (false, "GetVariables NOT successful: " + response.Data.ErrorMessage, new List<string> { });
@@ -116,7 +116,7 @@ public partial class BM3
 
         // Removal reuses the GetVariablesRequest layout with command code 3, because the request
         // body is the same list of names. Only the command code tells it apart from a read.
-        var request = _builder.CreateEmptyPayload<GetVariablesRequest>(3);
+        var request = _builder.CreateEmptyPayload<GetVariablesRequest>(CommandType.RemoveVariablesRequest);
         request.Data.NumberOfVariables = (short)variableNames.Count;
         request.Data.NamesOfVariablesList = variableNames;
 
@@ -129,7 +129,7 @@ public partial class BM3
     {
         DebugLogger.Debug($"{nameof(BM3)}.{nameof(PutSessionAsync)}({nameof(guid)}: '{guid}', {nameof(eventDate)}: {eventDate})");
 
-        var request = _builder.CreateEmptyPayload<PutSessionRequest>(0x10);
+        var request = _builder.CreateEmptyPayload<PutSessionRequest>(CommandType.PutEventRequest);
         request.Data = PutSessionRequest.Create(guid, name, eventDate);
         var responsebuffer = await SendAndReceive(request,"PutSessionAsync").ConfigureAwait(false);
         return HandleScalarCommandResponse(responsebuffer, "PutEventRequest", null);
@@ -139,22 +139,22 @@ public partial class BM3
     {
         return await PutSessionAsync(sessionModel.SessionGuid, sessionModel.Name, sessionModel.EventDate);
     }
-    public async Task<(CommunicationResult Result, string ErrorMessage)> PutMultipleSessionsAsync(SessionListModel sessions, int chunkSize = 1024)
+    public async Task<(CommunicationResult Result, string ErrorMessage)> PutMultipleSessionsAsync(SessionListModel sessions, int chunkSize = MaxRecordsForPutMultiple)
     {
         // All sessions go out in chunks through the shared bulk helper using the single-put
         // command 0x10 and PutSessionRequest.Create, so each record is encoded exactly as in
         // PutSessionAsync.
-        return await PutMultiple<SessionModel, PutSessionRequest>(sessions, 0x10, "PutEventRequest", PutSessionRequest.Create, chunkSize);
+        return await PutMultiple<SessionModel, PutSessionRequest>(sessions, CommandType.PutEventRequest, "PutEventRequest", PutSessionRequest.Create, chunkSize);
     }
     public async Task<SessionListModel> GetEventsAsync()
     {
         DebugLogger.Debug($"{nameof(BM3)}.{nameof(GetEventsAsync)}()");
-        var request = _builder.CreateEmptyPayload<GetEventsRequest>(0x12);
+        var request = _builder.CreateEmptyPayload<GetEventsRequest>(CommandType.GetEventsRequest);
         var returnbytes = await SendAndReceive(request,"GetEventsAsync").ConfigureAwait(false);
         // Success is signalled by the reply echoing the request code 0x12. Any other reply,
         // including an error reply, gives back an empty list, so the caller cannot tell "no
         // sessions" from a failure.
-        if (returnbytes[1] == 0x12) // Successful
+        if (returnbytes[1] == CommandType.GetEventsResponse) // Successful
         { 
             var response = Rebuild<GetEventsResponse>(returnbytes,"GetEventsAsync");
             var lst = new SessionListModel();
@@ -185,12 +185,12 @@ public partial class BM3
         {
 
             DebugLogger.Debug($"{nameof(BM3)}.{nameof(FindEventAsync)}({guid}: '{guid}')");
-            var request = _builder.CreateEmptyPayload<FindEventRequest>(0x11);
+            var request = _builder.CreateEmptyPayload<FindEventRequest>(CommandType.FindEventRequest);
             request.Data.guid = guid;
             DebugLogger.Trace("Entering SendAndReceive");
             var returnbytes = await SendAndReceive(request,"FindEventAsync").ConfigureAwait(false);
             DebugLogger.Trace("Returning SendAndReceive");
-            if (returnbytes[1] != 0x11) return null; // an error reply: no such event
+            if (returnbytes[1] != CommandType.FindEventResponse) return null; // an error reply: no such event
             var response = Rebuild<FindEventResponse>(returnbytes,"FindEventAsync");
             DebugLogger.Trace("LeavingFindEvent");
             return new SessionModel(response.Data.ev.SessionGuid, response.Data.ev.Name)
@@ -210,7 +210,7 @@ public partial class BM3
     {
         DebugLogger.Debug($"{nameof(BM3)}.{nameof(DeleteEventAsync)}({guid}): '{guid}'");
 
-        var request = _builder.CreateEmptyPayload<DeleteSessionRequest>(0x13);
+        var request = _builder.CreateEmptyPayload<DeleteSessionRequest>(CommandType.DeleteEventRequest);
         request.Data.Guid = guid;
 
         var responsebuffer = await SendAndReceive(request,"DeleteEventAsync").ConfigureAwait(false);
@@ -223,7 +223,7 @@ public partial class BM3
 
         // This uses the same command code 0x13 as DeleteEventAsync but leaves Guid unset. It
         // relies on the station treating a request without a guid as "delete all sessions".
-        var request = _builder.CreateEmptyPayload<DeleteSessionRequest>(0x13);
+        var request = _builder.CreateEmptyPayload<DeleteSessionRequest>(CommandType.DeleteEventRequest);
         var responsebuffer = await SendAndReceive(request,"DeleteEventsAsync").ConfigureAwait(false);
         return HandleScalarCommandResponse(responsebuffer, "DeleteEventRequest", null);
     }
@@ -236,7 +236,7 @@ public partial class BM3
                           $"{nameof(winners)}: {winners}, {nameof(gameType)}: {gameType}, {nameof(combinedFlag)}: {combinedFlag}, " +
                           $"{nameof(combinedSectionLetterId)}: '{combinedSectionLetterId}', {nameof(combinedSectionDirection)}: {combinedSectionDirection})");
 
-        var request = _builder.CreateEmptyPayload<PutSectionRequest>(0x18);
+        var request = _builder.CreateEmptyPayload<PutSectionRequest>(CommandType.PutSectionRequest);
         // An explicit request to hide the combination status is kept. Otherwise it is hidden only
         // when no combined section letter is given; a null letter counts as empty through
         // IsNullOrEmpty.
@@ -267,19 +267,19 @@ public partial class BM3
             sectionModel.CombinedSectionDirection);
     }
 
-    public async Task<(CommunicationResult Result, string ErrorMessage)> PutMultipleSectionsAsync(SectionListModel sections, int chunkSize = 1024)
+    public async Task<(CommunicationResult Result, string ErrorMessage)> PutMultipleSectionsAsync(SectionListModel sections, int chunkSize = MaxRecordsForPutMultiple)
     {
         // Sections are sent in batches of at most chunkSize records under command 0x18. The shared
         // reply handling is the same as for a single put.
-        return await PutMultiple<SectionModel, PutSectionRequest>(sections, 0x18, nameof(PutSectionRequest), PutSectionRequest.Create, chunkSize);
+        return await PutMultiple<SectionModel, PutSectionRequest>(sections, CommandType.PutSectionRequest, nameof(PutSectionRequest), PutSectionRequest.Create, chunkSize);
     }
     public async Task<SectionListModel> GetSectionsAsync()
     {
-        var request = _builder.CreateEmptyPayload<GetSectionRequest>(0x19);
+        var request = _builder.CreateEmptyPayload<GetSectionRequest>(CommandType.GetSectionRequest);
         var returnbytes = await SendAndReceive(request,"GetSectionsAsync").ConfigureAwait(false);
         // Success is signalled by the reply echoing 0x19. Any other reply yields an empty list
         // rather than an error.
-        if (returnbytes[1] == 0x19) // Successful
+        if (returnbytes[1] == CommandType.GetSectionResponse) // Successful
         {
             var response = Rebuild<GetSectionResponse>(returnbytes,"GetSectionsAsync");
             var lst = new SectionListModel();
@@ -301,7 +301,7 @@ public partial class BM3
 
     public async Task<(CommunicationResult Result, string ErrorMessage)> DeleteSectionAsync(string sectionLetterId)
     {
-        var request = _builder.CreateEmptyPayload<DeleteSectionRequest>(0x1A);
+        var request = _builder.CreateEmptyPayload<DeleteSectionRequest>(CommandType.DeleteSectionRequest);
         request.Data.SectionLetterId = sectionLetterId;
         var returnbytes = await SendAndReceive(request,"DeleteSectionAsync").ConfigureAwait(false);
         return HandleScalarCommandResponse(returnbytes, nameof(DeleteSectionRequest), null);
@@ -310,7 +310,7 @@ public partial class BM3
     public async Task<(CommunicationResult Result, string ErrorMessage)> PutScoringGroupAsync(int scoringGroupId, ScoringTypes scoringGroupMethod)
     {
         DebugLogger.Debug($"{nameof(BM3)}.{nameof(PutScoringGroupAsync)}({nameof(scoringGroupId)}: {scoringGroupId,2}, {nameof(scoringGroupMethod)}: {scoringGroupMethod}");
-        var request = _builder.CreateEmptyPayload<PutScoringGroupRequest>(0x1C);
+        var request = _builder.CreateEmptyPayload<PutScoringGroupRequest>(CommandType.PutScoringGroupRequest);
         // The method is mapped to a scoring type the station supports before it is encoded, so the
         // value sent can differ from the one passed in and logged above.
         scoringGroupMethod = scoringGroupMethod.ToSupportedScoringType();
@@ -327,19 +327,19 @@ public partial class BM3
     }
 
     public async Task<(CommunicationResult Result, string ErrorMessage)> PutMultipleScoringGroupsAsync(
-        ScoringGroupListModel scoringGroups, int chunkSize = 1024)
+        ScoringGroupListModel scoringGroups, int chunkSize = MaxRecordsForPutMultiple)
     {
-        return await PutMultiple<ScoringGroupModel, PutScoringGroupRequest>(scoringGroups, 0x1C,
+        return await PutMultiple<ScoringGroupModel, PutScoringGroupRequest>(scoringGroups, CommandType.PutScoringGroupRequest,
             nameof(PutScoringGroupRequest), PutScoringGroupRequest.Create, chunkSize);
     }
 
     public async Task<ScoringGroupListModel> GetScoringGroupsAsync()
     {
         DebugLogger.Trace("Entering GetScoringGroups");
-        var request = _builder.CreateEmptyPayload<GetScoringGroupRequest>(0x1D);
+        var request = _builder.CreateEmptyPayload<GetScoringGroupRequest>(CommandType.GetScoringGroupRequest);
         var returnbytes = await SendAndReceive(request,"GetScoringGroupsAsync").ConfigureAwait(false);
         // Success is signalled by the reply echoing 0x1D. Any other reply yields an empty list.
-        if (returnbytes[1] == 0x1D) // Successful
+        if (returnbytes[1] == CommandType.GetScoringGroupResponse) // Successful
         {
             var response = Rebuild<GetScoringGroupResponse>(returnbytes,"GetScoringGroupsAsync");
             var lst = new ScoringGroupListModel();
@@ -360,7 +360,7 @@ public partial class BM3
 
     public async Task<(CommunicationResult Result, string ErrorMessage)> DeleteScoringGroupAsync(int scoringGroupId)
     {
-        var request = _builder.CreateEmptyPayload<DeleteScoringGroupRequest>(0x1E);
+        var request = _builder.CreateEmptyPayload<DeleteScoringGroupRequest>(CommandType.DeleteScoringGroupRequest);
         request.Data.ScoringGroupId = scoringGroupId;
 
         var responsebuffer = await SendAndReceive(request,"DeleteScoringGroupAsync").ConfigureAwait(false);
@@ -373,7 +373,7 @@ public partial class BM3
         // Table numbers outside 0..4095 are refused locally with Fault and are never sent. For
         // example, 4096 is refused while 4095 is sent.
         if (!tableNumberId.Clamp(0, 4095)) return (CommunicationResult.Fault, $"Invalid tablenumber {tableNumberId}");
-        var request = _builder.CreateEmptyPayload<PutBridgeTableRequest>(0x20);
+        var request = _builder.CreateEmptyPayload<PutBridgeTableRequest>(CommandType.PutBridgeTableRequest);
         request.Data = PutBridgeTableRequest.Create(sectionLetterId, tableNumberId);
 
         var responsebuffer = await SendAndReceive(request,"PutBridgeTableAsync").ConfigureAwait(false);

@@ -13,14 +13,14 @@ public partial class BM3
 {
     // ##################################################################
     // BRIDGETABLE
-    public async Task<(CommunicationResult Result, string Reason)> PutMultipleBridgeTablesAsync(BridgeTableListModel bridgeTables, int chunkSize = 1024)
+    public async Task<(CommunicationResult Result, string Reason)> PutMultipleBridgeTablesAsync(BridgeTableListModel bridgeTables, int chunkSize = MaxRecordsForPutMultiple)
     {
         // Existing tables are passed to IsExistingBridgeTableRejection, so a refusal that a table
         // already exists can be told apart from other failures. The other bulk puts pass null here
         // and do not get this check.
         return await PutMultiple<BridgeTableModel, PutBridgeTableRequest>(
             bridgeTables,
-            (byte)PacketType.PutBridgeTableRequest,
+            PacketType.PutBridgeTableRequest,
             "PutBridgeTableRequest",
             r => PutBridgeTableRequest.Create(r),
             chunkSize,
@@ -53,10 +53,10 @@ public partial class BM3
 
         byte[] bytes = await SendAndReceive(request, "GetBridgeTablesAsync").ConfigureAwait(false);
 
-        // Byte 1 of the reply holds the packet type. 33 is taken here as the table list and 225 as
+        // Byte 1 of the reply holds the packet type. GetBridgeTableResponse is taken here as the table list and Nack as
         // a refusal; any other type is treated as an empty list rather than an error, so callers
         // cannot tell "no tables" from an unexpected reply.
-        if (bytes[1] == 33)
+        if (bytes[1] == PacketType.GetBridgeTableResponse)
         {
 
             var packet = Rebuild<GetBridgeTablesResponse>(bytes, "GetBridgeTablesAsync");
@@ -69,7 +69,7 @@ public partial class BM3
             }
             return result;
         }
-        else if (bytes[1] == 225)
+        else if (bytes[1] == PacketType.Nack)
         {
             // A refusal is logged and turned into an empty list, so a failed read looks like an
             // empty layout to the caller.
@@ -145,11 +145,11 @@ public partial class BM3
     /// <summary>
     /// Sends the bridgemates in chunks of at most chunkSize and returns one combined result.
     /// </summary>
-    public async Task<(CommunicationResult Result, string Reason)> PutMultipleBridgematesAsync(BridgemateListModel bridgemates, int chunkSize = 1024)
+    public async Task<(CommunicationResult Result, string Reason)> PutMultipleBridgematesAsync(BridgemateListModel bridgemates, int chunkSize = MaxRecordsForPutMultiple)
     {
         return await PutMultiple<BridgemateModel, PutBridgemateRequest>(
             bridgemates,
-            (byte)PacketType.PutBridgemateRequest,
+            PacketType.PutBridgemateRequest,
             "PutBridgemateRequest",
             r => PutBridgemateRequest.Create(r),
             chunkSize,
@@ -179,7 +179,7 @@ public partial class BM3
         byte[] bytes = await SendAndReceive(getRequest, "GetBridgematesAsync").ConfigureAwait(false);
         // Any reply other than the bridgemate list, a refusal included, gives an empty list and is
         // not logged.
-        if (bytes[1] == (byte)PacketType.GetBridgemateResponse)
+        if (bytes[1] == PacketType.GetBridgemateResponse)
         {
             var packet = Rebuild<GetBridgemateResponse>(bytes, "GetBridgematesAsync");
             BridgemateListModel result = new();
@@ -196,13 +196,13 @@ public partial class BM3
 
     public async Task<BridgemateModel?> GetBridgemateByMacAsync(string mac)
     {
-        // This request is built with the GetBridgemateResponse packet type, the same type the
-        // reply is checked against below, not a request type of its own.
-        Packet<GetBridgemateByMacRequest> getRequest = _builder.CreateEmptyPayload<GetBridgemateByMacRequest>(PacketType.GetBridgemateResponse);
+        // GetBridgemateByMacRequest has the same code (0x26) as GetBridgemateResponse, the type the
+        // reply is checked against below.
+        Packet<GetBridgemateByMacRequest> getRequest = _builder.CreateEmptyPayload<GetBridgemateByMacRequest>(PacketType.GetBridgemateByMacRequest);
         getRequest.Data.Mac = mac;
 
         byte[] bytes = await SendAndReceive(getRequest, "GetBridgemateByMacAsync").ConfigureAwait(false);
-        if (bytes[1] == (byte)PacketType.GetBridgemateResponse)
+        if (bytes[1] == PacketType.GetBridgemateResponse)
         {
             var packet = Rebuild<GetBridgemateResponse>(bytes, "GetBridgemateByMacAsync");
             BridgemateListModel result = new();
@@ -241,11 +241,11 @@ public partial class BM3
     // ##################################################################
     // HANDRECORD
 
-    public async Task<(CommunicationResult Result, string Reason)> PutMultipleHandrecordsAsync(HandRecordListModel handrecords, int chunkSize = 1024)
+    public async Task<(CommunicationResult Result, string Reason)> PutMultipleHandrecordsAsync(HandRecordListModel handrecords, int chunkSize = MaxRecordsForPutMultiple)
     {
         return await PutMultiple<HandRecordModel, PutHandRecordRequest>(
             handrecords,
-            (byte)PacketType.PutHandRecordRequest,
+            PacketType.PutHandRecordRequest,
             "PutHandRecordRequest",
             r => PutHandRecordRequest.Create(r),
             chunkSize,
@@ -265,10 +265,10 @@ public partial class BM3
         string eSpades = "", string eHearts = "", string eDiamonds = "", string eClubs = "",
         string sSpades = "", string sHearts = "", string sDiamonds = "", string sClubs = "",
         string wSpades = "", string wHearts = "", string wDiamonds = "", string wClubs = "",
-        byte nddSpades = 255, byte nddHearts = 255, byte nddDiamonds = 255, byte nddClubs = 255, byte nddNoTrump = 255,
-        byte eddSpades = 255, byte eddHearts = 255, byte eddDiamonds = 255, byte eddClubs = 255, byte eddNoTrump = 255,
-        byte sddSpades = 255, byte sddHearts = 255, byte sddDiamonds = 255, byte sddClubs = 255, byte sddNoTrump = 255,
-        byte wddSpades = 255, byte wddHearts = 255, byte wddDiamonds = 255, byte wddClubs = 255, byte wddNoTrump = 255)
+        byte nddSpades = NoDoubleDummyValue, byte nddHearts = NoDoubleDummyValue, byte nddDiamonds = NoDoubleDummyValue, byte nddClubs = NoDoubleDummyValue, byte nddNoTrump = NoDoubleDummyValue,
+        byte eddSpades = NoDoubleDummyValue, byte eddHearts = NoDoubleDummyValue, byte eddDiamonds = NoDoubleDummyValue, byte eddClubs = NoDoubleDummyValue, byte eddNoTrump = NoDoubleDummyValue,
+        byte sddSpades = NoDoubleDummyValue, byte sddHearts = NoDoubleDummyValue, byte sddDiamonds = NoDoubleDummyValue, byte sddClubs = NoDoubleDummyValue, byte sddNoTrump = NoDoubleDummyValue,
+        byte wddSpades = NoDoubleDummyValue, byte wddHearts = NoDoubleDummyValue, byte wddDiamonds = NoDoubleDummyValue, byte wddClubs = NoDoubleDummyValue, byte wddNoTrump = NoDoubleDummyValue)
     {
         Packet<PutHandRecordRequest> request = _builder.CreateEmptyPayload<PutHandRecordRequest>(PacketType.PutHandRecordRequest);
         request.Data = PutHandRecordRequest.Create(
@@ -298,7 +298,7 @@ public partial class BM3
         byte[] bytes = await SendAndReceive(getRequest, "GetHandRecordsAsync").ConfigureAwait(false);
         // A refusal or any other reply type gives an empty list, the same as a filter with no
         // matches.
-        if (bytes[1] == (byte)PacketType.GetHandRecordResponse)
+        if (bytes[1] == PacketType.GetHandRecordResponse)
         {
             var packet = Rebuild<GetHandRecordResponse>(bytes, "GetHandRecordsAsync");
             HandRecordListModel result = new();
@@ -366,11 +366,11 @@ public partial class BM3
         return HandleScalarCommandResponse(bytes, "PutBridgemateSettingsRequest", null, "PutBridgemateSettingsAsync");
     }
 
-    public async Task<(CommunicationResult Result, string Reason)> PutMultipleBridgemateSettingsAsync(BridgemateSettingsListModel bridgemateSettings, int chunkSize = 1024)
+    public async Task<(CommunicationResult Result, string Reason)> PutMultipleBridgemateSettingsAsync(BridgemateSettingsListModel bridgemateSettings, int chunkSize = MaxRecordsForPutMultiple)
     {
         return await PutMultiple<BridgemateSettingsModel, PutBridgemateSettingsRequest>(
             bridgemateSettings,
-            (byte)PacketType.PutBridgemateSettingsRequest,
+            PacketType.PutBridgemateSettingsRequest,
             "PutBridgemateSettingsRequest",
             r => PutBridgemateSettingsRequest.Create(r),
             chunkSize,
@@ -427,7 +427,7 @@ public partial class BM3
 
 
         byte[] bytes = await SendAndReceive(getRequest, "GetBridgemateSettingsListAsync").ConfigureAwait(false);
-        if (bytes[1] == (byte)PacketType.GetBridgemateSettingsResponse)
+        if (bytes[1] == PacketType.GetBridgemateSettingsResponse)
         {
             var packet = Rebuild<GetBridgemateSettingsResponse>(bytes, "GetBridgemateSettingsListAsync");
             BridgemateSettingsListModel result = new();
@@ -513,15 +513,14 @@ public partial class BM3
 
         byte[] bytes = await SendAndReceive(request, "GetTDCalls").ConfigureAwait(false);
 
-        if (bytes[1] == (byte)PacketType.GetTDCallsResponse)
+        if (bytes[1] == PacketType.GetTDCallsResponse)
         {
             var packet = Rebuild<GetTDCallsResponse>(bytes, "GetTDCalls");
             TDCallsListModel result = new();
 
-            // Each entry is a TD call, despite the loop variable name.
-            foreach (var bridgemateSettings in packet.Data.TDCallsList)
+            foreach (var tdCall in packet.Data.TDCallsList)
             {
-                result.Add(bridgemateSettings);
+                result.Add(tdCall);
             }
             return result;
         }

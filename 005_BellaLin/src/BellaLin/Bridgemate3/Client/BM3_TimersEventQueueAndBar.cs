@@ -159,8 +159,7 @@ namespace BellaLin.Bridgemate3.Client
             var rawPacket = _builder.CreateEmptyPayload<InputErrorResponse>(Bm3Constants.InputErrorResponse);
             rawPacket.Data.ErrorCode = errorCode;
             rawPacket.Data.ErrorMessage = errorMessage;
-            var encoded = _builder.Build(rawPacket, new Checksum());
-            return encoded;
+            return _builder.Build(rawPacket, new Checksum());
         }
 
         /// <summary>
@@ -277,7 +276,7 @@ namespace BellaLin.Bridgemate3.Client
 
             // Checks byte 0 rather than the command index, so this rejection is recognised before
             // any command byte is read; it throws instead of returning a result.
-            if (response[0] == 21)
+            if (response[0] == Bm3Constants.InvalidCommand)
             {
                 throw new InvalidOperationException($"The request sent had an invalid structure for the '{commandName}' command.");
             }

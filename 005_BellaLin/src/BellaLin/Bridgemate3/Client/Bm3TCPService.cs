@@ -36,7 +36,7 @@ public class Bm3TCPService : IBm3Services
     public IPEndPoint remoteEP { get; private set; }
 
     private TcpClient _client;
-    private NetworkStream _service;
+    private NetworkStream _stream;
 
     /// <summary>
     /// Gets or sets the PortNumber of the Bridgemate 3 application
@@ -72,7 +72,7 @@ public class Bm3TCPService : IBm3Services
             // Connect the client
             await client.ConnectAsync(ipAddress, PortNumber).ConfigureAwait(false);
             _client = client;
-            _service = client.GetStream();
+            _stream = client.GetStream();
             return true;
         }
         catch (Exception e)
@@ -89,7 +89,7 @@ public class Bm3TCPService : IBm3Services
     {
         try
         {
-            _service?.Dispose();
+            _stream?.Dispose();
             _client?.Close();
         }
         catch (Exception e)
@@ -98,7 +98,7 @@ public class Bm3TCPService : IBm3Services
         }
         finally
         {
-            _service = null;
+            _stream = null;
             _client = null;
         }
     }
@@ -143,7 +143,7 @@ public class Bm3TCPService : IBm3Services
         {
             // Each read asks for at most 2048 bytes and never more than what is left of this
             // frame, so bytes of a following frame stay in the stream.
-            var toBeRead = Math.Min(2048, totalLength - totalBytes.Count);
+            var toBeRead = Math.Min(2 * Kilobyte, totalLength - totalBytes.Count);
             var bytes = new byte[toBeRead];
             var bytesReceived = 0;
             counter++;
@@ -224,5 +224,5 @@ public class Bm3TCPService : IBm3Services
     /// Reading or writing before a successful connect throws here.
     /// </summary>
     private NetworkStream ConnectedStream() =>
-        _service ?? throw new InvalidOperationException($"{nameof(Bm3TCPService)} is not connected. Call {nameof(ConnectToServiceAsync)} first.");
+        _stream ?? throw new InvalidOperationException($"{nameof(Bm3TCPService)} is not connected. Call {nameof(ConnectToServiceAsync)} first.");
 }

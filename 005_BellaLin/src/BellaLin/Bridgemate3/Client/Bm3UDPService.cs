@@ -99,7 +99,7 @@ public class Bm3UDPService : IBm3Services
             DebugLogger.Error(ex.Message);
             // A receive error is logged and reported as an empty response, which SendPacket
             // handles as no answer and retries.
-            return Task.FromResult(new byte[0]).Result;
+            return new byte[0];
         }
         return bytes;
     }

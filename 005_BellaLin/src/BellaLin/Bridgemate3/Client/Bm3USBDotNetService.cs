@@ -217,7 +217,7 @@ public class Bm3USBDotNetService : IBm3Services
 
             // Any status other than success or timeout throws in ThrowOnError first, so this
             // branch is defensive.
-            if (err != ErrorCode.Success && (int)err != -16371)
+            if (err != ErrorCode.Success && err != ErrorCode.IoTimedOut)
             {
                 DebugLogger.Error(
                     $"{nameof(Bm3USBDotNetService)}.{nameof(ReadBytes)} failed with errorcode '{err}' " +
@@ -228,12 +228,11 @@ public class Bm3USBDotNetService : IBm3Services
             var readBytes = result.ToArray();
             // Logged only when earlier packets came in full and a later one timed out. The partial
             // data is still returned.
-            if ((int)err == -16371 && cycleCount > 1 && readBytes.Length > 0)
+            if (err == ErrorCode.IoTimedOut && cycleCount > 1 && readBytes.Length > 0)
             {
                 ErrorLogger.Warn(
                     $"{nameof(Bm3USBDotNetService)}.{nameof(ReadBytes)}: the read ended on a timeout at " +
-                    $"cycle {cycleCount}, with {readBytes.Length} bytes received. They are returned; " +
-                    $"before P2-012 they were discarded and the command failed.");
+                    $"cycle {cycleCount}, with {readBytes.Length} bytes received. They are returned.");
             }
 
             if (cycleCount > 5)
@@ -271,7 +270,7 @@ public class Bm3USBDotNetService : IBm3Services
         try
         {
             ErrorCode ec = 0;
-            bool noTrailingNullPackageNecessary = (
+            bool trailingNullPackageNecessary = (
                 (bytes.Length % _maxOutPackageLength == 0) &&
                 !(bytes.Length < _maxOutPackageLength));
 
@@ -279,7 +278,7 @@ public class Bm3USBDotNetService : IBm3Services
             ec = _writer.Write(bytes, _timeOut, out bytesWritten);
             ThrowOnError(ec);
 
-            if (noTrailingNullPackageNecessary)
+            if (trailingNullPackageNecessary)
             {
                 ec = _writer.Write(Array.Empty<byte>(), DeviceArrivalTimeOutInMs, out bytesWritten);
                 ThrowOnError(ec);
@@ -470,7 +469,7 @@ public class Bm3USBDotNetService : IBm3Services
         // success/failure from the response length encoded in the payload.
         // A genuine USB/device error still throws.
         if (errorCode == ErrorCode.Success ||
-            (int)errorCode == -16371)
+            errorCode == ErrorCode.IoTimedOut)
         {
             return;
         }
