@@ -119,7 +119,7 @@ namespace BellaLin.Bridgemate3.Client
                             trailingResponse.AddRange(bytes);
                             if (LogBytes)
                             {
-                                                                BM3ByteLogger.Debug($"   trailing: {BitConverter.ToString(bytes)}");
+                                BM3ByteLogger.Debug($"   trailing: {BitConverter.ToString(bytes)}");
                             }
 
                             next = bytes.LastOrDefault();

@@ -47,7 +47,7 @@ public class GetBoardResponse : DataPayload
         int boardId = inputStream.ReadBigEndianInt32();
         boards.Add(boardId);
       }
-            BoardList.Add(new BoardModel(sectionId, tableNumberId, roundNumberId, boards));
+      BoardList.Add(new BoardModel(sectionId, tableNumberId, roundNumberId, boards));
     }
   }
 }
