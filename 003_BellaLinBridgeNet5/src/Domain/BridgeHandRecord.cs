@@ -39,12 +39,6 @@ namespace BellaLin.Bridge.Net5.Domain
         /// </summary>
         public const int TenHCP = 0;
 
-        /// <summary>
-        /// Last hash code, refreshed on every GetHashCode call. Clear, ClearToVoids and the suit
-        /// setters never reset it, and Clone copies it along with everything else.
-        /// </summary>
-        private int? _hash;
-
 
         /// <summary>
         ///   Gets or sets the dealer.
@@ -1083,8 +1077,7 @@ namespace BellaLin.Bridge.Net5.Domain
         public void Clear()
         {
             // Only holdings and trick counts are reset. Dealer, vulnerability, board, handrecord
-            // and section numbers, par score, optimal contracts and the cached hash keep their
-            // values.
+            // and section numbers, par score and optimal contracts keep their values.
             this.NorthSpades = null;
             this.NorthHearts = null;
             this.NorthDiamonds = null;
@@ -1190,7 +1183,7 @@ namespace BellaLin.Bridge.Net5.Domain
         /// </returns>
         public BridgeHandrecord Clone()
         {
-            // This is a shallow memberwise copy, and it carries the cached hash into the copy.
+            // This is a shallow memberwise copy.
             return (BridgeHandrecord)this.MemberwiseClone();
         }
 
@@ -1216,10 +1209,8 @@ namespace BellaLin.Bridge.Net5.Domain
                 hash = (hash * 31) + (int)this.EastDiamonds.ToCardFlags();
                 hash = (hash * 31) + (int)this.SouthHearts.ToCardFlags();
                 hash = (hash * 31) + (int)this.WestSpades.ToCardFlags();
-                this._hash = hash;
+                return hash;
             }
-
-            return this._hash.Value;
         }
 
         /// <summary>
