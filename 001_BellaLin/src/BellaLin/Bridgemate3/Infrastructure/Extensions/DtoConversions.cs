@@ -192,9 +192,9 @@ namespace BellaLin.Bridgemate3.Infrastructure.Extensions
         return -10;
       }
 
-      // Artificial results are encoded as -(3*own + opponent + 1), where AverageMinus=0, Average=1
-      // and AveragePlus=2. For example, own Average with opponent AveragePlus gives -(3+2+1) = -6.
-      // NS and EW use the same table, so the own score always counts first, whichever side is
+      // Artificial results are encoded as -(3*NS + EW + 1), where AverageMinus=0, Average=1
+      // and AveragePlus=2. For example, NS Average with EW AveragePlus gives -(3+2+1) = -6.
+      // NS and EW use the same table, so the NS score always counts first, whichever side is
       // scoring.
       if (boardResult.ScoringSide == B3I_ScoringSide.NorthSouth && boardResult.Level == B3I_ContractLevel.AverageMinus)
       {
@@ -259,19 +259,19 @@ namespace BellaLin.Bridgemate3.Infrastructure.Extensions
       if (boardResult.ScoringSide == B3I_ScoringSide.EastWest && boardResult.Level == B3I_ContractLevel.AverageMinus)
       {
         if (boardResult.OpponentArtificialResult == B3I_ContractLevel.Average)
-          return -2;
+          return -4;
       }
 
       if (boardResult.ScoringSide == B3I_ScoringSide.EastWest && boardResult.Level == B3I_ContractLevel.AverageMinus)
       {
         if (boardResult.OpponentArtificialResult == B3I_ContractLevel.AveragePlus)
-          return -3;
+          return -7;
       }
 
       if (boardResult.ScoringSide == B3I_ScoringSide.EastWest && boardResult.Level == B3I_ContractLevel.Average)
       {
         if (boardResult.OpponentArtificialResult == B3I_ContractLevel.AverageMinus)
-          return -4;
+          return -2;
       }
 
       if (boardResult.ScoringSide == B3I_ScoringSide.EastWest && boardResult.Level == B3I_ContractLevel.Average)
@@ -283,19 +283,19 @@ namespace BellaLin.Bridgemate3.Infrastructure.Extensions
       if (boardResult.ScoringSide == B3I_ScoringSide.EastWest && boardResult.Level == B3I_ContractLevel.Average)
       {
         if (boardResult.OpponentArtificialResult == B3I_ContractLevel.AveragePlus)
-          return -6;
+          return -8;
       }
 
       if (boardResult.ScoringSide == B3I_ScoringSide.EastWest && boardResult.Level == B3I_ContractLevel.AveragePlus)
       {
         if (boardResult.OpponentArtificialResult == B3I_ContractLevel.AverageMinus)
-          return -7;
+          return -3;
       }
 
       if (boardResult.ScoringSide == B3I_ScoringSide.EastWest && boardResult.Level == B3I_ContractLevel.AveragePlus)
       {
         if (boardResult.OpponentArtificialResult == B3I_ContractLevel.Average)
-          return -8;
+          return -6;
       }
 
       if (boardResult.ScoringSide == B3I_ScoringSide.EastWest && boardResult.Level == B3I_ContractLevel.AveragePlus)
@@ -415,7 +415,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Extensions
           // contracts must equal their level numbers.
           return (B3I_ContractLevel)dto.Level;
 
-        // The row of the table gives this side's own artificial score: -1..-3 mean AverageMinus,
+        // The row of the table gives the North-South artificial score: -1..-3 mean AverageMinus,
         // -4..-6 Average and -7..-9 AveragePlus. The column is read by
         // GetOpponentArtificialResult.
         case -1:
@@ -458,7 +458,7 @@ namespace BellaLin.Bridgemate3.Infrastructure.Extensions
 
       switch (dto.Level)
       {
-        // The column of the table gives the opponent's score: -1, -4 and -7 all mean the opponent
+        // The column of the table gives the East-West score: -1, -4 and -7 all mean East-West
         // got AverageMinus. Contracts, pass-outs and unplayed boards yield null.
         case -1:
         case -4:
@@ -715,8 +715,8 @@ namespace BellaLin.Bridgemate3.Infrastructure.Extensions
       {
         IsDeleted = resultDTO.IsDeleted,
         DeclarerDirection = resultDTO.GetB3I_DeclarerDirection(),
-        Level = resultDTO.GetB3I_ContractLevel(),
-        OpponentArtificialResult = resultDTO.GetOpponentArtificialResult(),
+        Level = resultDTO.ScoringDirection == ResultDTO.Ew ? (resultDTO.GetOpponentArtificialResult() ?? resultDTO.GetB3I_ContractLevel()) : resultDTO.GetB3I_ContractLevel(),
+        OpponentArtificialResult = (resultDTO.ScoringDirection == ResultDTO.Ew && resultDTO.GetOpponentArtificialResult() != null) ? resultDTO.GetB3I_ContractLevel() : resultDTO.GetOpponentArtificialResult(),
         Denomination = resultDTO.GetB3I_Denomination(),
         Stake = resultDTO.GetB3I_Stake(),
         Tricks = resultDTO.TotalTricks,
