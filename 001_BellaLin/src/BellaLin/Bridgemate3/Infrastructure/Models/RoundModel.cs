@@ -146,9 +146,9 @@ public class RoundModel : Model
             throw new ArgumentNullException(
                     "To extract a seating from a round it must have boards.");
 
-        var boardIds = this.GetBoardIds();
+        var boardIds = this.GetBoardIds().ToList();
         // A round without boards gets a single board 0 so Min and Max below do not throw on an
-        // empty list; this adds 0 to the board model's own list.
+        // empty list; this adds 0 to a copy, not to the board model's own list.
         if (!boardIds.Any())
         {
             boardIds.Add(0);
