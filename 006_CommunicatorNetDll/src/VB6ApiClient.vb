@@ -105,8 +105,7 @@ Public Class VB6ApiClient
         End If
         ' Getting but not setting; this versus  .NET Reflector disassembly will confuse you
         Dim invalidHeaders = DirectCast(field.GetValue(Nothing), HashSet(Of String))
-        invalidHeaders.Remove("Content-Encoding")
-        invalidHeaders.Remove("Content-Length")
+        invalidHeaders.Remove("Content-Type")
 
     End Sub
 
