@@ -166,7 +166,7 @@ Public Class ComContract2
                 Case Enums.ComSpecialResult.Average
                     artificialResult = "Average"
                 Case Enums.ComSpecialResult.AveragePlus
-                    artificialResult = "AveragePlus"
+                    artificialResult = "Average Plus"
             End Select
             ' Pass and NotPlayed ignore the opponents' result, while the average cases put it
             ' after a slash.
