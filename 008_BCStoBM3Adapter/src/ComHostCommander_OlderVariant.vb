@@ -27,8 +27,8 @@ Partial Class ComHostCommander
 
         ' Result blocks until the request finishes. If the task faults, Result throws an
         ' AggregateException, so ConvertFromBM3 never runs and no status code is returned. The
-        ' optional pvtPairId defaults to -1, not to the 0 handed to ToNullable(0).
-        Dim result As (communicationResult As CommunicationResult, httpResponse As String) = _bm3.DeleteBridgeTableAsync(pvtName, pvtPairId.ToNullable(0)).Result
+        ' optional pvtPairId defaults to -1, which is mapped to 0 before ToNullable(0) so no pair id is sent.
+        Dim result As (communicationResult As CommunicationResult, httpResponse As String) = _bm3.DeleteBridgeTableAsync(pvtName, If(pvtPairId = -1, 0, pvtPairId).ToNullable(0)).Result
         ' ConvertFromBM3 turns the communication result and the response text into the integer
         ' status code that the COM caller receives.
         Return CharEncoder.ConvertFromBM3(result)
