@@ -45,9 +45,9 @@ Public Class ComStartRfTestData
     ''' </summary>
     Public Sub New(hasError As Boolean, powerstate As Byte?, channel As Byte?, testCode As Byte?)
         _hasError = hasError
-        _powerstate = CByte(If(powerstate Is Nothing, NoValue, powerstate.Value))
-        _channel = CByte(If(channel Is Nothing, NoValue, channel.Value))
-        _testCode = CByte(If(testCode Is Nothing, NoValue, testCode.Value))
+        _powerstate = CByte(If(powerstate Is Nothing, NoValue And &HFF, powerstate.Value))
+        _channel = CByte(If(channel Is Nothing, NoValue And &HFF, channel.Value))
+        _testCode = CByte(If(testCode Is Nothing, NoValue And &HFF, testCode.Value))
     End Sub
 
     ''' <summary>
@@ -82,8 +82,8 @@ Public Class ComStartRfTestData
     ''' code are written here.
     ''' </summary>
     Public Sub SetParameters(channel As Byte, testCode As Byte)
-        _channel = CByte(If(channel <= 0, NoValue, channel))
-        _testCode = CByte(If(testCode <= 0, NoValue, testCode))
+        _channel = CByte(If(channel <= 0, NoValue And &HFF, channel))
+        _testCode = CByte(If(testCode <= 0, NoValue And &HFF, testCode))
     End Sub
 
 End Class
