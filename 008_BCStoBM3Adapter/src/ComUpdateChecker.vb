@@ -44,6 +44,11 @@ Public Class ComUpdateChecker
             config.StagingFolder = stagingFolder
         End If
 
+        If _checker IsNot Nothing Then
+            RemoveHandler _checker.ProgressChanged, AddressOf HandleProgressChanged
+            RemoveHandler _checker.UpdateCheckCompleted, AddressOf HandleUpdateCheckCompleted
+        End If
+
         _checker = New UpdateChecker(config, Nothing)
         AddHandler _checker.ProgressChanged, AddressOf HandleProgressChanged
         AddHandler _checker.UpdateCheckCompleted, AddressOf HandleUpdateCheckCompleted
