@@ -715,18 +715,23 @@ namespace BellaLin.Bridgemate3.Infrastructure.Extensions
       {
         IsDeleted = resultDTO.IsDeleted,
         DeclarerDirection = resultDTO.GetB3I_DeclarerDirection(),
-        Level = resultDTO.ScoringDirection == ResultDTO.Ew ? (resultDTO.GetOpponentArtificialResult() ?? resultDTO.GetB3I_ContractLevel()) : resultDTO.GetB3I_ContractLevel(),
-        OpponentArtificialResult = (resultDTO.ScoringDirection == ResultDTO.Ew && resultDTO.GetOpponentArtificialResult() != null) ? resultDTO.GetB3I_ContractLevel() : resultDTO.GetOpponentArtificialResult(),
+        Level = resultDTO.GetB3I_ContractLevel(),
+        OpponentArtificialResult = resultDTO.GetOpponentArtificialResult(),
         Denomination = resultDTO.GetB3I_Denomination(),
         Stake = resultDTO.GetB3I_Stake(),
         Tricks = resultDTO.TotalTricks,
         LeadCardRank = resultDTO.GetB3I_CardRank(),
         LeadCardSuit = resultDTO.GetB3I_Suit()
       };
-      // Contestants are stored from the scoring side's point of view: for an EW record the EW pair
-      // goes first, otherwise the NS pair does.
+      // Contestants and artificial scores are stored from the scoring side's point of view: for an
+      // EW record the EW pair goes first, and its own artificial score is the table's EW column, so
+      // the two scores read above swap, as in GetInvertedClone. Otherwise the NS pair goes first.
       if (resultDTO.ScoringDirection==ResultDTO.Ew)
+      {
         boardResultModel.SetContestants(resultDTO.PairEastWest, resultDTO.PairNorthSouth);
+        if (boardResultModel.OpponentArtificialResult != null)
+          (boardResultModel.Level, boardResultModel.OpponentArtificialResult) = (boardResultModel.OpponentArtificialResult.Value, boardResultModel.Level);
+      }
       else
         boardResultModel.SetContestants(resultDTO.PairNorthSouth, resultDTO.PairEastWest);
 
