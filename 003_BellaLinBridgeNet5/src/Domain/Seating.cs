@@ -543,8 +543,7 @@ namespace BellaLin.Bridge.Net5.Domain
             // gives group 3.
             var numberOfBoardsPerGroup = HighBoardLabel - LowBoardLabel + 1;
 
-            // The divisibility test ignores offset, while the division uses it.
-            if (HighBoardLabel % numberOfBoardsPerGroup == 0)
+            if (( HighBoardLabel - offset ) % numberOfBoardsPerGroup == 0)
             {
                 return ( HighBoardLabel - offset ) / numberOfBoardsPerGroup;
             }

@@ -160,16 +160,16 @@ namespace BellaLin.Bridge.Net5.Extensions
             switch (direction)
             {
                 case PlayerDirection.East:
-                    return PlayerDirection.North;
-
-                case PlayerDirection.North:
-                    return PlayerDirection.East;
-
-                case PlayerDirection.South:
                     return PlayerDirection.West;
 
-                case PlayerDirection.West:
+                case PlayerDirection.North:
                     return PlayerDirection.South;
+
+                case PlayerDirection.South:
+                    return PlayerDirection.North;
+
+                case PlayerDirection.West:
+                    return PlayerDirection.East;
 
                 default:
                     return direction;

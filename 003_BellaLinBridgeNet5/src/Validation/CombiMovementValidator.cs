@@ -32,7 +32,7 @@ namespace BellaLin.Bridge.Net5.Validation
 	            if (Instance.GetSeatingsList().Count == 0)
 	            {
 		            AddWarning(new MovementValidationResult("No seatings were loaded for this movement, so no check can be performed.",
-			            MovementValidationError.ExtraBoardInGroup));
+			            MovementValidationError.NoSeatings));
 		            return;
 	            }
 	            

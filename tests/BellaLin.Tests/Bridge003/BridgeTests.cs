@@ -190,6 +190,30 @@ namespace BellaLin.Tests.Bridge003
         }
 
         [Fact]
+        public void BoardgroupFromLabelsRemovesTheOffset()
+        {
+            Assert.Equal(2, new Seating { LowBoardLabel = 7, HighBoardLabel = 10 }.CalculatedBoardgroup(2));
+            Assert.Throws<InvalidOperationException>(() => new Seating { LowBoardLabel = 9, HighBoardLabel = 12 }.CalculatedBoardgroup(2));
+        }
+
+        [Fact]
+        public void CombiValidatorWarnsOfMissingSeatings()
+        {
+            var validator = new CombiMovementValidator(new TestMovement(), ValidationScope.Direct);
+
+            validator.Validate();
+
+            Assert.Equal(MovementValidationError.NoSeatings, Assert.Single(validator.Warnings).Error);
+        }
+
+        [Fact]
+        public void OppositeSeatIsThePartner()
+        {
+            Assert.Equal(new[] { PlayerDirection.South, PlayerDirection.West, PlayerDirection.North, PlayerDirection.East },
+                new[] { PlayerDirection.North, PlayerDirection.East, PlayerDirection.South, PlayerDirection.West }.Select(seat => seat.Opposite()));
+        }
+
+        [Fact]
         public void DescriptionsComeFromResources()
         {
             var contract = BridgeContract.Parse("4HXN-1");
