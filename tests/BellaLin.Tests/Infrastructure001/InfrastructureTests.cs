@@ -144,6 +144,15 @@ public class InfrastructureTests
     }
 
     [Fact]
+    public void BarItemIdsAreNumberedWithinTheirCategory()
+    {
+        var menu = Menu.Replace("Count=1", "Count=2") + "Item2_ID=9\nItem2_CatID=2\nItem2_Name=Tea\nItem2_Price=150\nItem2_SortOrder=2\n";
+
+        Assert.True(BarMenuIniSerializer.Parse(menu).Success);
+        Assert.EndsWith("duplicate item ID 9.", BarMenuIniSerializer.Parse(menu.Replace("Item2_CatID=2", "Item2_CatID=1")).ErrorMessage);
+    }
+
+    [Fact]
     public void EmulatedTerminalRequestsPackTheirFields()
     {
         // header (protocol 1, type), table 5 and East packed as 0x0051, section number

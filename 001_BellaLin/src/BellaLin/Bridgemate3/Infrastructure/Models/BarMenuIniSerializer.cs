@@ -132,11 +132,13 @@ public static class BarMenuIniSerializer
                 return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_ID is missing or not a number.");
             if (itemId < BarConstants.MinItemId || itemId > BarConstants.MaxItemId)
                 return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_ID must be between {BarConstants.MinItemId} and {BarConstants.MaxItemId}.");
-            if (items.Any(it => it.ItemId == itemId))
-                return BarMenuParseResult.Fail($"Invalid menu file: duplicate item ID {itemId}.");
 
             if (!TryGetNumber(sections, ItemsSection, $"{prefix}_CatID", out int itemCategoryId))
                 return BarMenuParseResult.Fail($"Invalid menu file: {prefix}_CatID is missing or not a number.");
+            // Item IDs are numbered within a category, so only the same ID in the same category
+            // is a duplicate.
+            if (items.Any(it => it.ItemId == itemId && it.CategoryId == itemCategoryId))
+                return BarMenuParseResult.Fail($"Invalid menu file: duplicate item ID {itemId}.");
             // Only categories defined earlier in the file can be referenced, which is why
             // categories are parsed before items.
             if (categories.All(c => c.CategoryId != itemCategoryId))
