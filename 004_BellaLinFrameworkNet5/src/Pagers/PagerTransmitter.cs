@@ -90,8 +90,8 @@ namespace BellaLin.Framework.Net5.Pagers
 
             ComPortNumber = pcomPort;
 
-            // Every path that does not throw returns true.
-            return true;
+            // True only when a transmitter was found and its port is open.
+            return _port.IsOpen;
         }
 
         /// <summary>

@@ -107,5 +107,11 @@ namespace BellaLin.Tests.Framework004
             Assert.Equal(Fw004Colour.Green, "green".ParseToEnum<Fw004Colour>());
             Assert.Null("purple".ParseToEnum<Fw004Colour>());
         }
+
+        [Fact]
+        public void PagerInitFailsWithoutATransmitter()
+        {
+            Assert.False(new BellaLin.Framework.Net5.Pagers.PagerTransmitter().Init());
+        }
     }
 }
