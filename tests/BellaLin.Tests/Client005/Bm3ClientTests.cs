@@ -126,4 +126,17 @@ public class Bm3ClientTests
             listener.Stop();
         }
     }
+
+    [Fact]
+    public async Task Udp_service_gives_an_empty_response_when_no_datagram_comes()
+    {
+        using var silentPeer = new UdpClient(new IPEndPoint(IPAddress.Loopback, 0));
+        var service = new Bm3UDPService(((IPEndPoint)silentPeer.Client.LocalEndPoint!).Port);
+        Assert.True(await service.ConnectToServiceAsync());
+
+        var read = Task.Run(service.ReadBytes);
+
+        Assert.True(read.Wait(TimeSpan.FromSeconds(10)));
+        Assert.Empty(read.Result);
+    }
 }

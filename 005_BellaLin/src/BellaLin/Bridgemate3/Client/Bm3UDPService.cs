@@ -61,6 +61,9 @@ public class Bm3UDPService : IBm3Services
 
         // Create a UDP socket.  
         Socket sender = new Socket(ipAddress.AddressFamily, SocketType.Dgram, ProtocolType.Udp);
+        // A lost datagram must not block Receive for ever: after 2000 ms ReadBytes gives an empty
+        // response, as the USB service's reads do.
+        sender.ReceiveTimeout = 2000;
 
         // Connect to the remote endpoint.  
         try
