@@ -235,9 +235,13 @@ Partial Public Class ComHostCommander
         ' Because the conversion is inside the lambda, a value above 255 is caught by GetAsync and
         ' LastError is set.
         Dim result = GetAsync(Function() _bm3.GetBarCategoryAsync(CatchNull(Of Byte)(CategoryId))).Result
-        ' A missing payload yields an empty array. LastError is set only if GetAsync caught an
-        ' exception, not when the reply merely lacked data.
+        ' A missing payload means GetAsync caught an exception and has set the error. A refused or
+        ' failed request also yields an empty array, with its code in LastErrorCode.
         If result.Item3 Is Nothing Then
+            Return {}
+        End If
+        If result.Item1 <> BM3Infrastructure.Enums.CommunicationResult.Executed Then
+            HandleError((result.Item1, result.Item2))
             Return {}
         End If
         Return (From cat In result.Item3
@@ -287,6 +291,10 @@ Partial Public Class ComHostCommander
         DebugLogger.Debug($"{NameOf(GetBarItem)}({NameOf(CategoryId)}:={CategoryId}, {NameOf(ItemId)}:={ItemId})")
         Dim result = GetAsync(Function() _bm3.GetBarItemAsync(CatchNull(Of Byte)(CategoryId), CatchNull(Of Byte)(ItemId))).Result
         If result.Item3 Is Nothing Then
+            Return {}
+        End If
+        If result.Item1 <> BM3Infrastructure.Enums.CommunicationResult.Executed Then
+            HandleError((result.Item1, result.Item2))
             Return {}
         End If
         Return (From cat In result.Item3

@@ -242,6 +242,10 @@ Namespace HostCommander008
             Assert.Equal(Ok, _host.DeleteBarItem(6))
             Assert.Equal({"Tea"}, _host.GetBarItem(1).Select(Function(i) i.ItemName))
             Assert.Equal(ComCommunicationResult.ValidationFailed, _host.DeleteBarItem(5, 1)) ' item and category together
+            Assert.Empty(_host.GetBarItem(1, 5)) ' item and category together
+            Assert.Equal(ComCommunicationResult.ValidationFailed, _host.LastErrorCode)
+            Assert.Empty(_host.GetBarCategory(9))
+            Assert.Equal(ComCommunicationResult.ValidationFailed, _host.LastErrorCode)
             Assert.Equal(Ok, _host.DeleteBarOrders(ComDeleteBarOrdersMode.All))
             Assert.Equal(ComCommunicationResult.NotExecuted, _host.DeleteBarOrdersByIdList({7})) ' no such order
         End Sub
